@@ -824,7 +824,9 @@ ErrHandler:       'This error handler provides Run-time error checking .
                         Else
                             JctAtLegEndPoint = -1 'not leg
                         End If
-                    Case JctTypeEnum.jcttypeFLOWJUNCTION, JctTypeEnum.jcttypeTANKTOATMOSPHERE, JctTypeEnum.jcttypeDEADEND, JctTypeEnum.jcttypeBOUNDARYPIPEFLOWLEG, JctTypeEnum.jcttypeESPARE5, JctTypeEnum.jcttypeORIFICECALC
+                    ' A jet pump is a node: JetPumpDP reads its pressure and its suction leg apart
+                    ' from the discharge leg, and its supply flow (FlowJct) joins there (FVector).
+                    Case JctTypeEnum.jcttypeFLOWJUNCTION, JctTypeEnum.jcttypeTANKTOATMOSPHERE, JctTypeEnum.jcttypeDEADEND, JctTypeEnum.jcttypeBOUNDARYPIPEFLOWLEG, JctTypeEnum.jcttypeESPARE5, JctTypeEnum.jcttypeORIFICECALC, JctTypeEnum.jctJetPump
                         JctAtLegEndPoint = -1 'not leg
                     Case JctTypeEnum.jcttypeSPARE17   'Spray
                         ' More than two pipes, a zero SpecialConditionSolver, or a TSMPIPE spray

@@ -152,20 +152,21 @@ Public Class JunctionTypesTests
         Near(SprayLoss(Mdot), PipeObj(1).OutputPressureStag(2) - 14.6959)
     End Sub
 
-    <Fact(Skip:="The jet pump's rise is figured in the run with its outlet pressure at 0: the pump stays inside its leg (JctAtLegEndPoint has no case for type 18), so JctObj(2).OutputPressureStag, which JetPumpDP reads as Pout, is set only after the run. The leg took 26.39 psi = (86.67 - 0) x 0.3046 and the run ended at 217.4 lbm/s; the reported rise (17.36 psi, from the final Pout 29.67) does not close the energy balance.")>
+    <Fact>
     Public Sub JetPump_AddsTheRiseOfItsSupplyPressureRatios()
         Solve("Jet Pump Between Tanks.fth")
         ' Tanks at 50 and 80 ft, a jet pump at 0 ft between two 100 ft pipes: supply 500 gal/min
         ' at 200 ft, pressure ratio 2 at no suction flow and 4 at the maximum suction-to-supply
-        ' flow ratio of 4. The rise is (Ps - Pout) (1/2 + (Ms/Mm)/4 (1/4 - 1/2)), Pout the
-        ' stagnation pressure at the pump inlet, and the suction flow runs on through pipe 2.
+        ' flow ratio of 4. The pump is a node at the suction pressure Pout; the supply joins
+        ' there, so pipe 2 carries suction plus supply, and its inlet lies above Pout by
+        ' (Ps - Pout) (1/2 + (Ms/Mm)/4 (1/4 - 1/2)).
         Dim Ps As Double = 200 * PsiPerFt, Mm As Double = 500 / GpmPerLbmS
         Dim Pout As Func(Of Double, Double) = Function(M) 14.6959 + 50 * PsiPerFt - PipeLoss(100, M)
         Dim Rise As Func(Of Double, Double) = Function(M) (Ps - Pout(M)) * (1 / 2.0 + M / Mm / 4 * (1 / 4.0 - 1 / 2.0))
-        Dim Mdot As Double = Root(Function(M) Rise(M) - 30 * PsiPerFt - 2 * PipeLoss(100, M))
-        Near(150.4, Mdot)
+        Dim Mdot As Double = Root(Function(M) Rise(M) - 30 * PsiPerFt - PipeLoss(100, M) - PipeLoss(100, M + Mm))
+        Near(122.6, Mdot)
         Near(Mdot, PipeObj(1).OutputFlowPipe)
-        Near(Mdot, PipeObj(2).OutputFlowPipe)
+        Near(Mdot + Mm, PipeObj(2).OutputFlowPipe)
         Near(Pout(Mdot), JctObj(2).OutputPressureStag)
         Near(Rise(Mdot), PipeObj(2).OutputPressureStag(1) - PipeObj(1).OutputPressureStag(2))
     End Sub
