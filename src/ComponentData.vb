@@ -3,8 +3,8 @@
 ''' </summary>
 Friend Module ComponentData
 
-    ''' <summary>How many junctions of each junction type code (1-29) the model holds.</summary>
-    Friend NumberOfComponentTypes(29) As Integer
+    ''' <summary>How many junctions of each junction type code (1-29) the model holds; the output object kinds above (objtypesEnum) are never counted and read 0.</summary>
+    Friend NumberOfComponentTypes(objtypesEnum.objtypeValveTransient) As Integer
 
     Friend ScenarioMgr As New ScenarioManager
 
