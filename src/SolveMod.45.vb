@@ -836,10 +836,10 @@ ErrHandler:       'This error handler provides Run-time error checking .
                         ElseIf .SpecialCondition = EPANETSubCategorySpray.TSMPIPE And .JSpray.FlowState <> PipeStateOptions.pipestatusOPEN Then
                             JctAtLegEndPoint = -1 'Spray pipe is used as a strictly discharge pipe
                         End If
-                    Case JctTypeEnum.jcttypePIPEEXPANSION, JctTypeEnum.jcttypePIPESTARTNODE
+                    Case JctTypeEnum.jcttypePIPEEXPANSION, JctTypeEnum.jcttypePIPESTARTNODE, JctTypeEnum.jcttyp_3WayValve
 
-                        ' With IncludeClosed set, expansion and start-node junctions always end a
-                        ' leg.
+                        ' With IncludeClosed set, expansion, start-node and three-way valve
+                        ' junctions always end a leg.
                         If Not IncludeClosed Then 'Don't need to solve enda around closed branches
                             NumberOfClosedBranches = 0
                             For PipeCounter = 1 To .NumberOfPipes
