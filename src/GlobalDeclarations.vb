@@ -1096,9 +1096,9 @@ Friend Module GlobalDeclarations
     ''' <summary>Control valve kinds (ControlValve.ValveType), as the solver names them.</summary>
     Friend Enum cvTypeEnum
         cvPressureReducing = 0
-        cvPressureTankControl = 0
         cvPressureSustaining = 1
         cvFlowControl = 2
+        cvPressureTankControl = 3
         cvPRDC = 3
     End Enum
 
