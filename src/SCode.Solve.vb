@@ -365,7 +365,7 @@ Partial Module SolveMod
                         Loop
                         P = JctObj(Lp).PipeIndex(K)
                         ' get k
-                        JctObj(Lp).JSpray.RSpray = CSng(1.0! / (2 * (JctObj(Lp).JSpray.CdASolver * JctObj(Lp).JSpray.SpargerHolesSolver) ^ 2 * Solver3.AvgRhoAtJct(Lp) * 32.17404 / ((3600 / 12) ^ 2)))
+                        JctObj(Lp).JSpray.RSpray = CSng(1.0! / (2 * (JctObj(Lp).JSpray.CdASolver * JctObj(Lp).JSpray.SpargerHolesSolver) ^ 2 * Solver3.AvgRhoAtJct(Lp) * 32.17404 / 0.0069444438888889))
                         ' Here the design factor still needs more than one pipe, but the
                         ' non-Newtonian correction below is always applied.
                         If JctObj(Lp).NumberOfPipes > 1 Then JctObj(Lp).JSpray.RSpray = JctObj(Lp).DesignFactor * JctObj(Lp).JSpray.RSpray

@@ -139,17 +139,22 @@ Public Class JunctionTypesTests
         Near((H1 - H2) * PsiPerFt, PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
     End Sub
 
-    <Fact(Skip:="With the loss-type codes SolveMod.100 reads (0 CdA, 1 K factor) the spray's loss reaches the flow, but the run gives 142.8 lbm/s against 130.8 by hand: the difference is not traced yet.")>
+    <Fact>
     Public Sub Spray_DischargesToAtmosphereThroughItsCdA()
         Solve("Spray From Tank.fth")
-        ' A tank at 100 ft feeds a spray at 0 ft through 200 ft of pipe; the spray (CdA 4 in2)
-        ' discharges to 1 atm: 100 ft = friction + the jet's head, dP = (mdot/CdA)^2 / (2 gc rho)
-        ' between the stagnation pressure at the spray and the atmosphere.
-        Dim CdA As Double = 4 / 144.0
-        Dim SprayLoss As Func(Of Double, Double) = Function(M) (M / CdA) ^ 2 / (2 * Gc * Rho) / 144.0
-        Dim Mdot As Double = Root(Function(M) 100 * PsiPerFt - PipeLoss(200, M) - SprayLoss(M))
-        Near(Mdot, PipeObj(1).OutputFlowPipe)
-        Near(SprayLoss(Mdot), PipeObj(1).OutputPressureStag(2) - 14.6959)
+        ' A tank at 100 ft feeds spray 1 (CdA 4 in2) at 0 ft through 100 ft of pipe, and on through
+        ' 100 ft more spray 2 (CdA 2 in2) at 0 ft: both discharge to 1 atm (exit pressure type 1, a
+        ' pressure), each taking dP = (mdot/CdA)^2 / (2 gc rho) from the stagnation pressure before it.
+        ' Spray 1 has pipes on both sides, so its pressure is an unknown of the run.
+        Dim Jet As Func(Of Double, Double, Double) = Function(M, CdA) (M / (CdA / 144.0)) ^ 2 / (2 * Gc * Rho) / 144.0
+        Dim P2 As Func(Of Double, Double) = Function(M) 100 * PsiPerFt - PipeLoss(100, M)
+        Dim Spray1 As Func(Of Double, Double) = Function(M) 4 / 144.0 * Math.Sqrt(2 * Gc * Rho * 144.0 * Math.Max(P2(M), 0))
+        Dim M1 As Double = Root(Function(M) If(M < Spray1(M), 1, P2(M) - PipeLoss(100, M - Spray1(M)) - Jet(M - Spray1(M), 2)))
+        Near(194.6, M1)
+        Near(M1, PipeObj(1).OutputFlowPipe)
+        Near(M1 - Spray1(M1), PipeObj(2).OutputFlowPipe)
+        Near(14.6959 + P2(M1), JctObj(2).OutputPressureStag)
+        Near(Jet(PipeObj(2).OutputFlowPipe, 2), PipeObj(2).OutputPressureStag(2) - 14.6959)
     End Sub
 
     <Fact(Skip:="The jet pump's rise is figured in the run with its outlet pressure at 0: the pump stays inside its leg (JctAtLegEndPoint has no case for type 18), so JctObj(2).OutputPressureStag, which JetPumpDP reads as Pout, is set only after the run. The leg took 26.39 psi = (86.67 - 0) x 0.3046 and the run ended at 217.4 lbm/s; the reported rise (17.36 psi, from the final Pout 29.67) does not close the energy balance.")>
