@@ -11,7 +11,7 @@ Partial Friend Class ReliefValve
 
     Friend ValveType As Integer
     Friend CrackPressure As Single
-    ''' <summary>CrackPressureTypeEnum: 0 pressure at the inlet, 1 difference across the valve.</summary>
+    ''' <summary>CrackPressureTypeEnum: 0 a head, 1 a pressure (the crack, blowdown and back pressures alike).</summary>
     Friend CrackPressureType As Integer
     Friend CrackPressureUnits As String = "None"
     Friend BlowdownPressure As Single
@@ -58,7 +58,7 @@ Partial Friend Class ReliefValve
     Friend InternalBalancedRelaxation As Single = 1.0F
     Friend OpenedOnHighPressure As Boolean
     Friend OpenedOnLowPressure As Boolean
-    ''' <summary>CrackStateEnum: 0 closed, 1 open.</summary>
+    ''' <summary>CrackStateEnum: 1 closed, 0 open (SpecialJctStatus opens a valve by setting 0).</summary>
     Friend ValveState As Integer
 
     Friend Sub New()
@@ -177,17 +177,17 @@ Partial Friend Class ReliefValve
     End Enum
 
     Friend Enum CrackPressureTypeEnum
-        Pressure = 0
-        Head = 2
+        Head = 0
+        Pressure = 1
     End Enum
 
     Friend Enum CrackStateEnum
-        ValveClosed = 0
-        ValveOpen = 1
+        ValveClosed = 1
+        ValveOpen = 0
     End Enum
 
     Friend Enum tattributeEnum
-        open = 1
+        open = 0
     End Enum
 
     ''' <summary>ClosingType values.</summary>
