@@ -157,6 +157,22 @@ Public Class JunctionTypesTests
         Near(Jet(PipeObj(2).OutputFlowPipe, 2), PipeObj(2).OutputPressureStag(2) - 14.6959)
     End Sub
 
+    <Fact(Skip:="The run reaches both relief valves but makes no open/closed decision: their ModelStatus never becomes jctstatusClosed, so both legs flow from the first pass, and ReliefValveStateChange reads ValveType 2 (the exit to a back pressure of InitialGuess and Is_Exit_Type) as valveTypeEnum.Angle_Valve and tests PipeObj.OutputPressureStatic(2), which is 0 in the run, so J2 (58.03 psia closed, crack 40) never opens. Both flow, 396.3 and 394.3 lbm/s against 354.0 and 0 by hand, and the Cv 500 valve takes 21.6 psi against SG (Q/Cv)^2 = 32.5 psi at that flow.")>
+    Public Sub ReliefValve_OpensAboveItsCrackPressureOnly()
+        Solve("Relief Valves From Tank.fth")
+        ' Tanks at 100 ft feed two relief valves at 0 ft through 100 ft pipes (ValveType 2, an exit
+        ' to a back pressure of 1 atm; balanced, crack pressures in psia, Cv 500). Closed, each
+        ' sees 1 atm + 100 ft = 58.03 psia: J2 (crack 40) opens and flows 100 ft = friction + Cv
+        ' loss to 1 atm; J4 (crack 70) stays shut at 58.03 psia.
+        Dim ValveLoss As Func(Of Double, Double) = Function(M) (M * GpmPerLbmS / 500.0) ^ 2
+        Dim Mdot As Double = Root(Function(M) 100 * PsiPerFt - PipeLoss(100, M) - ValveLoss(M))
+        Near(354.0, Mdot)
+        Near(Mdot, PipeObj(1).OutputFlowPipe)
+        Near(14.6959 + ValveLoss(Mdot), PipeObj(1).OutputPressureStag(2))
+        Assert.Equal(0.0, PipeObj(2).OutputFlowPipe, 3)
+        Near(14.6959 + 100 * PsiPerFt, PipeObj(2).OutputPressureStag(2))
+    End Sub
+
     <Fact(Skip:="The jet pump's rise is figured in the run with its outlet pressure at 0: the pump stays inside its leg (JctAtLegEndPoint has no case for type 18), so JctObj(2).OutputPressureStag, which JetPumpDP reads as Pout, is set only after the run. The leg took 26.39 psi = (86.67 - 0) x 0.3046 and the run ended at 217.4 lbm/s; the reported rise (17.36 psi, from the final Pout 29.67) does not close the energy balance.")>
     Public Sub JetPump_AddsTheRiseOfItsSupplyPressureRatios()
         Solve("Jet Pump Between Tanks.fth")
