@@ -139,17 +139,38 @@ Public Class JunctionTypesTests
         Near((H1 - H2) * PsiPerFt, PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
     End Sub
 
-    <Fact(Skip:="With the loss-type codes SolveMod.100 reads (0 CdA, 1 K factor) the spray's loss reaches the flow, but the run gives 142.8 lbm/s against 130.8 by hand: the difference is not traced yet.")>
+    <Fact>
     Public Sub Spray_DischargesToAtmosphereThroughItsCdA()
         Solve("Spray From Tank.fth")
-        ' A tank at 100 ft feeds a spray at 0 ft through 200 ft of pipe; the spray (CdA 4 in2)
-        ' discharges to 1 atm: 100 ft = friction + the jet's head, dP = (mdot/CdA)^2 / (2 gc rho)
-        ' between the stagnation pressure at the spray and the atmosphere.
-        Dim CdA As Double = 4 / 144.0
-        Dim SprayLoss As Func(Of Double, Double) = Function(M) (M / CdA) ^ 2 / (2 * Gc * Rho) / 144.0
-        Dim Mdot As Double = Root(Function(M) 100 * PsiPerFt - PipeLoss(200, M) - SprayLoss(M))
+        ' A tank at 100 ft feeds spray 1 (CdA 4 in2) at 0 ft through 100 ft of pipe, and on through
+        ' 100 ft more spray 2 (CdA 2 in2) at 0 ft: both discharge to 1 atm (exit pressure type 1, a
+        ' pressure), each taking dP = (mdot/CdA)^2 / (2 gc rho) from the stagnation pressure before it.
+        ' Spray 1 has pipes on both sides, so its pressure is an unknown of the run.
+        Dim Jet As Func(Of Double, Double, Double) = Function(M, CdA) (M / (CdA / 144.0)) ^ 2 / (2 * Gc * Rho) / 144.0
+        Dim P2 As Func(Of Double, Double) = Function(M) 100 * PsiPerFt - PipeLoss(100, M)
+        Dim Spray1 As Func(Of Double, Double) = Function(M) 4 / 144.0 * Math.Sqrt(2 * Gc * Rho * 144.0 * Math.Max(P2(M), 0))
+        Dim M1 As Double = Root(Function(M) If(M < Spray1(M), 1, P2(M) - PipeLoss(100, M - Spray1(M)) - Jet(M - Spray1(M), 2)))
+        Near(194.6, M1)
+        Near(M1, PipeObj(1).OutputFlowPipe)
+        Near(M1 - Spray1(M1), PipeObj(2).OutputFlowPipe)
+        Near(14.6959 + P2(M1), JctObj(2).OutputPressureStag)
+        Near(Jet(PipeObj(2).OutputFlowPipe, 2), PipeObj(2).OutputPressureStag(2) - 14.6959)
+    End Sub
+
+    <Fact(Skip:="The run reaches both relief valves but makes no open/closed decision: their ModelStatus never becomes jctstatusClosed, so both legs flow from the first pass, and ReliefValveStateChange reads ValveType 2 (the exit to a back pressure of InitialGuess and Is_Exit_Type) as valveTypeEnum.Angle_Valve and tests PipeObj.OutputPressureStatic(2), which is 0 in the run, so J2 (58.03 psia closed, crack 40) never opens. Both flow, 396.3 and 394.3 lbm/s against 354.0 and 0 by hand, and the Cv 500 valve takes 21.6 psi against SG (Q/Cv)^2 = 32.5 psi at that flow.")>
+    Public Sub ReliefValve_OpensAboveItsCrackPressureOnly()
+        Solve("Relief Valves From Tank.fth")
+        ' Tanks at 100 ft feed two relief valves at 0 ft through 100 ft pipes (ValveType 2, an exit
+        ' to a back pressure of 1 atm; balanced, crack pressures in psia, Cv 500). Closed, each
+        ' sees 1 atm + 100 ft = 58.03 psia: J2 (crack 40) opens and flows 100 ft = friction + Cv
+        ' loss to 1 atm; J4 (crack 70) stays shut at 58.03 psia.
+        Dim ValveLoss As Func(Of Double, Double) = Function(M) (M * GpmPerLbmS / 500.0) ^ 2
+        Dim Mdot As Double = Root(Function(M) 100 * PsiPerFt - PipeLoss(100, M) - ValveLoss(M))
+        Near(354.0, Mdot)
         Near(Mdot, PipeObj(1).OutputFlowPipe)
-        Near(SprayLoss(Mdot), PipeObj(1).OutputPressureStag(2) - 14.6959)
+        Near(14.6959 + ValveLoss(Mdot), PipeObj(1).OutputPressureStag(2))
+        Assert.Equal(0.0, PipeObj(2).OutputFlowPipe, 3)
+        Near(14.6959 + 100 * PsiPerFt, PipeObj(2).OutputPressureStag(2))
     End Sub
 
     <Fact>
