@@ -158,6 +158,15 @@ Friend Class GSCMgr
         Return True
     End Function
 
+    ''' <summary>After the setup solve of a goal-seek run: each applied variable takes its object's present value (solver units), where the search starts.</summary>
+    Friend Sub TakeStartValues()
+        For i As Integer = 1 To NumVariables
+            With mvarVariables(i)
+                If .Apply And .ObjectIndex > 0 Then .VariableValueSolver = GetObjectValue(mvarVariables(i))
+            End With
+        Next i
+    End Sub
+
     ''' <summary>Sets up the variable bounds in solver units (gated: goal seek in use).</summary>
     Friend Sub SetupBoundsSolver()
         For i As Integer = 1 To NumVariables
@@ -173,7 +182,11 @@ Friend Class GSCMgr
     ''' (LinkTag = Index), within the bounds when an upper bound above the lower is set, and
     ''' marks their junctions so that UpdateSolverDataAffectedByDesignVariables takes them up.
     ''' Junction variables: a tank (2) its liquid elevation, surface pressure or temperature
-    ''' (solveValueEnum, through the tank's own GSC transfer), a pump (17) its speed (fraction).
+    ''' (solveValueEnum, through the tank's own GSC transfer), a pump (17) its speed (fraction),
+    ''' a branch (1) or assigned flow (3) its flow (lbm/s), an assigned pressure (4) its pressure
+    ''' or temperature (solveValueEnum), a control valve (9) its set point (pressure, or flow for a
+    ''' flow control valve). Pipe variables (ObjectType 0): ParameterType 0 the diameter, 1 the
+    ''' length (feet), the sizes the solver uses until the next run starts.
     ''' </summary>
     Friend Sub SetVariableSolverValue(ByVal Index As Integer, ByVal Value As Double)
         For i As Integer = 1 To NumVariables
@@ -194,6 +207,20 @@ Friend Class GSCMgr
                         .SpeedSolver = CSng(X)
                         .UpdatePumpCurveData(.ImpellerSizeSolver, .ImpellerRatioSolver, .SpeedSolver, .PumpCH, .PumpCQ, .PumpCE)
                     End With
+                Case 0
+                    If V.ParameterType = 0 Then PipeObj(V.ObjectIndex).SetSolverIDFeet(X)
+                    If V.ParameterType = 1 Then PipeObj(V.ObjectIndex).SetSolverLengthFeet(X)
+                Case JunctionTypeEnum.jEnd
+                    JctObj(V.ObjectIndex).JBranch.BoundaryFlowSolver = CSng(X)
+                Case JunctionTypeEnum.jFlowKnown
+                    JctObj(V.ObjectIndex).JFlowKnown.FlowSolver = X
+                Case JunctionTypeEnum.jPressKnown
+                    If V.ParameterType = solveValueEnum.solvePressure Then JctObj(V.ObjectIndex).JPresKnown.PressureSolver = CSng(X)
+                    If V.ParameterType = solveValueEnum.solveTemperature Then JctObj(V.ObjectIndex).JPresKnown.TemperatureSolver = CSng(X)
+                Case JunctionTypeEnum.jControlValve
+                    With JctObj(V.ObjectIndex).JControlValve
+                        If .ValveType = GlobalDeclarations.cvtypeFCV Then .FlowControlSolver = CSng(X) Else .PressureControlSolver = CSng(X)
+                    End With
             End Select
             If V.ObjectType > 0 Then JctObj(V.ObjectIndex).GSCDesignVariableDirty = True
         Next i
@@ -207,6 +234,19 @@ Friend Class GSCMgr
                 JctObj(V.ObjectIndex).JTank.GetSolverValueInUserUnits(solverValueTypeEnum.solverValueTypeGSC, V.ParameterType, "", SolverValue)
             Case JunctionTypeEnum.jPump
                 SolverValue = JctObj(V.ObjectIndex).JPump.SpeedSolver
+            Case 0
+                If V.ParameterType = 0 Then SolverValue = CSng(PipeObj(V.ObjectIndex).IDFeet(diaChangeEnum.diaSolver))
+                If V.ParameterType = 1 Then SolverValue = PipeObj(V.ObjectIndex).LengthTotalFeet
+            Case JunctionTypeEnum.jEnd
+                SolverValue = JctObj(V.ObjectIndex).JBranch.BoundaryFlowSolver
+            Case JunctionTypeEnum.jFlowKnown
+                SolverValue = CSng(JctObj(V.ObjectIndex).JFlowKnown.FlowSolver)
+            Case JunctionTypeEnum.jPressKnown
+                SolverValue = If(V.ParameterType = solveValueEnum.solveTemperature, JctObj(V.ObjectIndex).JPresKnown.TemperatureSolver, JctObj(V.ObjectIndex).JPresKnown.PressureSolver)
+            Case JunctionTypeEnum.jControlValve
+                With JctObj(V.ObjectIndex).JControlValve
+                    SolverValue = If(.ValveType = GlobalDeclarations.cvtypeFCV, .FlowControlSolver, .PressureControlSolver)
+                End With
             Case Else
                 SolverValue = V.VariableValueSolver
         End Select
@@ -223,6 +263,12 @@ Friend Class GSCMgr
                 If V.ParameterType = solveValueEnum.solveTemperature Then Return CSng(ConvertTemperature(UserValue, V.VariableUserUnits, ""))
             Case JunctionTypeEnum.jPump
                 Return CSng(UserValue * Convert_To_Decimal(V.VariableUserUnits))
+            Case 0
+                Return CSng(UserValue * Convert_To_Feet(V.VariableUserUnits))
+            Case JunctionTypeEnum.jEnd, JunctionTypeEnum.jFlowKnown, JunctionTypeEnum.jPressKnown, JunctionTypeEnum.jControlValve
+                If IsUnitsInFamily(UnitsEnum.unitsPressure, V.VariableUserUnits) Then Return CSng(ConvertPressure(UserValue, V.VariableUserUnits, "", -1))
+                If V.ParameterType = solveValueEnum.solveTemperature And V.ObjectType = JunctionTypeEnum.jPressKnown Then Return CSng(ConvertTemperature(UserValue, V.VariableUserUnits, ""))
+                Return CSng(UserValue * MassFlowFactor(V))
         End Select
         Return UserValue
     End Function
@@ -237,8 +283,20 @@ Friend Class GSCMgr
                 If V.ParameterType = solveValueEnum.solveTemperature Then Return CSng(ConvertTemperature(SolverValue, "", V.VariableUserUnits))
             Case JunctionTypeEnum.jPump
                 Return CSng(SolverValue / Convert_To_Decimal(V.VariableUserUnits))
+            Case 0
+                Return CSng(SolverValue * Convert_From_Feet(V.VariableUserUnits))
+            Case JunctionTypeEnum.jEnd, JunctionTypeEnum.jFlowKnown, JunctionTypeEnum.jPressKnown, JunctionTypeEnum.jControlValve
+                If IsUnitsInFamily(UnitsEnum.unitsPressure, V.VariableUserUnits) Then Return CSng(ConvertPressure(SolverValue, "", V.VariableUserUnits, -1))
+                If V.ParameterType = solveValueEnum.solveTemperature And V.ObjectType = JunctionTypeEnum.jPressKnown Then Return CSng(ConvertTemperature(SolverValue, "", V.VariableUserUnits))
+                Return CSng(SolverValue / MassFlowFactor(V))
         End Select
         Return SolverValue
+    End Function
+
+    ' A flow variable's factor from its user units to lbm/s: a volumetric unit takes the density of the junction's first pipe.
+    Private Shared Function MassFlowFactor(ByVal V As GSCVariable) As Double
+        If IsUnitsInFamily(UnitsEnum.unitsFlow, V.VariableUserUnits) Then Return Convert_To_CFS(V.VariableUserUnits) * PipeObj(JctObj(V.ObjectIndex).PipeIndex(1)).rho
+        Return Convert_To_lbm_s(V.VariableUserUnits)
     End Function
 
     ''' <summary>

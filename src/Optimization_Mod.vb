@@ -660,6 +660,7 @@ Friend Module Optimization_Mod
             Next i
             GSCData.NumDOTCtrlData = 20
         End If
+        GSCManager.TakeStartValues()
         mvarNumDV = GSCManager.NumAppliedUniqueVariables(True)
         ReDim mvarDVValue(mvarNumDV) : ReDim mvarDVScale(mvarNumDV) : ReDim mvarGSCVarIndex(mvarNumDV)
         For i As Integer = 1 To GSCManager.NumVariables

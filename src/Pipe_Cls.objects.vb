@@ -133,8 +133,9 @@ Partial Friend Class Pipe_Cls
     ' ---------------------------------------------------------------- solver data
     ''' <summary>Index of this pipe in PipeObj (set by SetupInitialSolverData).</summary>
     Friend PipeIndex As Integer
-    ''' <summary>Diameter and duct sizes the solver uses, in feet (sizing changes them; ResetPipeIDandArea restores the input).</summary>
+    ''' <summary>Diameter, duct sizes and length the solver uses, in feet (sizing and goal seek change them; ResetPipeIDandArea restores the input).</summary>
     Private mvarSolverIDFeet As Double
+    Private mvarSolverLengthFeet As Double
     Private mvarSolverWidthFeet As Double
     Private mvarSolverHeightFeet As Double
     Friend rho As Double = 62.4
@@ -637,11 +638,17 @@ Partial Friend Class Pipe_Cls
         mvarSolverIDFeet = Diameter * Convert_To_Feet(DiameterUnits)
         mvarSolverWidthFeet = DuctWidth * Convert_To_Feet(DuctUnits)
         mvarSolverHeightFeet = DuctHeight * Convert_To_Feet(DuctUnits)
+        mvarSolverLengthFeet = 0
     End Sub
 
     ''' <summary>Sets the diameter the solver uses (sizing), in feet.</summary>
     Friend Sub SetSolverIDFeet(ByVal IDFt As Double)
         mvarSolverIDFeet = IDFt
+    End Sub
+
+    ''' <summary>Sets the length the solver uses (goal seek), in feet.</summary>
+    Friend Sub SetSolverLengthFeet(ByVal LengthFt As Double)
+        mvarSolverLengthFeet = LengthFt
     End Sub
 
     ''' <summary>Sizing results become the pipe's inputs: the solver sizes are written back.</summary>

@@ -36,9 +36,10 @@ Partial Friend Class Pipe_Cls
     ''' <summary>True for a window's work copy, which is never part of the model.</summary>
     Friend ThisIsATempObj As Boolean
 
-    ''' <summary>The length in feet.</summary>
+    ''' <summary>The length in feet: the solver's while a goal-seek run sets one (SetSolverLengthFeet), else the input.</summary>
     Friend ReadOnly Property LengthTotalFeet As Single
         Get
+            If mvarSolverLengthFeet > 0 Then Return CSng(mvarSolverLengthFeet)
             Return Length * Convert_To_Feet(LengthUnits)
         End Get
     End Property

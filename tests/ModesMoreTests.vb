@@ -1,0 +1,70 @@
+''' <summary>More of the solver's add-on run modes: goal seek on a pipe variable, non-Newtonian fluids.</summary>
+Public Class ModesMoreTests
+
+    Private Shared ReadOnly Examples As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "examples"))
+    Private Const Gc As Double = 32.174
+    Private Const D As Double = 0.5
+
+    Sub New()
+        EXE_Mode = False
+        SetVersionInfo()
+        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
+        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
+        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        SetUpOutput()
+        FORMSolutionProgress = New SolutionProgress_Form
+        FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady
+        FORMMDI.gscAccess = gscAccessEnum.gscAccessUnavailable
+        XTSEnabled = False
+        GSCManager = New GSCMgr
+    End Sub
+
+    ''' <summary>Copies an example (levels 100 and 50 ft, one 100 ft pipe of 6 in) to a temporary folder and opens it.</summary>
+    Private Shared Sub OpenTwoTanks()
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "modes-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(Folder)
+        ProjectPathName = IO.Path.Combine(Folder, "Two Tanks.fth")
+        IO.File.Copy(IO.Path.Combine(Examples, "Two Tanks.fth"), ProjectPathName)
+        Dim ErrorText As String = ""
+        OpenNamedBuildFile(False, ErrorText)
+        Assert.Equal("", ErrorText)
+    End Sub
+
+    <Fact>
+    Public Sub GoalSeek_PipeLengthMovedUntilThePipeFlowMeetsTheGoal()
+        OpenTwoTanks()
+        GSCEnabled = True
+        FORMMDI.gscAccess = gscAccessEnum.gscAccessUse
+        GSCManager.AddVariable(New GSCVariable With {.Apply = True, .ObjectType = 0, .ObjectTag = 1,
+            .ParameterType = 1, .LowerBound = 10, .UpperBound = 1000, .VariableUserUnits = "feet"})
+        GSCManager.AddGoal(New GSCGoal With {.Apply = True, .ObjectType = 0, .Object1Tag = 1,
+            .ParameterType = openOutputParameters.PipeMassFlow, .GoalValue = 300, .GoalValueUnits = "lbm/sec"})
+        Try
+            Using Dialogs As New DialogWatcher
+                RunSolver(runsolverEnum.runsolverNewRun)
+                Assert.Empty(Dialogs.Shown)
+            End Using
+            Assert.Equal(0, CInt(SolverError))
+            Assert.True(Math.Abs(PipeObj(1).OutputFlowPipe - 300) <= 0.3, "flow " & CStr(PipeObj(1).OutputFlowPipe))
+
+            ' By hand: the 50 ft level difference all goes to friction at 300 lbm/s (water,
+            ' 62.4 lbm/ft3, 1 cP), so L = 50·2g·D/(f·V²) with f from
+            ' 1/√f = 1.14 − 2·log10(ε/D + 9.35/(Re·√f)), ε = 0.0018 in.
+            Dim V As Double = 300 / (62.4 * Math.PI * D * D / 4)
+            Dim Re As Double = 62.4 * V * D * 1488.16
+            Dim F As Double = 0.02
+            For i As Integer = 1 To 50
+                F = 1 / (1.14 - 2 * Math.Log10(0.0018 / 12 / D + 9.35 / (Re * Math.Sqrt(F)))) ^ 2
+            Next
+            Dim L As Double = 50 * 2 * Gc * D / (F * V * V)
+            Assert.InRange(L, 150.0, 200.0)
+            Assert.InRange(GSCManager.VariableObj(1).VariableValueUser, L * 0.998, L * 1.002)
+            Assert.InRange(PipeObj(1).LengthTotalFeet, L * 0.998, L * 1.002)
+            ' The length is the solver's: the pipe's input stays 100 ft.
+            Assert.Equal(100.0F, PipeObj(1).Length)
+        Finally
+            GSCEnabled = False
+        End Try
+    End Sub
+
+End Class
