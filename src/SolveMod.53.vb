@@ -192,7 +192,7 @@ Partial Module SolveMod
                     ' The archived path sums the stored pipe resistance plus junction terms
                     ' and does not apply RatioLeg.
                     If UseArchivedPipeResistance = False Then
-                        .RLeg = .RLeg + UpJctR + DownJctR + (f_factor(PipeNum, Flow2, , True) * (PipeObj(PipeNum).LengthTotalFeet + PipeObj(PipeNum).PipeTotalEquivLengthFeet) / PipeObj(PipeNum).IDFeet(diaChangeEnum.diaSolverReduced) + GetPipeKFactor(PipeNum)) * 0.5 * 0.0069444438888889 / (32.17404 * PipeObj(PipeNum).rho * PipeObj(PipeNum).Area(diaChangeEnum.diaSolverReduced) ^ 2) * RatioLeg
+                        .RLeg = .RLeg + UpJctR + DownJctR + (f_factor(PipeNum, Flow2) * (PipeObj(PipeNum).LengthTotalFeet + PipeObj(PipeNum).PipeTotalEquivLengthFeet) / PipeObj(PipeNum).IDFeet(diaChangeEnum.diaSolverReduced) + GetPipeKFactor(PipeNum)) * 0.5 * 0.0069444438888889 / (32.17404 * PipeObj(PipeNum).rho * PipeObj(PipeNum).Area(diaChangeEnum.diaSolverReduced) ^ 2) * RatioLeg
                     Else
                         .RLeg = .RLeg + UpJctR + DownJctR + PipeObj(PipeNum).OutputRPipe
                     End If

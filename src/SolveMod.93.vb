@@ -715,6 +715,7 @@ Partial Module SolveMod
 
         '------------------------------------------------------------------------------------------------------------
         'Convert viscosity data into solver units:
+        ComponentData.SystemData.ViscosityData.SetSolverValues()
 
         If (ComponentData.SystemData.VariableProperties = VariablePropertyActiveEnum.ProjectFluid) OrElse (ComponentData.SystemData.VariableProperties = VariablePropertyActiveEnum.AllFluids) Then
 

@@ -13,6 +13,29 @@ Partial Friend Class clsViscosityModel
         End Set
     End Property
 
+    ''' <summary>
+    ''' The non-Newtonian constants in solver units, from ViscosityConstant(1 to 3) by the model
+    ''' (adh): Bingham plastic the plastic viscosity (slot 1) and yield stress (slot 2); power law
+    ''' K (slot 1, a viscosity unit with sec^n for sec) and n (slot 2); Herschel-Bulkley K, n and
+    ''' the yield stress (slot 3, its units in slot 2). Viscosities and K in lbm/(ft·sec^(2−n)),
+    ''' stresses in lbm/(ft·sec²) (psi × 144 × 32.174).
+    ''' </summary>
+    Friend Sub SetSolverValues()
+        Dim KFactor As Double = Convert_To_lbm_p_sec_ft(ViscosityConstantUnits(1).Replace("^n", ""))
+        Select Case adh
+            Case ViscosityIndexEnum.BINGHAM_PLASTIC
+                RcBinghamSolver = ViscosityConstant(1) * KFactor
+                SyBinghamSolver = ViscosityConstant(2) * Convert_To_psid(ViscosityConstantUnits(2)) * 144.0# * 32.174
+            Case ViscosityIndexEnum.POWER_LAW
+                KPowerLawSolver = ViscosityConstant(1) * KFactor
+                nPowerLawSolver = ViscosityConstant(2)
+            Case ViscosityIndexEnum.HERSCHEL_BULKHEY
+                KHerschelBulkleySolver = ViscosityConstant(1) * KFactor
+                nHerschelBulkleySolver = ViscosityConstant(2)
+                SyHerschelBulkleySolver = ViscosityConstant(3) * Convert_To_psid(ViscosityConstantUnits(2)) * 144.0# * 32.174
+        End Select
+    End Sub
+
     ''' <summary>Name of viscosity model Index (ViscosityMethodEnum code); "" for a code with no model.</summary>
     Friend Function GetViscText(ByVal Index As Integer) As String
         Select Case Index

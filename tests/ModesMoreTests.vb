@@ -1,4 +1,4 @@
-''' <summary>More of the solver's add-on run modes: goal seek on a pipe variable, non-Newtonian fluids.</summary>
+''' <summary>More of the solver's add-on run modes: goal seek on a pipe variable, a non-Newtonian fluid.</summary>
 Public Class ModesMoreTests
 
     Private Shared ReadOnly Examples As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "examples"))
@@ -64,6 +64,50 @@ Public Class ModesMoreTests
             Assert.Equal(100.0F, PipeObj(1).Length)
         Finally
             GSCEnabled = False
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub NonNewtonian_BinghamPlasticLaminarFlowMeetsTheBuckinghamReinerEquation()
+        OpenTwoTanks()
+        ' A Bingham plastic: plastic viscosity 2 Pa-s, yield stress 50 Pa, density 62.4 lbm/ft3.
+        SSLEnabled = True
+        With ComponentData.SystemData.ViscosityData
+            .adh = ViscosityIndexEnum.BINGHAM_PLASTIC
+            .ViscosityMethod = ViscosityMethodEnum.vmBinghamPlastic
+            .ViscosityModel = ViscosityMethodEnum.vmBinghamPlastic
+            .ViscosityConstant(1) = 2 : .ViscosityConstantUnits(1) = "Pa-sec"
+            .ViscosityConstant(2) = 50 : .ViscosityConstantUnits(2) = "Pascals"
+        End With
+        Try
+            Using Dialogs As New DialogWatcher
+                RunSolver(runsolverEnum.runsolverNewRun)
+                Assert.Empty(Dialogs.Shown)
+            End Using
+            Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+
+            ' By hand: the 50 ft level difference all goes to friction, fD·(L/D)·V²/2g = 50 ft,
+            ' fD = 4·fF with Buckingham-Reiner fF = 16/Re·(1 + He/6Re − He^4/(3·fF³·Re^7)),
+            ' Re = D·V·ρ/µp, He = D²·ρ·τo/µp² (µp in lbm/ft-s, τo in lbm/ft-s²).
+            Dim Mu As Double = 2 * 2.20462262 / 3.28083990
+            Dim Tau As Double = 50 / 6894.75729 * 144 * Gc
+            Dim He As Double = D * D * 62.4 * Tau / (Mu * Mu)
+            Dim Lo As Double = 0.01, Hi As Double = 100, V As Double, Re As Double
+            For i As Integer = 1 To 100
+                V = (Lo + Hi) / 2
+                Re = D * V * 62.4 / Mu
+                Dim F As Double = 16 / Re * (1 + He / (6 * Re))
+                For k As Integer = 1 To 200
+                    F = 16 / Re * (1 + He / (6 * Re) - He ^ 4 / (3 * F ^ 3 * Re ^ 7))
+                Next
+                If 4 * F * (100 / D) * V * V / (2 * Gc) < 50 Then Lo = V Else Hi = V
+            Next
+            Assert.InRange(Re, 50.0, 2000.0)    ' laminar
+            Dim Mdot As Double = 62.4 * Math.PI * D * D / 4 * V
+            Assert.InRange(PipeObj(1).OutputFlowPipe, Mdot * 0.999, Mdot * 1.001)
+        Finally
+            SSLEnabled = False
+            ComponentData.SystemData.ViscosityData.adh = 0
         End Try
     End Sub
 
