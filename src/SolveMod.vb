@@ -856,7 +856,7 @@ Partial Module SolveMod
                     Case solveValueEnum.solvePressure : Return "Pressure"
                     Case solveValueEnum.solveTemperature : Return "Temperature"
                 End Select
-            Case 3
+            Case 1, 3
                 Return "Flow Rate"
             Case 8
                 If ParameterType = 3 Then Return "Percent Open"
