@@ -80,10 +80,10 @@ Partial Friend Module GlobalDeclarations
         UseTable = 2
     End Enum
 
-    ''' <summary>Where a pressure value is taken from.</summary>
+    ''' <summary>Where a pressure value is taken from (GetPAmbientAt's callers pass 0 for the user data).</summary>
     Friend Enum PressureDataEnum
-        UseFromSolver = 0
-        UseFromUserData = 1
+        UseFromUserData = 0
+        UseFromSolver = 1
     End Enum
 
     ''' <summary>Where the fluid properties come from (the values of SystemData.VariableProperties).</summary>

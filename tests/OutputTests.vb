@@ -129,6 +129,11 @@ Public Class OutputTests
         AssertClose(Number(GpmText) / 448.8312, Number(Pipes.TextMatrix(1, Flow)))
         Assert.Equal(PagesBefore, FORMOutput.TAB_PipeOutput.TabPages.Count + FORMOutput.TAB_GeneralOutput.TabPages.Count)
 
+        ' Gauge units take the ambient pressure (1 atm) off the solved absolute value.
+        Dim PsiaText As String = Pipes.TextMatrix(1, Column(Pipes, "P Static In"))
+        WithOutputControl(0, "Pressure Static Inlet", Sub(D) D.CMB_Units.SelectedItem = "psig")
+        AssertClose(Number(PsiaText) - 14.696, Number(Pipes.TextMatrix(1, Column(Pipes, "P Static In"))))
+
         Assert.True(Column(Pipes, "Velocity") > 0)
         WithOutputControl(0, "Velocity", Sub(D) D.CHK_Show.Checked = False)
         Assert.Equal(-1, Column(Pipes, "Velocity"))
