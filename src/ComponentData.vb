@@ -476,17 +476,18 @@ Friend Module ComponentData
 
     ''' <summary>
     ''' Loss models (LossType) of the loss-type junctions by what FindKFactor does with them: 0 a
-    ''' constant K, 1 a Cv, 2 a curve of the loss against flow, 3 a K summed from flow-dependent
-    ''' terms, 4 the heat exchanger tube model, 5 and 6 a loss by density.
+    ''' constant K, 1 a Cv, 2 a K summed from flow-dependent terms, 3 a curve of the loss against
+    ''' flow (as SetupJctVarLoss sets their constants up), 4 the heat exchanger tube model, 5 and 6
+    ''' a loss by density.
     ''' </summary>
     Friend Enum kLossTypeEnum
         Constant = 0
         VaporHead = 0
         linear4 = 1
-        FlowCurve = 2
-        Linear = 2
-        CurveFit = 2
-        varkSumma = 3
+        FlowCurve = 3
+        Linear = 3
+        CurveFit = 3
+        varkSumma = 2
         HeatExchanger = 4
         density = 5
         densityVar = 6

@@ -134,11 +134,11 @@ Friend Class HeatExchanger
         ReadField(DataString, IPos, SepType, AdditionalLossFactor, ErrFlag)
     End Sub
 
-    ''' <summary>LossType of a heat exchanger: 0 K known, 2 curve fit of DP against flow (ltypeVar), 3 K varying with flow.</summary>
+    ''' <summary>LossType of a heat exchanger: 0 K known, 2 K varying with flow, 3 curve fit of DP against flow, 4 the tube model (HexTubeObj).</summary>
     Friend Enum heatXLossEnum
         lossTypekKnown = 0
-        lossTypeCurveFit = 2
-        lossTypeVariableK = 3
+        lossTypeVariableK = 2
+        lossTypeCurveFit = 3
     End Enum
 
     ''' <summary>The tube bundle as a pipe (its area and diameter give the tube-side loss).</summary>

@@ -13,7 +13,7 @@ Friend MustInherit Class JunctionLossTypeBase
 
     Friend LossType As Integer
     ''' <summary>CurveFitType: 0 none, 1 polynomial, 2 table (curvefittypeEnums).</summary>
-    Friend CurveFitType As Integer
+    Public CurveFitType As Integer
     Friend FlowType As Integer
     Friend FlowUnits As String = "None"
     Friend PressureType As Integer

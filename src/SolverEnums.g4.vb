@@ -86,14 +86,14 @@ End Enum
 
 ''' <summary>
 ''' Loss types of an orifice used as a flow meter (Orifice.LossType). RJct hands them to
-''' FindKFactor, so they keep its codes (kLossTypeEnum): a Cd or K is a constant K, a curve fit
-''' is 2, a variable K is 3.
+''' FindKFactor, so they keep its codes (kLossTypeEnum): a Cd or K is a constant K, a variable K
+''' is 2, a curve fit is 3.
 ''' </summary>
 Friend Enum FLOBasicTypeEnum
     lossTypeCdKnown = 0
     lossTypekKnown = 1
-    lossTypeCurveFit = 2
-    lossTypeVariableK = 3
+    lossTypeVariableK = 2
+    lossTypeCurveFit = 3
 End Enum
 
 ''' <summary>Spray loss types (Spray.LossType): 0 CdA (ltypeConstant), 1 sprinkler K factor (ltypeKFactor), 3 flow against pressure drop curve.</summary>

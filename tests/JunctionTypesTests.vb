@@ -7,13 +7,13 @@
 Public Class JunctionTypesTests
 
     Private Shared ReadOnly Data As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data"))
-    Private Const Rho As Double = 62.4
+    Friend Const Rho As Double = 62.4
     Private Const Mu As Double = 1.0 / 1488.16            ' 1 cP in lbm/(ft s)
     Private Const D As Double = 0.5
     Private Const Eps As Double = 0.0018 / 12.0
     Private Const Gc As Double = 32.174
-    Private Const PsiPerFt As Double = Rho / 144.0        ' g/gc = 1
-    Private Const GpmPerLbmS As Double = 60 * 7.48052 / Rho
+    Friend Const PsiPerFt As Double = Rho / 144.0        ' g/gc = 1
+    Friend Const GpmPerLbmS As Double = 60 * 7.48052 / Rho
     Private Shared ReadOnly Area As Double = Math.PI / 4 * D * D
 
     Sub New()
@@ -28,7 +28,7 @@ Public Class JunctionTypesTests
     End Sub
 
     ''' <summary>Copies a model of tests/data to a temp folder, opens it and runs the steady solver as the progress dialog does.</summary>
-    Private Shared Sub Solve(Name As String)
+    Friend Shared Sub Solve(Name As String)
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "junction-types-tests")
         IO.Directory.CreateDirectory(Folder)
         Dim Copy As String = IO.Path.Combine(Folder, Name)
@@ -59,18 +59,18 @@ Public Class JunctionTypesTests
     End Function
 
     ''' <summary>Friction loss in psi of a pipe of length L at mass flow Mdot (lbm/s).</summary>
-    Private Shared Function PipeLoss(L As Double, Mdot As Double) As Double
+    Friend Shared Function PipeLoss(L As Double, Mdot As Double) As Double
         Return Friction(Mdot) * L / D * VelocityHead(Mdot)
     End Function
 
     ''' <summary>rho V^2/(2 gc) in psi in a 6 in pipe at Mdot.</summary>
-    Private Shared Function VelocityHead(Mdot As Double) As Double
+    Friend Shared Function VelocityHead(Mdot As Double) As Double
         Dim V As Double = Mdot / (Rho * Area)
         Return Rho * V * V / (2 * Gc) / 144.0
     End Function
 
     ''' <summary>The Mdot (0 to 5000 lbm/s) at which Excess(Mdot) changes from positive to negative, by bisection.</summary>
-    Private Shared Function Root(Excess As Func(Of Double, Double)) As Double
+    Friend Shared Function Root(Excess As Func(Of Double, Double)) As Double
         Dim Lo As Double = 0, Hi As Double = 5000
         For i As Integer = 1 To 200
             Dim M As Double = (Lo + Hi) / 2
@@ -79,7 +79,7 @@ Public Class JunctionTypesTests
         Return (Lo + Hi) / 2
     End Function
 
-    Private Shared Sub Near(Expected As Double, Actual As Double)
+    Friend Shared Sub Near(Expected As Double, Actual As Double)
         Assert.InRange(Actual, Expected - 0.005 * Math.Abs(Expected), Expected + 0.005 * Math.Abs(Expected))
     End Sub
 

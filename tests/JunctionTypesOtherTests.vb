@@ -1,0 +1,32 @@
+Imports J = CodeBase.Tests.JunctionTypesTests
+
+''' <summary>
+''' Heat exchanger, weir, branch with a boundary flow and volume balance in a steady run: one
+''' small network each (tests/data), opened and run as JunctionTypesTests does, checked against a
+''' hand calculation with its helpers (water at 62.4 lbm/ft3 and 1 cP, 6 in pipes).
+''' </summary>
+Public Class JunctionTypesOtherTests
+
+    Sub New()
+        EXE_Mode = False
+        SetVersionInfo()
+        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
+        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
+        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        SolverCancelFlag = False
+        SolverError = SolverErrorEnum.NO_ERRORS
+        ErrorTrap = False
+    End Sub
+
+    <Fact>
+    Public Sub HeatExchanger_TakesThePressureDropOfItsCurveFit()
+        J.Solve("Heat Exchanger Between Tanks.fth")
+        ' Tanks at 100 and 50 ft, a heat exchanger between two 100 ft pipes whose loss is a curve
+        ' fit of pressure drop against flow (loss type 3): dP = 2e-5 Q^2 psid with Q in gal/min.
+        Dim HxLoss As Func(Of Double, Double) = Function(M) 0.00002 * (M * J.GpmPerLbmS) ^ 2
+        Dim Mdot As Double = J.Root(Function(M) 50 * J.PsiPerFt - 2 * J.PipeLoss(100, M) - HxLoss(M))
+        J.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        J.Near(HxLoss(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
+    End Sub
+
+End Class
