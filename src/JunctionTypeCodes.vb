@@ -229,10 +229,9 @@ End Enum
 Friend Enum JunctionType
     DeadEnd = 0
     Entrain = 0
-    JT_EndWithOneJct = 0
     JT_exit = 2
+    JT_EndWithOneJct = 4
     JT_MeterRunStation = 0
-    JT_startPoint = 0
     JT_SURGE = 0
     LINK_LEVEL_JCT = 0
     P_COMP_JCT = 0
@@ -242,14 +241,15 @@ Friend Enum JunctionType
     VacuumBrkr = 0
     X_3LEG_DEADEND_JCT = 0
     BoundaryJct = 1
+    JT_pressureBC = 1
     NODE = 1
     RESERVOIR_JCT = 2
     Tank = 2
     ASSIGNED_FLOW_JCT = 3
+    JT_startPoint = 3
     NodeFlow = 3
     NodeSource = 3
     SOURCE_JCT = 3
-    JT_pressureBC = 4
     NodeGrade = 4
     NODEPRESSURE = 4
     PRESSURE_JCT = 4

@@ -29,4 +29,24 @@ Public Class JunctionTypesOtherTests
         J.Near(HxLoss(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
     End Sub
 
+    <Fact>
+    Public Sub Branch_TakesItsBoundaryFlowOutAndNoJunctionIsReportedUnbalanced()
+        J.Solve("Branch With Outflow.fth")
+        ' A tank at 100 ft (its pipe 60 ft below the surface) feeds a branch at 40 ft that gives
+        ' off 300 gal/min; from there 100 ft to an assigned flow of 200 gal/min out, and 100 ft to
+        ' a tank at 50 ft (its pipe at 40 ft): 50 ft = friction of pipes 1 and 2, pipe 2 carrying
+        ' 500 gal/min less than pipe 1.
+        Dim Taken As Double = 500 / J.GpmPerLbmS
+        Dim Mdot As Double = J.Root(Function(M) 50 * J.PsiPerFt - J.PipeLoss(100, M) - J.PipeLoss(100, M - Taken))
+        J.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        J.Near(Mdot - Taken, PipeObj(2).OutputFlowPipe)
+        J.Near(200 / J.GpmPerLbmS, PipeObj(3).OutputFlowPipe)
+        ' The flow balance of the output: the boundary flows are no imbalance.
+        MessageManager.Clear()
+        Using Dialogs As New DialogWatcher
+            ViewResults(False, True, True, 0)
+        End Using
+        Assert.Empty(MessageManager.GetArchiveLines().Where(Function(L) L.StartsWith(CInt(MessageMgr.messageTypeEnum.JctFlowImbalance) & vbTab)))
+    End Sub
+
 End Class
