@@ -49,4 +49,16 @@ Public Class JunctionTypesOtherTests
         Assert.Empty(MessageManager.GetArchiveLines().Where(Function(L) L.StartsWith(CInt(MessageMgr.messageTypeEnum.JctFlowImbalance) & vbTab)))
     End Sub
 
+    <Fact>
+    Public Sub VolumeBalance_PassesTheFlowOnWhenTheDensityDoesNotChange()
+        J.Solve("Volume Balance Between Tanks.fth")
+        ' Tanks at 100 and 50 ft, a volume balance between two 100 ft pipes: its flow is
+        ' -mdot (1 - rho out / rho in), 0 at one density, so 50 ft = friction of both pipes.
+        Dim Mdot As Double = J.Root(Function(M) 50 * J.PsiPerFt - 2 * J.PipeLoss(100, M))
+        J.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        J.Near(Mdot, PipeObj(2).OutputFlowPipe)
+        Assert.Equal(0.0, JctObj(2).FlowJct, 6)
+        J.Near(J.PipeLoss(100, Mdot), 14.6959 + 10 * J.PsiPerFt - PipeObj(1).OutputPressureStag(2))
+    End Sub
+
 End Class
