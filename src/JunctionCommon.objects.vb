@@ -122,9 +122,10 @@ Partial Friend Class JunctionCommon
         End Get
     End Property
 
-    ''' <summary>Index in PipeObj of connected pipe Index, positive for a pipe flowing in, negative for one flowing out.</summary>
+    ''' <summary>Index in PipeObj of connected pipe Index, positive for a pipe flowing in, negative for one flowing out; 0 past NumberOfPipes, as PipeIndex.</summary>
     Friend ReadOnly Property PipeIndexSigned(ByVal Index As Integer) As Integer
         Get
+            If Index > mvarNumberOfPipes Then Return 0
             Return If(mvarPipeNumber(Index) < 0, -mvarPipeIndex(Index), mvarPipeIndex(Index))
         End Get
     End Property

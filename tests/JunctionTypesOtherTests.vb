@@ -61,4 +61,17 @@ Public Class JunctionTypesOtherTests
         J.Near(J.PipeLoss(100, Mdot), 14.6959 + 10 * J.PsiPerFt - PipeObj(1).OutputPressureStag(2))
     End Sub
 
+    <Fact>
+    Public Sub Weir_SetsItsBasinLevelByTheFrancisEquation()
+        J.Solve("Weir From Tank.fth")
+        ' A tank at 100 ft feeds through 200 ft of pipe a basin at 0 ft that spills over a
+        ' rectangular sharp-crested weir (Francis, no end contractions, C 3.33, 0.25 ft wide)
+        ' 40 ft above its bottom to the atmosphere: Q = C L H^1.5 in ft3/s and ft, so the basin
+        ' stands at 40 + H, and 100 ft - (40 + H) = the pipe's friction.
+        Dim Head As Func(Of Double, Double) = Function(M) (M / J.Rho / (3.33 * 0.25)) ^ (2 / 3.0)
+        Dim Mdot As Double = J.Root(Function(M) (60 - Head(M)) * J.PsiPerFt - J.PipeLoss(200, M))
+        J.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        J.Near(40 + Head(Mdot), JctObj(2).JWeir.LiquidUpElevationFt)
+    End Sub
+
 End Class
