@@ -7,7 +7,7 @@
 Public Class JunctionTypesTests
 
     Private Shared ReadOnly Data As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data"))
-    Private Const Rho As Double = 62.4
+    Friend Const Rho As Double = 62.4
     Private Const Mu As Double = 1.0 / 1488.16            ' 1 cP in lbm/(ft s)
     Private Const D As Double = 0.5
     Private Const Eps As Double = 0.0018 / 12.0
