@@ -489,8 +489,8 @@ Partial Friend Module ModelFileRead_Mod
 
     ''' <summary>
     ''' Empties the model: no pipes or junctions, default system and solution data with one
-    ''' default project fluid, no groups, the base scenario only, no design requirement sets and
-    ''' no NFPA group. The project's name is kept.
+    ''' default project fluid, no groups, the base scenario only, no design requirement sets, no
+    ''' NFPA group and no results. The project's name is kept.
     ''' </summary>
     Friend Sub ClearModelData()
         MaxPipeIndex = 0
@@ -506,6 +506,7 @@ Partial Friend Module ModelFileRead_Mod
         ScenarioMgr = New ScenarioManager
         ClearDesignRequirementSets()
         OutputData.NFPAGroupName = ""
+        OutputData.IsThereOutput = False
         SetComponentTypeLists()
     End Sub
 
