@@ -1,6 +1,7 @@
 ''' <summary>
 ''' What the main window's menu items call to open the smaller dialogs: the AEX pump datasheet
-''' transfer, the model checklist, the API object map, the NFPA group and the user options.
+''' transfer, the model checklist, the API object map, the NFPA group, the pump suggestions and the
+''' user options.
 ''' </summary>
 Friend Module FormsMenu_Mod
 
@@ -51,6 +52,13 @@ Friend Module FormsMenu_Mod
     Friend Sub MNU_ToolsSelectNFPAGroup()
         Using Frm As New NFPAGroupSelect_Form
             Frm.ShowDialog(FORMMDI)
+        End Using
+    End Sub
+
+    ''' <summary>Tools > Pump Suggestion: library pumps through a pump junction's operating point (refused without a pump or results).</summary>
+    Friend Sub MNU_ToolsPumpSuggestion()
+        Using Frm As New PumpSuggestForm
+            If Frm.LoadPumps() Then Frm.ShowDialog(FORMMDI)
         End Using
     End Sub
 

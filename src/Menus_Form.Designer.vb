@@ -35,6 +35,7 @@ Partial Class Menus_Form
         Me.tb_Options_UserOptions = New System.Windows.Forms.ToolStripMenuItem()
         Me.MNU_Options = New System.Windows.Forms.ToolStripMenuItem()
         Me.tb_Tools_SelectNFPAGroup = New System.Windows.Forms.ToolStripMenuItem()
+        Me.tb_Tools_PumpSuggestion = New System.Windows.Forms.ToolStripMenuItem()
         Me.tb_Tools_MapAPIObjects = New System.Windows.Forms.ToolStripMenuItem()
         Me.tb_Tools_AEXExport = New System.Windows.Forms.ToolStripMenuItem()
         Me.tb_Tools_AEXImport = New System.Windows.Forms.ToolStripMenuItem()
@@ -169,7 +170,7 @@ Partial Class Menus_Form
         '
         'MNU_Tools
         '
-        Me.MNU_Tools.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tb_Tools_AEXImport, Me.tb_Tools_AEXExport, Me.tb_Tools_MapAPIObjects, Me.tb_Tools_SelectNFPAGroup, Me.tb_Tools_BatchRun, Me.tb_Tools_InitialGuesses, Me.tb_Tools_DesignRequirements})
+        Me.MNU_Tools.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tb_Tools_AEXImport, Me.tb_Tools_AEXExport, Me.tb_Tools_MapAPIObjects, Me.tb_Tools_SelectNFPAGroup, Me.tb_Tools_PumpSuggestion, Me.tb_Tools_BatchRun, Me.tb_Tools_InitialGuesses, Me.tb_Tools_DesignRequirements})
         Me.MNU_Tools.Name = "MNU_Tools"
         Me.MNU_Tools.Text = "&Tools"
         '
@@ -192,6 +193,11 @@ Partial Class Menus_Form
         '
         Me.tb_Tools_SelectNFPAGroup.Name = "tb_Tools_SelectNFPAGroup"
         Me.tb_Tools_SelectNFPAGroup.Text = "Select NFPA Group..."
+        '
+        'tb_Tools_PumpSuggestion
+        '
+        Me.tb_Tools_PumpSuggestion.Name = "tb_Tools_PumpSuggestion"
+        Me.tb_Tools_PumpSuggestion.Text = "Pump Suggestion..."
         '
         'MNU_Options
         '
@@ -343,6 +349,7 @@ Partial Class Menus_Form
     Friend WithEvents tb_Tools_AEXExport As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tb_Tools_MapAPIObjects As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tb_Tools_SelectNFPAGroup As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tb_Tools_PumpSuggestion As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents MNU_Options As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tb_Options_UserOptions As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tb_Analysis_Steady As System.Windows.Forms.ToolStripMenuItem

@@ -78,6 +78,10 @@ Friend Class Menus_Form
         MNU_ToolsSelectNFPAGroup()
     End Sub
 
+    Private Sub tb_Tools_PumpSuggestion_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_Tools_PumpSuggestion.Click
+        MNU_ToolsPumpSuggestion()
+    End Sub
+
     Private Sub tb_Options_UserOptions_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_Options_UserOptions.Click
         MNU_OptionsUserOptions()
     End Sub

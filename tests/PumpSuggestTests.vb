@@ -1,0 +1,93 @@
+''' <summary>
+''' Tools > Pump Suggestion on the pump line of tests/data (tanks at 100 and 150 ft, a pump with head
+''' curve 150 - 5E-05 Q² in feet and gal/min) run behind the demo gate: the library pumps whose curve
+''' passes through the pump's operating point, and the refusal without results.
+''' </summary>
+Public Class PumpSuggestTests
+
+    Private Shared ReadOnly Data As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data"))
+    Private Const PumpIndex As Integer = 2
+
+    Sub New()
+        EXE_Mode = False
+        SetVersionInfo()
+        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
+        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
+        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        If FORMOutput Is Nothing Then FORMOutput = New Output_Form
+        Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "pump-suggest-tests")
+        IO.Directory.CreateDirectory(Folder)
+        ProjectPathName = IO.Path.Combine(Folder, "Pump Line.fth")
+        IO.File.Copy(IO.Path.Combine(Data, "Pump Line.fth"), ProjectPathName, True)
+        Dim ErrorText As String = ""
+        Assert.True(OpenNamedBuildFile(False, ErrorText), ErrorText)
+        SetUpOutput()
+        FORMSolutionProgress = New SolutionProgress_Form
+    End Sub
+
+    ''' <summary>Saves the model's pump, with shutoff head Shutoff (ft) and runout flow Runout (gal/min), as library pump Name.</summary>
+    Private Shared Sub AddLibraryPump(Name As String, Shutoff As Double, Runout As Double)
+        Dim Config As PumpConfig = JctObj(PumpIndex).JPump.PumpConfig(1)
+        Dim CustomIndex As Integer
+        Config.CurveFitConstant(0) = CSng(Shutoff) : Config.RunoutFlow = CSng(Runout)
+        AddCustomCompData(1, PumpIndex, Name, 0, CustomIndex)
+        Config.CurveFitConstant(0) = 150 : Config.RunoutFlow = 0
+    End Sub
+
+    ''' <summary>Clicks Tools > Pump Suggestion; the texts of the dialogs it shows: for the suggestion list its operating point line and grid names.</summary>
+    Private Shared Function OpenFromMenu() As List(Of String)
+        Dim Shown As New List(Of String)
+        Dim Driver As New Timer With {.Interval = 100}
+        AddHandler Driver.Tick, Sub()
+                                    For Each Dialog As Form In Application.OpenForms.Cast(Of Form).Where(Function(F) F.Modal).ToList()
+                                        Dim List As PumpSuggestForm = TryCast(Dialog, PumpSuggestForm)
+                                        If List Is Nothing Then
+                                            Shown.Add(Dialog.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)?.GetValue(Dialog)?.ToString())
+                                            Dialog.Close()
+                                            Continue For
+                                        End If
+                                        Shown.Add(List.LBL_OperatingPoint.Text)
+                                        For Row As Integer = 1 To List.NumValidDBPumps
+                                            Shown.Add(List.GRD_Pumps.TextMatrix(Row, 1))
+                                        Next
+                                        List.BTN_Close.PerformClick()
+                                    Next
+                                End Sub
+        Try
+            Driver.Start()
+            FORMMenus.tb_Tools_PumpSuggestion.PerformClick()
+        Finally
+            Driver.Dispose()
+            NumCustomJcts = 0
+            ReDim CustomJctObj(0)
+        End Try
+        Return Shown
+    End Function
+
+    <Fact>
+    Public Sub PumpSuggestion_ListsTheLibraryPumpsThroughTheSolvedOperatingPoint()
+        Using Dialogs As New DialogWatcher
+            RunSolver(runsolverEnum.runsolverNewRun)
+            ViewResults(False, True, True, -1)             ' as the progress dialog ends a clean run
+            Assert.Empty(Dialogs.Shown)
+        End Using
+        ' Hand check of the operating point: the flow in pipe 1, and the head rise from pipe 1's outlet to pipe 2's inlet, which the pump's curve gives at that flow.
+        Dim Q As Double = PipeObj(1).OutputFlowPipe / PipeObj(1).rho * 448.8312      ' gal/min
+        Dim H As Double = (PipeObj(2).OutputPressureStag(1) - PipeObj(1).OutputPressureStag(2)) * 144 / PipeObj(1).rho
+        Assert.Equal(150 - 0.00005 * Q * Q, H, 1)
+        ' Curves of the same shape: one 3 % above the point, one 8 % above (outside the 5 %), one through it whose curve ends before Q.
+        Dim Through As Double = H + 0.00005 * Q * Q
+        AddLibraryPump("Close Pump", Through + 0.03 * H, 0)
+        AddLibraryPump("High Pump", Through + 0.08 * H, 0)
+        AddLibraryPump("Short Pump", Through, 0.9 * Q)
+        Assert.Equal({"Operating point: " & FormattedNumber(Q, Q, Q, -1) & " gal/min, " & FormattedNumber(H, H, H, -1) & " feet", "Close Pump"}, OpenFromMenu())
+    End Sub
+
+    <Fact>
+    Public Sub PumpSuggestion_RefusesAModelWithoutResults()
+        AddLibraryPump("Close Pump", 150, 0)
+        Dim Shown As List(Of String) = OpenFromMenu()
+        Assert.Equal("There are no results. Run the model to get the operating point of its pumps.", Assert.Single(Shown))
+    End Sub
+
+End Class
