@@ -39,6 +39,8 @@ Friend Class PumpSuggestForm
         GRD_Pumps.Cols = 2
         GRD_Pumps.FixedRows = 1
         GRD_Pumps.FixedCols = 1
+        GRD_Pumps.ColWidth(0) = 40
+        GRD_Pumps.ColWidth(1) = 330
         GRD_Pumps.TextMatrix(0, 1) = "Suggested Pump"
         BTN_ApplyPumpData.Text = "&Apply Pump Data..."
         BTN_ApplyPumpData.SetBounds(186, 298, 126, 27)
