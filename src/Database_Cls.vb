@@ -74,4 +74,59 @@ Partial Friend Class Database_Cls
         End Set
     End Property
 
+    ''' <summary>The description of a cost database (its header line "Cost Database,description"); "" for any other file.</summary>
+    Friend CostDBDesc As String = ""
+
+    ' Pipe costs of a cost database by "material|size": US dollars per foot, by cost type (optobjCostTypeEnum).
+    Private ReadOnly mvarPipeCosts As New Dictionary(Of String, Single())(StringComparer.OrdinalIgnoreCase)
+
+    ''' <summary>
+    ''' Reads the file as a cost database: the header line "Cost Database,description" (as
+    ''' Database > Create Cost Database writes it), then one record per pipe material and size,
+    ''' "PIPE,material,size,material cost,installation cost,cost units,length units" (costs per
+    ''' length unit). Returns False when the file cannot be read or a record is malformed; a
+    ''' file of another kind reads as no cost database (CostDBDesc "").
+    ''' </summary>
+    Friend Function ReadCostData() As Boolean
+        Dim Lines() As String
+        CostDBDesc = ""
+        mvarPipeCosts.Clear()
+        Try
+            Lines = System.IO.File.ReadAllLines(FileName)
+        Catch ex As Exception
+            Return False
+        End Try
+        If Lines.Length = 0 OrElse Not Lines(0).StartsWith("Cost Database,", StringComparison.OrdinalIgnoreCase) Then Return True
+        CostDBDesc = Lines(0).Substring(14).Trim
+        Dim Sep As GlobalDeclarations.sepTypeEnum = GlobalDeclarations.sepTypeEnum.SepTypeComma
+        For i As Integer = 1 To Lines.Length - 1
+            If Lines(i).Trim.Length = 0 Then Continue For
+            Dim IPos As Integer = 1, E As Integer, Err As Integer
+            Dim Kind As String = "", Material As String = "", Size As String = "", CostUnits As String = "", LengthUnits As String = ""
+            Dim MaterialCost, InstallationCost As Single
+            GetStringData(Lines(i), IPos, Sep, Kind, E, True) : Err = Err Or E
+            GetStringData(Lines(i), IPos, Sep, Material, E, True) : Err = Err Or E
+            GetStringData(Lines(i), IPos, Sep, Size, E, True) : Err = Err Or E
+            GetSingleData(Lines(i), IPos, Sep, MaterialCost, E) : Err = Err Or E
+            GetSingleData(Lines(i), IPos, Sep, InstallationCost, E) : Err = Err Or E
+            GetStringData(Lines(i), IPos, Sep, CostUnits, E, True) : Err = Err Or E
+            GetStringData(Lines(i), IPos, Sep, LengthUnits, E, True) : Err = Err Or E
+            If Err <> 0 Or Not String.Equals(Kind, "PIPE", StringComparison.OrdinalIgnoreCase) Then Return False
+            ' Cost units per length unit to US dollars per foot.
+            Dim Factor As Double = 1 / (Convert_From_USDollars(CostUnits) * Convert_To_Feet(LengthUnits))
+            Dim Costs(10) As Single
+            Costs(optobjCostTypeEnum.optobjCostTypeMaterial) = CSng(MaterialCost * Factor)
+            Costs(optobjCostTypeEnum.optobjCostTypeInstallation) = CSng(InstallationCost * Factor)
+            mvarPipeCosts(Material & "|" & Size) = Costs
+        Next
+        Return True
+    End Function
+
+    ''' <summary>The pipe costs of Material and Size (US dollars per foot by cost type), or Nothing when the cost database has none.</summary>
+    Friend Function GetPipeCosts(ByVal Material As String, ByVal Size As String) As Single()
+        Dim Costs() As Single = Nothing
+        mvarPipeCosts.TryGetValue(Material & "|" & Size, Costs)
+        Return Costs
+    End Function
+
 End Class

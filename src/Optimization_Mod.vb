@@ -254,9 +254,9 @@ Friend Module Optimization_Mod
         Return Value * GetEngUnitConversionFactor(CostType, Units)
     End Function
 
-    ''' <summary>The units the cost report shows: the user's cost units, or "None" when unset.</summary>
+    ''' <summary>The units the cost report shows: the user's cost units, or the preferred currency units when none are set.</summary>
     Friend Sub SetUserCostReportUnits()
-        If CommonStrings.EmptyString(CostSettings.UserCostUnits) Then CostSettings.UserCostUnits = "None"
+        If Not CommonStrings.UnitsExist(CostSettings.UserCostUnits) Then CostSettings.UserCostUnits = ParameterData.PreferredUnits(20)
     End Sub
 
     ''' <summary>
@@ -466,9 +466,39 @@ Friend Module Optimization_Mod
     Friend Sub FindMaxMinDia()
     End Sub
 
-    ''' <summary>Works out the final costs of the sized design.</summary>
+    ''' <summary>
+    ''' Works out the costs of the design: a pipe in the cost report (OptimizeFlag 2 or more)
+    ''' costs its length times the costs per foot of its kind (a sized pipe: of the size the
+    ''' search set), by cost type, CostTypeAmount(0) and SolverCost their sum; and its flow
+    ''' volume L*A (ft3) and inner surface L*pi*D (ft2).
+    ''' </summary>
     Friend Sub CalcFinalCosts()
+        For i As Integer = 1 To MaxPipeIndex
+            With PipeObj(i)
+                Array.Clear(.CostTypeAmount, 0, .CostTypeAmount.Length)
+                If .OptimizeFlag >= optlevelEnum.optlevelCostReportOnly Then
+                    Dim UnitCost() As Single = UniquePipeSet.Pipe(CostingUniquePipe(i)).UnitCost
+                    For c As Integer = optobjCostTypeEnum.optobjCostTypeMaterial To optobjCostTypeEnum.optobjCostTypeOperation
+                        .CostTypeAmount(c) = .LengthTotalFeet * UnitCost(c)
+                        .CostTypeAmount(0) += .CostTypeAmount(c)
+                    Next c
+                    .CostTypeAmount(optobjCostTypeEnum.optobjCostTypeFlowVolume) = .LengthTotalFeet * .Area(diaChangeEnum.diaSolverReduced)
+                    .CostTypeAmount(optobjCostTypeEnum.optobjCostTypeInnerSurface) = .LengthTotalFeet * Math.PI * .IDFeet(diaChangeEnum.diaSolverReduced)
+                End If
+                .SolverCost = .CostTypeAmount(0)
+            End With
+        Next i
     End Sub
+
+    ' The pipe kind (UniquePipeSet entry) whose costs pipe PipeIndex takes: for a pipe the sizing
+    ' search sizes, that of the size it set; else the pipe's own.
+    Private Function CostingUniquePipe(ByVal PipeIndex As Integer) As Integer
+        Dim k As Integer = PipeObj(PipeIndex).DesignVariableNum
+        If OptimizationUse = OptimizationUseEnum.OptimizationUseOptimize AndAlso k >= 1 AndAlso k <= mvarNumDV AndAlso mvarDVPipe(k) = PipeIndex Then
+            Return PipeSizeRange(mvarDVRange(k)).DiscreteSizeList(mvarDVChoice(k)).UniquePipeIndex
+        End If
+        Return PipeObj(PipeIndex).UniquePipeIndex
+    End Function
 
     ''' <summary>Closes the sizing debug file if it is open.</summary>
     Friend Sub CloseOptFile()
@@ -511,10 +541,10 @@ Friend Module Optimization_Mod
     ' sizes (scale 1, value the diameter in feet). The search solves every combination of their
     ' sizes, one solve each (Status 1 asks for it), and ends (Status 0) with the combination of
     ' least objective that meets every design requirement, or with the largest sizes when none
-    ' does. The objective is the sum over the sized pipes of the engineering quantities chosen as
+    ' does. The objective is the sum over the sized pipes of the quantities chosen as
     ' objective cost types: flow volume L*A (ft3), inner surface L*pi*D (ft2) and fluid weight
-    ' rho*L*A (lbm); the cost types that need the cost databases count 0. The requirements read
-    ' are the pipe velocity maximum and minimum of the sets a pipe names.
+    ' rho*L*A (lbm), and the money cost types L times the cost per foot of the size (SetPipeCosts).
+    ' The requirements read are the pipe velocity maximum and minimum of the sets a pipe names.
     Private mvarDVRange() As Integer = {0}
     Private mvarDVChoice() As Integer = {0}
     Private mvarDVBestChoice() As Integer = {0}
@@ -606,6 +636,8 @@ Friend Module Optimization_Mod
                     Case optobjCostTypeEnum.optobjCostTypeFlowVolume : mvarObjective += P.LengthTotalFeet * A
                     Case optobjCostTypeEnum.optobjCostTypeInnerSurface : mvarObjective += P.LengthTotalFeet * Math.PI * P.IDFeet(diaChangeEnum.diaSolverReduced)
                     Case optobjCostTypeEnum.optobjCostTypePipeFluidWeight : mvarObjective += P.rho * P.LengthTotalFeet * A
+                    Case optobjCostTypeEnum.optobjCostTypeMaterial To optobjCostTypeEnum.optobjCostTypeOperation
+                        mvarObjective += P.LengthTotalFeet * UniquePipeSet.Pipe(CostingUniquePipe(mvarDVPipe(k))).UnitCost(OptimizationData.ObjectiveCostType(c))
                 End Select
             Next c
             Dim V As Double = If(A > 0, Math.Abs(P.OutputFlowPipe) / (A * P.rho), 0)
@@ -790,21 +822,62 @@ Friend Module Optimization_Mod
 #End Region
 
 #Region " Set-up checks (cost report and sizing) "
-    ''' <summary>Checks that the pipe and junction cost databases the model names are loaded.</summary>
+    ''' <summary>
+    ''' Reads the cost databases: the cost database files among the connected databases
+    ''' (DatabaseObj 1 to NumDatabases). A database that cannot be read stops the run with a
+    ''' message that names it.
+    ''' </summary>
     Friend Function ChkPipeAndJctCostDBs() As SolverErrorEnum
+        For d As Integer = 1 To NumDatabases
+            If Not DatabaseObj(d).ReadCostData() Then
+                ShowMessage("The cost database " & DatabaseObj(d).FileName & " cannot be read.")
+                Return SolverErrorEnum.OPTIMIZATION_SETUP_ERROR
+            End If
+        Next d
         Return SolverErrorEnum.NO_ERRORS
     End Function
 
-    ''' <summary>Gives every pipe its costs from the cost databases.</summary>
+    ''' <summary>
+    ''' Gives every pipe kind of the cost report (UniquePipeSet) its costs per foot from the first
+    ''' cost database that has its material and size, and that database as its cost item.
+    ''' </summary>
     Friend Sub SetPipeCosts()
+        For u As Integer = 1 To UniquePipeSet.NumUniquePipes
+            Dim Kind As UniquePipe = UniquePipeSet.Pipe(u)
+            ReDim Kind.CostItem(0)
+            Kind.CostItem(0) = New CostItem_Cls
+            Kind.NumCostItems = 0
+            ReDim Kind.UnitCost(10)
+            For d As Integer = 1 To NumDatabases
+                Dim Costs() As Single = DatabaseObj(d).GetPipeCosts(Kind.Material, Kind.Size)
+                If Costs Is Nothing Then Continue For
+                Kind.UnitCost = CType(Costs.Clone(), Single())
+                ReDim Preserve Kind.CostItem(1)
+                Kind.CostItem(1) = New CostItem_Cls With {.CostDBDesc = DatabaseObj(d).CostDBDesc, .CostFileName = DatabaseObj(d).FileName, .CostDBIndex = d}
+                Kind.NumCostItems = 1
+                Exit For
+            Next d
+        Next u
     End Sub
 
-    ''' <summary>Checks that every pipe in the cost report has its costs; ShowErrors lists those that do not.</summary>
+    ''' <summary>
+    ''' Checks that every pipe kind of the cost report with a material has its costs (a cost
+    ''' database has its material and size): PIPE_COSTS_NOT_ALL_DEFINED when one has none.
+    ''' ShowErrors lists those kinds in the progress window.
+    ''' </summary>
     Friend Function CheckForPipeCosts(ByRef PipeIndexFromRow() As Integer, ByVal ShowErrors As Boolean) As SolverErrorEnum
-        Return SolverErrorEnum.NO_ERRORS
+        Dim Result As SolverErrorEnum = SolverErrorEnum.NO_ERRORS
+        For u As Integer = 1 To UniquePipeSet.NumUniquePipes
+            With UniquePipeSet.Pipe(u)
+                If .NumCostItems > 0 Or CommonStrings.EmptyString(.Material) Then Continue For
+                Result = SolverErrorEnum.PIPE_COSTS_NOT_ALL_DEFINED
+                If ShowErrors Then AddMessageToIterateForm("No cost database has " & .Material & " size " & .Size & If(.PipeNumber > 0, " (Pipe " & ToSTR(.PipeNumber) & ")", ""))
+            End With
+        Next u
+        Return Result
     End Function
 
-    ''' <summary>Gives the junctions their costs and checks them.</summary>
+    ''' <summary>Gives the junctions their costs and checks them: the cost databases hold no junction costs, so there is nothing to give.</summary>
     Friend Function SetAndCheckJctCosts(ByRef JctIndexFromRow() As Integer, ByVal ShowErrors As Boolean) As SolverErrorEnum
         Return SolverErrorEnum.NO_ERRORS
     End Function
@@ -846,9 +919,86 @@ Friend Module Optimization_Mod
     Friend Sub DispJctConstraintOutput(ByVal JctType As Integer, ByRef JctIndexFromRow() As Integer)
     End Sub
 
-    ''' <summary>Fills the cost report.</summary>
+    ''' <summary>
+    ''' Fills the cost report of the current scenario (FORMOutput.GRD_CostReport): a row per pipe
+    ''' in the cost report (OptimizeFlag 1 or more) and per junction in it (JctOptimizationLevel
+    ''' 1 or more), in tag order, then the Total row; the columns the output control chose
+    ''' (OutputData.DisplayOrderCostReport), costs in the cost report units. DontShowZeroCost
+    ''' leaves out the rows that cost nothing.
+    ''' </summary>
     Friend Sub DisplayCostReport(ByRef PipeIndexFromRow() As Integer, ByRef JctIndexFromRow() As Integer)
+        Dim NumCols As Integer = OutputData.NumCostReportParamsUsed
+        Dim Totals(NumCols) As Double
+        Dim Format As String = BuildFormatString(OutputData.ItemsNumDecimal)
+        SetUserCostReportUnits()
+        With FORMOutput.GRD_CostReport
+            .Clear()
+            .Rows = 1
+            .Cols = NumCols + 1
+            .InitAFTGrid(FORMOutput.Name, True)
+            .TextMatrix(0, 0) = "Table Units:" & vbNewLine & CostSettings.UserCostUnits
+            For j As Integer = 1 To NumCols
+                .TextMatrix(0, j) = CostReportOutputParams(OutputData.DisplayOrderCostReport(j).ParamID).HeaderNoUnits
+            Next j
+            For r As Integer = 1 To MaxPipeIndex + MaxJctIndex
+                Dim IsPipe As Boolean = r <= MaxPipeIndex
+                Dim Index As Integer = If(IsPipe, PipeIndexFromRow(r), JctIndexFromRow(r - MaxPipeIndex))
+                If If(IsPipe, PipeObj(Index).OptimizeFlag, JctObj(Index).JctOptimizationLevel) < 1 Then Continue For
+                Dim Line As String = If(IsPipe, "P" & ToSTR(PipeObj(Index).Number), "J" & ToSTR(JctObj(Index).Number))
+                Dim Values(NumCols) As Double
+                Dim RowSum As Double = 0
+                For j As Integer = 1 To NumCols
+                    Select Case OutputData.DisplayOrderCostReport(j).ParamID
+                        Case optparamTypeNum : Line &= vbTab & If(IsPipe, "Pipe", JunctionTypeText(JctObj(Index).JctType))
+                        Case optparamPipeName : Line &= vbTab & If(IsPipe, PipeObj(Index).Name, JctObj(Index).Name)
+                        Case Else
+                            Values(j) = CostReportValue(j, IsPipe, Index)
+                            RowSum += Math.Abs(Values(j))
+                            Line &= vbTab & FormatCostValue(Values(j), OutputData.UnitStyle, -1, Format)
+                    End Select
+                Next j
+                If RowSum = 0 And OutputData.DontShowZeroCost Then Continue For
+                .AddItem(Line)
+                For j As Integer = 1 To NumCols
+                    Totals(j) += Values(j)
+                Next j
+            Next r
+            Dim TotalLine As String = "Total"
+            For j As Integer = 1 To NumCols
+                Select Case OutputData.DisplayOrderCostReport(j).ParamID
+                    Case optparamTypeNum, optparamPipeName : TotalLine &= vbTab
+                    Case Else : TotalLine &= vbTab & FormatCostValue(Totals(j), OutputData.UnitStyle, -1, Format)
+                End Select
+            Next j
+            .AddItem(TotalLine)
+            .AutoSizeCols()
+        End With
     End Sub
+
+    ' The value of cost report column Col for a pipe (IsPipe) or junction, in the column's
+    ' units: money columns in the cost report units, the quantities in the column's units.
+    Private Function CostReportValue(ByVal Col As Integer, ByVal IsPipe As Boolean, ByVal Index As Integer) As Double
+        Dim ObjType As objtypesEnum = If(IsPipe, objtypesEnum.objtypePipe, objtypesEnum.objtypeJct)
+        Dim Types() As optobjCostTypeEnum
+        Select Case OutputData.DisplayOrderCostReport(Col).ParamID
+            Case optparamMatNonRecurCost : Types = {optobjCostTypeEnum.optobjCostTypeMaterial}
+            Case optparamInstNonRecurCost : Types = {optobjCostTypeEnum.optobjCostTypeInstallation}
+            Case optparamNonRecurCost : Types = {optobjCostTypeEnum.optobjCostTypeMaterial, optobjCostTypeEnum.optobjCostTypeInstallation}
+            Case optparamMaintCost : Types = {optobjCostTypeEnum.optobjCostTypeMaintenance}
+            Case optparamOpCost : Types = {optobjCostTypeEnum.optobjCostTypeOperation}
+            Case optparamRecurCost : Types = {optobjCostTypeEnum.optobjCostTypeMaintenance, optobjCostTypeEnum.optobjCostTypeOperation}
+            Case optparamTotalCost : Types = {optobjCostTypeEnum.optobjCostTypeMaterial, optobjCostTypeEnum.optobjCostTypeInstallation, optobjCostTypeEnum.optobjCostTypeMaintenance, optobjCostTypeEnum.optobjCostTypeOperation}
+            Case optparamFlowVolume To optparamPipeFluidWeight
+                Dim EngType As optobjCostTypeEnum = CType(OutputData.DisplayOrderCostReport(Col).ParamID - optparamFlowVolume + optobjCostTypeEnum.optobjCostTypeFlowVolume, optobjCostTypeEnum)
+                Return ConvertEngCostValue(EngType, GetObjCostValue(0, ObjType, Index, EngType), OutputData.DisplayOrderCostReport(Col).OutputDisplayUnits)
+            Case Else : Return 0
+        End Select
+        Dim Sum As Double = 0
+        For Each CostType As optobjCostTypeEnum In Types
+            Sum += GetObjCostValue(0, ObjType, Index, CostType)
+        Next
+        Return Sum * Convert_From_USDollars(CostSettings.UserCostUnits)
+    End Function
 
     ''' <summary>Flags pipes whose size stopped at a limit of its size range (sizing output).</summary>
     Friend Sub CheckLimitingPipeSizes(ByRef PipeIndexFromRow() As Integer)

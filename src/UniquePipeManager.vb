@@ -48,7 +48,7 @@ Friend Class UniquePipeManager
 
 End Class
 
-''' <summary>One pipe kind: material, size, type, its first pipe, its cost items (1-based) and additional loss IDs.</summary>
+''' <summary>One pipe kind: material, size, type, its first pipe, its cost items (1-based), its costs per foot and additional loss IDs.</summary>
 Friend Class UniquePipe
     Friend Material As String = ""
     Friend Size As String = ""
@@ -57,6 +57,8 @@ Friend Class UniquePipe
     Friend PipeIndex As Integer
     Friend CostItem(0) As CostItem_Cls
     Friend NumCostItems As Integer
+    ''' <summary>Cost per foot of pipe by cost type (optobjCostTypeEnum), in US dollars, from the cost database of cost item 1.</summary>
+    Friend UnitCost(10) As Single
     Friend AddLossIDs As New List(Of Long)
 
     Friend Sub New()
