@@ -1,6 +1,7 @@
 ''' <summary>
 ''' One database file: its path and the headings of its sections. Section 1 holds the fluids, read
-''' by Fluid.SetUpCustomData: a heading line, a "Number" line and one record per fluid.
+''' by Fluid.SetUpCustomData: a heading line, a "Number" line and one record per fluid. A cost
+''' database file holds pipe costs instead (ReadCostData).
 ''' </summary>
 Partial Friend Class Database_Cls
 
