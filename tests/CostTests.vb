@@ -95,11 +95,12 @@ Public Class CostTests
     <Fact>
     Public Sub Sizing_PicksTheCheapestPipeSizeUnderTheVelocityMaximum()
         ' Pipe 1 carries 1000 gal/min: 8 in 6.38, 4 in 25.53, 6 in 11.35, 5 in 16.34 ft/s. Under
-        ' 15 ft/s the 6 and 8 in sizes remain; over 100 ft the 8 in costs 100 * (20 + 10) = 3000 $,
-        ' the 6 in 100 * (25 + 10) = 3500 $, so the 8 in is chosen.
+        ' 15 ft/s the 6 and 8 in sizes remain; over 100 ft the 6 in costs 100 * (20 + 10) = 3000 $,
+        ' the 8 in 100 * (25 + 10) = 3500 $, so the 6 in is chosen (the 8 in is the first size
+        ' tried that meets the maximum).
         OpenCopy("Valve Line.fth")
         ConnectCostDatabase("PIPE,Steel,4,12,6,US Dollars,feet", "PIPE,Steel,5,15,8,US Dollars,feet",
-                            "PIPE,Steel,6,25,10,US Dollars,feet", "PIPE,Steel,8,20,10,US Dollars,feet")
+                            "PIPE,Steel,6,20,10,US Dollars,feet", "PIPE,Steel,8,25,10,US Dollars,feet")
         Dim Range As New PipeSizeRange_Cls With {.Name = "Steel range", .Material = "Steel"}
         Range.DiscreteSizeList = {New DiscreteSize, New DiscreteSize With {.MSize = "8", .TrueDiameter = 8 / 12.0F},
             New DiscreteSize With {.MSize = "4", .TrueDiameter = 4 / 12.0F}, New DiscreteSize With {.MSize = "6", .TrueDiameter = 6 / 12.0F},
@@ -127,7 +128,7 @@ Public Class CostTests
                 Assert.Empty(Dialogs.Shown)
             End Using
             Assert.Equal(0, CInt(SolverError))
-            Assert.Equal(8.0F, PipeObj(1).Diameter, 4)
+            Assert.Equal(6.0F, PipeObj(1).Diameter, 4)
             Assert.Equal(3000.0, CalcInitalCostOnly(), 1)
             Assert.Equal(3000.0F, PipeObj(1).CostTypeAmount(0), 1)
         Finally
