@@ -273,7 +273,7 @@ Friend Module Optimization_Mod
     ''' <summary>
     ''' The objective bookkeeping: FunctionType 1 the penalised objective the search minimises,
     ''' 2 (OBJECTIVE_FUNCTION) the objective, 3 (CONSTRAINT_FUNCTION) the largest requirement
-    ''' violation (0 when all are met). Scaled False divides out the objective scale.
+    ''' violation (0 when all are met). Scaled True divides by the objective scale; False gives the objective's own units.
     ''' </summary>
     Friend Function GetObjectiveValue(ByVal FunctionType As Integer, ByVal Scaled As Boolean) As Double
         Dim Value As Double
@@ -282,7 +282,7 @@ Friend Module Optimization_Mod
             Case CONSTRAINT_FUNCTION : Return mvarMaxConstraint
             Case Else : Value = mvarObjective
         End Select
-        If Not Scaled And mvarObjectiveScale <> 0 Then Value = Value / mvarObjectiveScale
+        If Scaled And mvarObjectiveScale <> 0 Then Value = Value / mvarObjectiveScale
         Return Value
     End Function
 
@@ -295,7 +295,7 @@ Friend Module Optimization_Mod
     Friend Function GetBestObjective(ByVal Which As Integer) As String
         If Not mvarBestSet Then Return ""
         If Which = 2 And Not mvarBestFeasible Then Return ""
-        Return FormatStandard(CSng(mvarBestObjective / If(mvarObjectiveScale = 0, 1, mvarObjectiveScale)), True)
+        Return FormatStandard(CSng(mvarBestObjective), True)
     End Function
 
     Friend Sub ClearBestObjective()
