@@ -258,13 +258,15 @@ Partial Friend Class JunctionCommon
 
     ' ---------------------------------------------------------------- state
 
-    ''' <summary>The junction's state (jctstatusEnum), its ModelStatus.</summary>
+    Private mvarJctState As Integer
+
+    ''' <summary>The junction's state in the solver (jctstatusEnum), apart from its ModelStatus; set at the run's start as ModelStatus is.</summary>
     Friend Function GetJctState() As Integer
-        Return ModelStatus
+        Return mvarJctState
     End Function
 
     Friend Sub PutJctState(ByVal NewState As Integer)
-        ModelStatus = NewState
+        mvarJctState = NewState
     End Sub
 
     ''' <summary>True when the junction sets the pressure: a reference tank or an assigned pressure.</summary>
@@ -293,6 +295,7 @@ Partial Friend Class JunctionCommon
         SpecialConditionSolver = SpecialCondition
         ModelStatus = If(SpecialCondition = SpecCondEnum.SPECIAL_CLOSED, jctstatusEnum.jctstatusClosed, jctstatusEnum.jctstatusFlowing)
         JctClosedBy = If(ModelStatus = jctstatusEnum.jctstatusClosed, "J" & ToSTR(Number), "")
+        mvarJctState = ModelStatus
         SolutionStatus = 0
         FlowJct = 0
         JctInWhichLeg = 0
@@ -352,7 +355,7 @@ Partial Friend Class JunctionCommon
         InitialPressure = Other.InitialPressure : InitialPressureType = Other.InitialPressureType
         InitialPressureUnits = Other.InitialPressureUnits
         InitialTemperature = Other.InitialTemperature : InitialTemperatureUnits = Other.InitialTemperatureUnits
-        ModelStatus = Other.ModelStatus : SpecialConditionSolver = Other.SpecialConditionSolver
+        ModelStatus = Other.ModelStatus : mvarJctState = Other.GetJctState : SpecialConditionSolver = Other.SpecialConditionSolver
         JctClosedBy = Other.JctClosedBy : FlowJct = Other.FlowJct
         OutputPressureStag = Other.OutputPressureStag : OutputTemperatureStag = Other.OutputTemperatureStag
         SystemCurveIsFixedFlow = Other.SystemCurveIsFixedFlow : SystemCurveMdot = Other.SystemCurveMdot

@@ -52,14 +52,14 @@ Public Class JunctionTypesControlTests
         JunctionTypesTests.Near(10, PipeObj(5).OutputPressureStag(2) - PipeObj(6).OutputPressureStag(1))
     End Sub
 
-    <Fact(Skip:="SpecialJctStatus takes the fail-open branch (progress message 'could Not control pressure And opened'), but the inadequate state does not last: JunctionCommon.GetJctState/PutJctState read and write ModelStatus, so the .ModelStatus = 6 that follows PutJctState(jctstatusInadequate = 5) overwrites it and SetModelStatus resets it to 0 before the re-run. JctIsPRV still holds, the valve keeps its leg end at 60 psia: the run gives 516.4 lbm/s, 21.4 psia in and 60 psia out, against 217.6 lbm/s by hand.")>
+    <Fact>
     Public Sub ControlValve_PRVFailsOpenWhenItsInletCannotReachTheSetPoint()
         SolveAndShow("PRV Fails Open.fth")
         ' The PRV line of JunctionTypesTests set to 60 psia: the tank at 100 ft gives at most
         ' 14.7 + 43.3 = 58 psia at the valve, so it fails open (failure action 0) and takes the
         ' loss of its fully open K of 10: 80 ft = friction of 200 ft + 10 velocity heads.
         Dim Mdot As Double = JunctionTypesTests.Root(Function(M) 80 * PsiPerFt - 2 * JunctionTypesTests.PipeLoss(100, M) - 10 * JunctionTypesTests.VelocityHead(M))
-        Assert.Equal(6, JctObj(2).ModelStatus)
+        Assert.Equal(CInt(jctstatusEnum.jctstatusInadequate), JctObj(2).GetJctState)
         JunctionTypesTests.Near(Mdot, PipeObj(1).OutputFlowPipe)
         JunctionTypesTests.Near(10 * JunctionTypesTests.VelocityHead(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
     End Sub
