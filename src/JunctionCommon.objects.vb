@@ -260,8 +260,9 @@ Partial Friend Class JunctionCommon
 
     Private mvarJctState As Integer
 
-    ''' <summary>The junction's state in the solver (jctstatusEnum), apart from its ModelStatus; set at the run's start as ModelStatus is.</summary>
+    ''' <summary>The junction's state in the solver (jctstatusEnum), apart from its ModelStatus; set at the run's start as ModelStatus is. A relief valve's is its own ValveState: closed, else open.</summary>
     Friend Function GetJctState() As Integer
+        If mvarJctType = 21 Then Return If(JReliefValve.ValveState = ReliefValve.CrackStateEnum.ValveClosed, jctstatusEnum.jctstatusClosed, jctstatusEnum.jctstatusOpen)
         Return mvarJctState
     End Function
 

@@ -161,11 +161,12 @@ Partial Friend Class ReliefValve
     ''' <summary>Cv against the pressure difference (solver units) for an opening by data.</summary>
     Friend RawDataSetCv As New RawDataSet
 
-    ''' <summary>Relief valve kinds (ValveType); several names for each, as the callers use them.</summary>
+    ''' <summary>Relief valve kinds (ValveType); several names for each, as the callers use them: 1 in-line (ReliefValveStateChange
+    ''' reads its second pipe), 2 exit to a back pressure (pipe end against P_Exit), 3 discharge (junction against P_Exit).</summary>
     Friend Enum valveTypeEnum
-        Gate_Valve = 0
-        Ball_Valve = 1
-        Angle_Valve = 2
+        Angle_Valve = 1
+        Ball_Valve = 2
+        Gate_Valve = 3
         ReliefValveType_5 = 2
         ReliefValveType_6 = 2
     End Enum

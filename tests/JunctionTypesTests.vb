@@ -157,7 +157,7 @@ Public Class JunctionTypesTests
         Near(Jet(PipeObj(2).OutputFlowPipe, 2), PipeObj(2).OutputPressureStag(2) - 14.6959)
     End Sub
 
-    <Fact(Skip:="The run reaches both relief valves but makes no open/closed decision: their ModelStatus never becomes jctstatusClosed, so both legs flow from the first pass, and ReliefValveStateChange reads ValveType 2 (the exit to a back pressure of InitialGuess and Is_Exit_Type) as valveTypeEnum.Angle_Valve and tests PipeObj.OutputPressureStatic(2), which is 0 in the run, so J2 (58.03 psia closed, crack 40) never opens. Both flow, 396.3 and 394.3 lbm/s against 354.0 and 0 by hand, and the Cv 500 valve takes 21.6 psi against SG (Q/Cv)^2 = 32.5 psi at that flow.")>
+    <Fact>
     Public Sub ReliefValve_OpensAboveItsCrackPressureOnly()
         Solve("Relief Valves From Tank.fth")
         ' Tanks at 100 ft feed two relief valves at 0 ft through 100 ft pipes (ValveType 2, an exit
