@@ -253,13 +253,13 @@ Friend NotInheritable Class ReliefValveData
     End Enum
 End Class
 
-''' <summary>Relief valve codes as clsReliefValve names them: ValveType 0 in-line (module), 1 exit to atmosphere, 2 exit to a back pressure; the Hendryk and AGA loss curves are loss models this program does not have.</summary>
+''' <summary>Relief valve codes as clsReliefValve names them: ValveType 1 in-line (module: its second pipe), 2 exit to a back pressure, 3 discharge (to atmosphere: the junction against P_Exit); the Hendryk and AGA loss curves are loss models this program does not have.</summary>
 Friend NotInheritable Class clsReliefValve
     Private Sub New()
     End Sub
     Friend Enum valvetypeEnum
-        vlvModule = 0
-        vlvAtm = 1
+        vlvModule = 1
+        vlvAtm = 3
         vlvExit = 2
     End Enum
     Friend Enum vlvLossTypeEnum

@@ -998,9 +998,9 @@ Friend Module GlobalDeclarations
     Friend Const cvtypeFCV As Integer = 2
     Friend Const cvtypePDV As Integer = 3
 
-    ' Relief valve kinds (ReliefValve.ValveType): internal (opens and closes), exit to atmosphere
-    ' (regulating), exit to a back pressure (fixed discharge), storage (crack on a difference).
-    Friend Const JRELIEFVALVETYPEBINARY As Integer = 0
+    ' Relief valve kinds (ReliefValve.ValveType): in-line (regulating), exit to a back pressure
+    ' (fixed discharge), discharge or storage (binary: an exit while open, as ValveType 3 in ResetControlledDischargePressureJcts).
+    Friend Const JRELIEFVALVETYPEBINARY As Integer = 3
     Friend Const JRELIEFVALVETYPEREGULATING As Integer = 1
     Friend Const JRELIEFVALVETYPEFIXEDDISCHARGEVALVE As Integer = 2
     Friend Const rvtypeStorage As Integer = 3
