@@ -244,12 +244,12 @@ Friend NotInheritable Class clsControlValve
     End Enum
 End Class
 
-''' <summary>Relief valve kinds (ReliefValve.ValveType): 0 internal (in-line).</summary>
+''' <summary>Relief valve kinds (ReliefValve.ValveType): 1 internal (in-line), as JctIsInternalReliefValveCvVariableOpen tests it.</summary>
 Friend NotInheritable Class ReliefValveData
     Private Sub New()
     End Sub
     Friend Enum ValveTypeEnum
-        InternalReliefValve = 0
+        InternalReliefValve = 1
     End Enum
 End Class
 

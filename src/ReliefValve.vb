@@ -2,8 +2,8 @@
 ''' Relief valve junction data (type code 21, JunctionCommon.JReliefValve): a valve that opens at its
 ''' crack pressure (CrackPressure, CrackPressureType: inlet pressure or a difference across the
 ''' valve, or at a remote pipe with UseRemoteSensing), flows with its loss (Cv) and closes again at
-''' the blowdown pressure. ValveType (valveTypeEnum): 0 internal (in-line), 1 exit to atmosphere,
-''' 2 exit to a back pressure (BackPressure). The Pr* fields hold the pressures in psia (psid for
+''' the blowdown pressure. ValveType (valveTypeEnum): 1 internal (in-line), 2 exit to a back
+''' pressure (BackPressure), 3 discharge (the junction against P_Exit). The Pr* fields hold the pressures in psia (psid for
 ''' the *Diff ones) for the run.
 ''' </summary>
 Partial Friend Class ReliefValve
