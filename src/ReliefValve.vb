@@ -2,8 +2,8 @@
 ''' Relief valve junction data (type code 21, JunctionCommon.JReliefValve): a valve that opens at its
 ''' crack pressure (CrackPressure, CrackPressureType: inlet pressure or a difference across the
 ''' valve, or at a remote pipe with UseRemoteSensing), flows with its loss (Cv) and closes again at
-''' the blowdown pressure. ValveType (valveTypeEnum): 0 internal (in-line), 1 exit to atmosphere,
-''' 2 exit to a back pressure (BackPressure). The Pr* fields hold the pressures in psia (psid for
+''' the blowdown pressure. ValveType (valveTypeEnum): 1 internal (in-line), 2 exit to a back
+''' pressure (BackPressure), 3 discharge (the junction against P_Exit). The Pr* fields hold the pressures in psia (psid for
 ''' the *Diff ones) for the run.
 ''' </summary>
 Partial Friend Class ReliefValve
@@ -161,11 +161,12 @@ Partial Friend Class ReliefValve
     ''' <summary>Cv against the pressure difference (solver units) for an opening by data.</summary>
     Friend RawDataSetCv As New RawDataSet
 
-    ''' <summary>Relief valve kinds (ValveType); several names for each, as the callers use them.</summary>
+    ''' <summary>Relief valve kinds (ValveType); several names for each, as the callers use them: 1 in-line (ReliefValveStateChange
+    ''' reads its second pipe), 2 exit to a back pressure (pipe end against P_Exit), 3 discharge (junction against P_Exit).</summary>
     Friend Enum valveTypeEnum
-        Gate_Valve = 0
-        Ball_Valve = 1
-        Angle_Valve = 2
+        Angle_Valve = 1
+        Ball_Valve = 2
+        Gate_Valve = 3
         ReliefValveType_5 = 2
         ReliefValveType_6 = 2
     End Enum

@@ -43,7 +43,7 @@ Public Class JunctionTypesControlTests
         JunctionTypesTests.Near(80 * PsiPerFt - 2 * JunctionTypesTests.PipeLoss(100, 100), PipeObj(3).OutputPressureStag(2) - PipeObj(4).OutputPressureStag(1))
     End Sub
 
-    <Fact(Skip:="The PDCV (pipes 5, 6) takes no drop: the run gives 353.2 lbm/s with 0 psid across it against 10 psid and 297.0 lbm/s by hand. The steady solver has no path that applies its set drop: it stays inside its leg (JctAtLegEndPoint ends legs at PRV, PSV and FCV only), ControlValveStateChange checks PRV, PSV and FCV only, and RJct gives a two-way control valve its JctConstant only when it is inadequate or SpecialCondition 6, while ReCalcJctLossConstants and UpdateSolverDataAffectedByDesignVariables put the drop into JctConstant(j, 0) that nothing reads as a drop.")>
+    <Fact(Skip:="The PDCV (pipes 5, 6; ValveType 3, JctIsPDCV True, SpecialCondition 0) takes no drop: the run gives 353.2 lbm/s with 0 psid across it against 10 psid and 297.0 lbm/s by hand. The steady solver has no path that applies a set drop: JctAtLegEndPoint ends legs at PRV, PSV and FCV only, ControlValveStateChange and DetermineLegStatus test PRV, PSV and FCV only, RUpdate takes a control valve's part of RLeg from RJct, which gives a two-way valve JctConstant(j, 0) as a K only when it is inadequate or has SpecialCondition 6 (a valve left out of control at its fully open K, as InitialGuess and GetCtrlVlvKValue also read it), and no leg DP term (PumpDPArray, JetPumpDPArray, AddedTYPressureInLeg) takes a control valve; ReCalcJctLossConstants writes the drop into JctConstant(j, 0) for ControlType 0 only, where it would be read as a K, and here JctConstant(8, 0) is the -1 that SetJctLossData gives a full-open Cv of 0.")>
     Public Sub ControlValves_PDCVHoldsItsPressureDrop()
         SolveAndShow("Control Valves Between Tanks.fth")
         ' The PDCV line as the others, holding 10 psid: 80 ft = friction of 200 ft + 10 psi.
@@ -52,14 +52,14 @@ Public Class JunctionTypesControlTests
         JunctionTypesTests.Near(10, PipeObj(5).OutputPressureStag(2) - PipeObj(6).OutputPressureStag(1))
     End Sub
 
-    <Fact(Skip:="SpecialJctStatus takes the fail-open branch (progress message 'could Not control pressure And opened'), but the inadequate state does not last: JunctionCommon.GetJctState/PutJctState read and write ModelStatus, so the .ModelStatus = 6 that follows PutJctState(jctstatusInadequate = 5) overwrites it and SetModelStatus resets it to 0 before the re-run. JctIsPRV still holds, the valve keeps its leg end at 60 psia: the run gives 516.4 lbm/s, 21.4 psia in and 60 psia out, against 217.6 lbm/s by hand.")>
+    <Fact>
     Public Sub ControlValve_PRVFailsOpenWhenItsInletCannotReachTheSetPoint()
         SolveAndShow("PRV Fails Open.fth")
         ' The PRV line of JunctionTypesTests set to 60 psia: the tank at 100 ft gives at most
         ' 14.7 + 43.3 = 58 psia at the valve, so it fails open (failure action 0) and takes the
         ' loss of its fully open K of 10: 80 ft = friction of 200 ft + 10 velocity heads.
         Dim Mdot As Double = JunctionTypesTests.Root(Function(M) 80 * PsiPerFt - 2 * JunctionTypesTests.PipeLoss(100, M) - 10 * JunctionTypesTests.VelocityHead(M))
-        Assert.Equal(6, JctObj(2).ModelStatus)
+        Assert.Equal(CInt(jctstatusEnum.jctstatusInadequate), JctObj(2).GetJctState)
         JunctionTypesTests.Near(Mdot, PipeObj(1).OutputFlowPipe)
         JunctionTypesTests.Near(10 * JunctionTypesTests.VelocityHead(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
     End Sub
