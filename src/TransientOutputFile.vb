@@ -437,6 +437,16 @@ Friend Class TransientOutputFile
                     End If
                 Next
             End If
+            ' Goal seek: each variable's value and each goal's achieved value (id 1), by their
+            ' numbers, as the GSC tables read them.
+            If FORMMDI.gscAccess = gscAccessEnum.gscAccessUse Then
+                For n As Integer = 1 To GSCManager.NumVariables
+                    StoreValue(Values, TransObjTypeEnum.TransObjTypeVariable, n, 1, GSCManager.VariableObj(n).VariableValueSolver)
+                Next
+                For n As Integer = 1 To GSCManager.NumGoals
+                    StoreValue(Values, TransObjTypeEnum.TransObjTypeGoal, n, 1, GSCManager.GoalObj(n).GoalActualSolver)
+                Next
+            End If
         End If
 
         ' Junctions
@@ -837,6 +847,8 @@ Friend Class TransientOutputFile
                 Next
             End Using
             mChanged = False
+            ' The run's results are on disk: there is output to show (IsCurrentScenarioOutputDisplayed).
+            ComponentData.OutputData.IsThereOutput = -1
         Catch ex As Exception
             Common_Mod.ShowMessage(ex, FORMMDI, "Cannot write the results file " & mOutFileName)
         End Try
