@@ -912,8 +912,42 @@ Friend Module Optimization_Mod
 #End Region
 
 #Region " Output "
-    ''' <summary>Fills the pipe design requirement output (sizing runs).</summary>
+    ''' <summary>
+    ''' Fills the pipe design requirement output (sizing runs, FORMOutput.GRD_PipeConstraints):
+    ''' a row per requirement of each pipe's design requirement sets, in table order, with the
+    ''' value the solution gives in the requirement's units and whether it is met. The sizing
+    ''' judges velocities only (UpdateSizingValues); other requirements show no value.
+    ''' </summary>
     Friend Sub DispPipeConstraintOutput(ByRef PipeIndexFromRow() As Integer)
+        Dim NA As String = GetSpecialOutputTextNA()
+        With FORMOutput.GRD_PipeConstraints
+            .Clear()
+            .Rows = 1
+            .Cols = 5
+            .InitAFTGrid(FORMOutput.Name, True)
+            .TextMatrix(0, 0) = "Pipe" : .TextMatrix(0, 1) = "Name" : .TextMatrix(0, 2) = "Design Requirement" : .TextMatrix(0, 3) = "Actual" : .TextMatrix(0, 4) = "Status"
+            For r As Integer = 1 To MaxPipeIndex
+                Dim P As Pipe_Cls = PipeObj(PipeIndexFromRow(r))
+                Dim A As Double = P.Area(diaChangeEnum.diaSolverReduced)
+                Dim V As Double = If(A > 0, Math.Abs(P.OutputFlowPipe) / (A * P.rho), 0)
+                For n As Integer = 1 To P.NumConstraints
+                    Dim SetIndex As Integer = PipeConstraints.GetConstraintSetIndex(P.ConstraintName(n))
+                    If SetIndex < 1 Then Continue For
+                    Dim CSet As DesignRequirement = PipeConstraints.ConstraintSet(SetIndex)
+                    For j As Integer = 1 To CSet.NumConstraintParams
+                        Dim Line As String = ToSTR(P.Number) & vbTab & P.Name & vbTab & PipeConstraints.ConstraintTypeName(CSet.ConstraintType(j)) & " = " & ToSTR(CSet.ConstraintValue(j)) & " " & CSet.ConstraintUnits(j)
+                        Dim Actual As Double = V * Convert_From_FPS(CSet.ConstraintUnits(j))
+                        Select Case PipeConstraints.ConstraintType(CSet.ConstraintType(j))
+                            Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual <= CSet.ConstraintValue(j), "OK", "Violated")
+                            Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MIN_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual >= CSet.ConstraintValue(j), "OK", "Violated")
+                            Case Else : Line &= vbTab & NA & vbTab & NA
+                        End Select
+                        .AddItem(Line)
+                    Next j
+                Next n
+            Next r
+            .AutoSizeCols()
+        End With
     End Sub
 
     ''' <summary>Fills the junction design requirement output of junction type JctType (0 the generated ones).</summary>
