@@ -62,6 +62,18 @@ Public Class ModesMoreTests
             Assert.InRange(PipeObj(1).LengthTotalFeet, L * 0.998, L * 1.002)
             ' The length is the solver's: the pipe's input stays 100 ft.
             Assert.Equal(100.0F, PipeObj(1).Length)
+
+            ' The output window's goal seek tables, read back from the results file: the length
+            ' found and the flow achieved.
+            ViewResults(False, True, True, -1)
+            With FORMOutput.GRD_GSCVariables
+                Assert.Equal({"Length", "feet"}, { .TextMatrix(1, 3), .TextMatrix(1, 5)})
+                Assert.InRange(Double.Parse(.TextMatrix(1, 4), Globalization.CultureInfo.InvariantCulture), L * 0.998, L * 1.002)
+            End With
+            With FORMOutput.GRD_GSCGoals
+                Dim Col As Integer = Enumerable.Range(0, .Cols).First(Function(c) .TextMatrix(0, c).StartsWith("Actual"))
+                Assert.InRange(Double.Parse(.TextMatrix(1, Col), Globalization.CultureInfo.InvariantCulture), 299.7, 300.3)
+            End With
         Finally
             GSCEnabled = False
         End Try

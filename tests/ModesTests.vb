@@ -40,6 +40,12 @@ Public Class ModesTests
         End With
     End Sub
 
+    ''' <summary>The number in row Row of the grid column whose header (lines joined by spaces) holds Header.</summary>
+    Private Shared Function CellValue(Grid As AFTGrid, Row As Integer, Header As String) As Double
+        Dim Col As Integer = Enumerable.Range(0, Grid.Cols).First(Function(c) Grid.TextMatrix(0, c).Replace(vbCrLf, " ").Replace(vbLf, " ").Contains(Header))
+        Return Double.Parse(Grid.TextMatrix(Row, Col), Globalization.CultureInfo.InvariantCulture)
+    End Function
+
     <Fact>
     Public Sub Transient_TankDrainsByTheFlowWrittenAtEachStep()
         OpenCopy("Two Tanks.fth")
@@ -60,15 +66,29 @@ Public Class ModesTests
         Dim F As New TransientOutputFile
         F.OpenFile(False, ScenarioMgr.CurrentNumber, False, False)
         Assert.Equal(100.0, F.GetSingleValue(TransObjTypeEnum.TransObjTypeTank, 1, 4, , 0), 3)
+        Dim Level As Double = 100
         For s As Integer = 1 To 5
             Dim Q As Double = F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , s)
             Dim Drop As Double = F.GetSingleValue(TransObjTypeEnum.TransObjTypeTank, 1, 4, , s - 1) - F.GetSingleValue(TransObjTypeEnum.TransObjTypeTank, 1, 4, , s)
             Assert.True(Q > 0)
             Assert.Equal(Q * 1.0 / (62.4 * 1000), Drop, 4)
+            Level -= Q * 1.0 / (62.4 * 1000)
         Next
         ' As the level falls the head and so the flow fall.
-        Assert.True(F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , 5) < F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , 1))
+        Dim Q5 As Double = F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , 5)
+        Assert.True(Q5 < F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , 1))
         F.CloseFile(False)
+
+        ' The output window as the progress dialog shows it (step 0): the transient pipe table
+        ' holds every step; the last step picked on the time strip shows that step's level in
+        ' the tank summary and its flow in the pipe table (gal/min = lbm/s / 62.4 * 448.831).
+        ViewResults(False, True, True, 0)
+        Assert.Equal(7, FORMOutput.GRD_TransientPipeOutput.Rows)
+        Assert.Equal(5, FORMOutput.SLD_TimeStep.Maximum)
+        FORMOutput.SLD_TimeStep.Value = 5
+        Assert.Equal("Time = 5 seconds", FORMOutput.LBL_TimeStep.Text)
+        Assert.Equal(Level, CellValue(FORMOutput.GRDLST_Summary(Output_Form.SummaryGridEnum.summarygridTank), 1, "Liq. Elevation"), 3)
+        Assert.Equal(Q5 / 62.4 * 448.831, CellValue(FORMOutput.GRD_PipeOutput, 1, "Vol. Flow"), 1)
     End Sub
 
     <Fact>
@@ -240,6 +260,16 @@ Public Class ModesTests
             Assert.Equal(6.0F, PipeObj(1).Diameter, 4)
             Assert.Equal("inches", PipeObj(1).DiameterUnits)
             Assert.Equal(2.228, PipeObj(1).OutputFlowPipe / PipeObj(1).rho, 2)
+
+            ' The output window: the sizing table gives the 6 in size, the design requirement
+            ' table the maximum met at Q / A = 2.2280 / (pi * 0.25^2) = 11.347 ft/s.
+            ViewResults(False, True, True, -1)
+            Assert.Equal(6.0, CellValue(FORMOutput.GRD_PipeOptOutput, 1, "Diameter"), 4)
+            With FORMOutput.GRD_PipeConstraints
+                Assert.Equal(2, .Rows)
+                Assert.Equal({"1", "Velocity Maximum = 15 feet/sec", "OK"}, { .TextMatrix(1, 0), .TextMatrix(1, 2), .TextMatrix(1, 4)})
+            End With
+            Assert.Equal(11.347, CellValue(FORMOutput.GRD_PipeConstraints, 1, "Actual"), 3)
         Finally
             APSEnabled = False
             OptimizationData = New OptimizationData_Cls
