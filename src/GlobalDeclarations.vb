@@ -941,6 +941,8 @@ Friend Module GlobalDeclarations
     Friend Const jcttypeTank As Integer = 2
     Friend Const jcttypeTANKTOATMOSPHERE As Integer = 2
     Friend Const jcttypeFLOWJUNCTION As Integer = 3
+    ''' <summary>An assigned pressure: a boundary that fixes the grade of its legs (IsKnownPressure).</summary>
+    Friend Const jcttypeBOUNDARYPIPEHGLLEG As Integer = 4
     Friend Const jcttypeElbow As Integer = 6
     Friend Const jcttypeTeeWye As Integer = 7
     Friend Const jcttypeWye As Integer = 7
@@ -968,7 +970,6 @@ Friend Module GlobalDeclarations
     Friend Const jcttypePIPEEXPANSION As Integer = 5
     Friend Const jcttypePIPECONTRACTION As Integer = 5
     Friend Const jcttypePHASESHIFT As Integer = 0
-    Friend Const jcttypeBOUNDARYPIPEHGLLEG As Integer = 0
     Friend Const jcttypeBALL_CHECK_VALVE As Integer = 10
     Friend Const jcttypeVent As Integer = 0
     Friend Const jcttypeDiffuserSimple As Integer = 0

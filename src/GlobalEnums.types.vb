@@ -3,7 +3,7 @@ Partial Friend Module GlobalEnums
 
     ''' <summary>Junction type codes, as JunctionCommon.JctType holds them (1-29; 0 = a kind of junction this program does not have).</summary>
     Friend Enum NodeType
-        TGas = 0
+        TGas = 4
         TBranch = 1
         TTank = 2
         TFlowKnown = 3
