@@ -475,21 +475,21 @@ Friend Module ComponentData
     Friend JctPressureKnown() As JunctionCommon = {}
 
     ''' <summary>
-    ''' Loss models (LossType) of the loss-type junctions by what FindKFactor does with them: 0 a
-    ''' constant K, 1 a Cv, 2 a K summed from flow-dependent terms, 3 a curve of the loss against
-    ''' flow (as SetupJctVarLoss sets their constants up), 4 the heat exchanger tube model, 5 and 6
-    ''' a loss by density.
+    ''' Loss models (LossType) of the loss-type junctions by what FindKFactor does with them: 0 Cv,
+    ''' 1 K and 7 Kv, each the constant K that SetJctLossData puts in JctConstant(j, 0); 2 a K
+    ''' summed from flow-dependent terms; 3, 5 and 8 a curve of the loss against flow (as
+    ''' SetupJctVarLoss sets their constants up, Case 3, 5, 8); 4 the heat exchanger tube model.
     ''' </summary>
     Friend Enum kLossTypeEnum
         Constant = 0
         VaporHead = 0
         linear4 = 1
         FlowCurve = 3
-        Linear = 3
-        CurveFit = 3
+        Linear = 5
+        CurveFit = 8
         varkSumma = 2
         HeatExchanger = 4
-        density = 5
+        density = 7
         densityVar = 6
     End Enum
 

@@ -27,8 +27,8 @@ Friend MustInherit Class JunctionTypeBase
 
     ''' <summary>Which pipe's area the loss is based on (BaseAreaTypeEnum; 0 = upstream).</summary>
     Public BaseAreaType As Integer
-    ''' <summary>Factor on the type's loss (1 = as entered).</summary>
-    Friend LossMultiplierValue As Single = 1.0F
+    ''' <summary>Factor on the type's loss (1 = as entered); Public, as FindKFactor reads it late-bound through SpecificJunctionType.</summary>
+    Public LossMultiplierValue As Single = 1.0F
     ''' <summary>False when the energy balance at the junction is not enforced.</summary>
     Friend BalanceEnergy As Boolean = True
     ''' <summary>Cost library entry ("NA" = none) and optimisation flag (OptimizeFlagEnum).</summary>

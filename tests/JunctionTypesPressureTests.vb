@@ -38,4 +38,28 @@ Public Class JunctionTypesPressureTests
         Assert.DoesNotContain(MessageManager.GetArchiveLines(), Function(L) L.StartsWith(CInt(MessageMgr.messageTypeEnum.JctFlowImbalance) & vbTab))
     End Sub
 
+    <Fact>
+    Public Sub Valve_TakesTheLossOfItsKv()
+        JunctionTypesTests.Solve("Kv Valve Between Tanks.fth")
+        ViewResults(False, True, True, 0)
+        ' The valve line of JunctionTypesTests with a valve of Kv 400 (loss type 7, m3/h per
+        ' bar^0.5): 50 ft = friction of 200 ft + dP, dP = SG (Q/Kv)^2 bar with Q in m3/h.
+        Dim ValveLoss As Func(Of Double, Double) = Function(M) 14.5038 * (M / JunctionTypesTests.Rho * 0.0283168 * 3600 / 400.0) ^ 2
+        Dim Mdot As Double = JunctionTypesTests.Root(Function(M) 50 * PsiPerFt - 2 * JunctionTypesTests.PipeLoss(100, M) - ValveLoss(M))
+        JunctionTypesTests.Near(202.9, Mdot)
+        JunctionTypesTests.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        JunctionTypesTests.Near(ValveLoss(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
+    End Sub
+
+    <Fact>
+    Public Sub CheckValve_TakesTheLossOfItsLossCurve()
+        JunctionTypesTests.Solve("Check Valve Curve Between Tanks.fth")
+        ' The valve line with a check valve of loss type 5 (a curve of the loss against the flow,
+        ' here a polynomial: CurveFitType 1): dP = 4E-6 Q^2 psid with Q in gal/min, as a Cv of 500.
+        Dim ValveLoss As Func(Of Double, Double) = Function(M) 0.000004 * (M * JunctionTypesTests.GpmPerLbmS) ^ 2
+        Dim Mdot As Double = JunctionTypesTests.Root(Function(M) 50 * PsiPerFt - 2 * JunctionTypesTests.PipeLoss(100, M) - ValveLoss(M))
+        JunctionTypesTests.Near(Mdot, PipeObj(1).OutputFlowPipe)
+        JunctionTypesTests.Near(ValveLoss(Mdot), PipeObj(1).OutputPressureStag(2) - PipeObj(2).OutputPressureStag(1))
+    End Sub
+
 End Class
