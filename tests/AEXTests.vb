@@ -5,11 +5,7 @@ Public Class AEXTests
     Private Shared ReadOnly WorkDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "aex-tests")
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
+        StartBehindTheGate()
         If FORMOutput Is Nothing Then FORMOutput = New Output_Form
         FORMSolutionProgress = New SolutionProgress_Form
         IO.Directory.CreateDirectory(WorkDir)

@@ -5,17 +5,12 @@ Public Class CostTests
     Private Folder As String
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        StartBehindTheGate()
         SetUpOutput()
         FORMSolutionProgress = New SolutionProgress_Form
         FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady
         FORMMDI.gscAccess = gscAccessEnum.gscAccessUnavailable
         XTSEnabled = False
-        SolverError = SolverErrorEnum.NO_ERRORS    ' as StartSolver clears it before a run
         Folder = IO.Path.Combine(IO.Path.GetTempPath(), "cost-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(Folder)
     End Sub

@@ -4,11 +4,7 @@ Public Class FlowBalanceTests
     Private Shared ReadOnly Data As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "data"))
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        StartBehindTheGate()
         SetUpOutput()
     End Sub
 

@@ -4,13 +4,7 @@ Public Class FormsTests
     Private Shared ReadOnly Examples As String = IO.Path.GetFullPath(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "examples"))
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then
-            FORMMenus = New Menus_Form
-            FORMWorkspace = New Workspace_Form
-            FORMMDI = New MDI_Form
-        End If
+        StartBehindTheGate()
         ProjectPathName = IO.Path.Combine(Examples, "Jet Pump.fth")
         Assert.True(OpenNamedBuildFile(False))
     End Sub

@@ -7,14 +7,7 @@
 Public Class JunctionTypesControlTests
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
-        SolverCancelFlag = False
-        SolverError = SolverErrorEnum.NO_ERRORS
-        ErrorTrap = False
+        StartBehindTheGate()
     End Sub
 
     Private Shared Sub SolveAndShow(Name As String)

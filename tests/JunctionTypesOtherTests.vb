@@ -8,14 +8,7 @@ Imports J = CodeBase.Tests.JunctionTypesTests
 Public Class JunctionTypesOtherTests
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
-        SolverCancelFlag = False
-        SolverError = SolverErrorEnum.NO_ERRORS
-        ErrorTrap = False
+        StartBehindTheGate()
     End Sub
 
     <Fact>

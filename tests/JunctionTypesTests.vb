@@ -17,14 +17,7 @@ Public Class JunctionTypesTests
     Private Shared ReadOnly Area As Double = Math.PI / 4 * D * D
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
-        SolverCancelFlag = False
-        SolverError = SolverErrorEnum.NO_ERRORS
-        ErrorTrap = False
+        StartBehindTheGate()
     End Sub
 
     ''' <summary>Copies a model of tests/data to a temp folder, opens it and runs the steady solver as the progress dialog does.</summary>

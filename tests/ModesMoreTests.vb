@@ -6,11 +6,7 @@ Public Class ModesMoreTests
     Private Const D As Double = 0.5
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        StartBehindTheGate()
         SetUpOutput()
         FORMSolutionProgress = New SolutionProgress_Form
         FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady

@@ -5,13 +5,7 @@ Public Class OutputTests
     Private Shared ReadOnly Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "output-tests")
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then
-            FORMMenus = New Menus_Form
-            FORMWorkspace = New Workspace_Form
-            FORMMDI = New MDI_Form
-        End If
+        StartBehindTheGate()
         ' Each test starts from the default columns.
         OutputData.NumPipeParamsUsed = 0
         OutputData.NumJctParamsUsed = 0

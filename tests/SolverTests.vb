@@ -18,13 +18,7 @@ Public Class SolverTests
     Private Shared ReadOnly Area As Double = Math.PI / 4 * D * D
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
-        SolverCancelFlag = False
-        SolverError = SolverErrorEnum.NO_ERRORS
+        StartBehindTheGate()
         ErrorTrap = True                                  ' as StartSolver sets it: a trapped error shows a message box
     End Sub
 

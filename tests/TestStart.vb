@@ -1,0 +1,18 @@
+''' <summary>
+''' What every test class does first: the program set up as its start does, but with EXE_Mode
+''' False, so that the test's own runs begin behind the demo gate; the main windows made once.
+''' </summary>
+Friend Module TestStart
+
+    Friend Sub StartBehindTheGate()
+        EXE_Mode = False
+        SetVersionInfo()
+        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
+        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
+        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        SolverCancelFlag = False
+        SolverError = SolverErrorEnum.NO_ERRORS    ' as StartSolver clears it before a run
+        ErrorTrap = False
+    End Sub
+
+End Module
