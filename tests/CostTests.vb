@@ -96,24 +96,7 @@ Public Class CostTests
         OpenCopy("Valve Line.fth")
         ConnectCostDatabase("PIPE,Steel,4,12,6,US Dollars,feet", "PIPE,Steel,5,15,8,US Dollars,feet",
                             "PIPE,Steel,6,20,10,US Dollars,feet", "PIPE,Steel,8,25,10,US Dollars,feet")
-        Dim Range As New PipeSizeRange_Cls With {.Name = "Steel range", .Material = "Steel"}
-        Range.DiscreteSizeList = {New DiscreteSize, New DiscreteSize With {.MSize = "8", .TrueDiameter = 8 / 12.0F},
-            New DiscreteSize With {.MSize = "4", .TrueDiameter = 4 / 12.0F}, New DiscreteSize With {.MSize = "6", .TrueDiameter = 6 / 12.0F},
-            New DiscreteSize With {.MSize = "5", .TrueDiameter = 5 / 12.0F}}
-        Range.NumDiscreteSizes = 4
-        PipeSizeRange = {Nothing, Range}
-        NumberOfProjectPipeSizeRanges = 1
-        Dim SetIndex As Integer = PipeConstraints.CreateConstraintSet("Velocity limit")
-        PipeConstraints.ConstraintSet(SetIndex).AddConstraintParam(DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL, "Velocity Maximum", 15, "feet/sec")
-        With PipeObj(1)
-            .OptimizeFlag = 2
-            .PipeSizeRangeName = "Steel range"
-            .NumConstraints = 1
-            .ConstraintName = {"", "Velocity limit"}
-        End With
-        APSEnabled = True
-        OptimizationData.OptimizeLevel = OptimizationLevelEnum.OptimizationLevelSpreadsheet
-        OptimizationData.Method = OptimizationMethodEnum.OptimizationMethodModernPenalty
+        ModesTests.SizePipe1(New PipeSizeRange_Cls With {.Name = "Steel range", .Material = "Steel"})
         OptimizationData.ObjectiveCategory = optobjCategoryEnum.optobjCatMonetary
         OptimizationData.ObjectiveCostType = {optobjCostTypeEnum.optobjCostTypeNone, optobjCostTypeEnum.optobjCostTypeMaterial, optobjCostTypeEnum.optobjCostTypeInstallation}
         OptimizationData.NumObjectiveCostTypes = 2
@@ -127,11 +110,7 @@ Public Class CostTests
             Assert.Equal(3000.0, CalcInitalCostOnly(), 1)
             Assert.Equal(3000.0F, PipeObj(1).CostTypeAmount(0), 1)
         Finally
-            APSEnabled = False
-            OptimizationData = New OptimizationData_Cls
-            PipeConstraints.ClearAllSets()
-            NumberOfProjectPipeSizeRanges = 0
-            OptimizationUse = OptimizationUseEnum.OptimizationUseNone
+            ModesTests.EndSizing()
             ResetCosts()
         End Try
     End Sub

@@ -223,25 +223,8 @@ Public Class ModesTests
         OpenNamedBuildFile(False, ErrorText)
         Assert.Equal("", ErrorText)
 
-        Dim Range As New PipeSizeRange_Cls With {.Name = "Steel"}
-        Range.DiscreteSizeList = {New DiscreteSize, New DiscreteSize With {.MSize = "8", .TrueDiameter = 8 / 12.0F},
-            New DiscreteSize With {.MSize = "4", .TrueDiameter = 4 / 12.0F}, New DiscreteSize With {.MSize = "6", .TrueDiameter = 6 / 12.0F},
-            New DiscreteSize With {.MSize = "5", .TrueDiameter = 5 / 12.0F}}
-        Range.NumDiscreteSizes = 4
-        PipeSizeRange = {Nothing, Range}
-        NumberOfProjectPipeSizeRanges = 1
-        Dim SetIndex As Integer = PipeConstraints.CreateConstraintSet("Velocity limit")
-        PipeConstraints.ConstraintSet(SetIndex).AddConstraintParam(DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL, "Velocity Maximum", 15, "feet/sec")
-        With PipeObj(1)
-            .Diameter = 3    ' the 3 in start is no size of the range and breaks the maximum (45.4 ft/s)
-            .OptimizeFlag = 2
-            .PipeSizeRangeName = "Steel"
-            .NumConstraints = 1
-            .ConstraintName = {"", "Velocity limit"}
-        End With
-        APSEnabled = True
-        OptimizationData.OptimizeLevel = OptimizationLevelEnum.OptimizationLevelSpreadsheet
-        OptimizationData.Method = OptimizationMethodEnum.OptimizationMethodModernPenalty
+        SizePipe1(New PipeSizeRange_Cls With {.Name = "Steel"})
+        PipeObj(1).Diameter = 3    ' the 3 in start is no size of the range and breaks the maximum (45.4 ft/s)
         OptimizationData.ObjectiveCategory = optobjCategoryEnum.optobjCatEngineering
         OptimizationData.ObjectiveCostType = {optobjCostTypeEnum.optobjCostTypeNone, optobjCostTypeEnum.optobjCostTypeFlowVolume}
         OptimizationData.NumObjectiveCostTypes = 1
@@ -267,12 +250,38 @@ Public Class ModesTests
             End With
             Assert.Equal(11.347, CellValue(FORMOutput.GRD_PipeConstraints, 1, "Actual"), 3)
         Finally
-            APSEnabled = False
-            OptimizationData = New OptimizationData_Cls
-            PipeConstraints.ClearAllSets()
-            NumberOfProjectPipeSizeRanges = 0
-            OptimizationUse = OptimizationUseEnum.OptimizationUseNone
+            EndSizing()
         End Try
+    End Sub
+
+    ''' <summary>Sizes Pipe 1 over the 4, 5, 6 and 8 in sizes of Range under a 15 ft/s velocity maximum, by the discrete search (APSEnabled).</summary>
+    Friend Shared Sub SizePipe1(Range As PipeSizeRange_Cls)
+        Range.DiscreteSizeList = {New DiscreteSize, New DiscreteSize With {.MSize = "8", .TrueDiameter = 8 / 12.0F},
+            New DiscreteSize With {.MSize = "4", .TrueDiameter = 4 / 12.0F}, New DiscreteSize With {.MSize = "6", .TrueDiameter = 6 / 12.0F},
+            New DiscreteSize With {.MSize = "5", .TrueDiameter = 5 / 12.0F}}
+        Range.NumDiscreteSizes = 4
+        PipeSizeRange = {Nothing, Range}
+        NumberOfProjectPipeSizeRanges = 1
+        Dim SetIndex As Integer = PipeConstraints.CreateConstraintSet("Velocity limit")
+        PipeConstraints.ConstraintSet(SetIndex).AddConstraintParam(DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL, "Velocity Maximum", 15, "feet/sec")
+        With PipeObj(1)
+            .OptimizeFlag = 2
+            .PipeSizeRangeName = Range.Name
+            .NumConstraints = 1
+            .ConstraintName = {"", "Velocity limit"}
+        End With
+        APSEnabled = True
+        OptimizationData.OptimizeLevel = OptimizationLevelEnum.OptimizationLevelSpreadsheet
+        OptimizationData.Method = OptimizationMethodEnum.OptimizationMethodModernPenalty
+    End Sub
+
+    ''' <summary>Puts the sizing settings back as they were before SizePipe1.</summary>
+    Friend Shared Sub EndSizing()
+        APSEnabled = False
+        OptimizationData = New OptimizationData_Cls
+        PipeConstraints.ClearAllSets()
+        NumberOfProjectPipeSizeRanges = 0
+        OptimizationUse = OptimizationUseEnum.OptimizationUseNone
     End Sub
 
 End Class
