@@ -2,7 +2,8 @@
 ''' A custom component of the model's component library (an item of ComponentData.CustomJctObj):
 ''' a junction's data saved under a name, to be given to junctions of its type. JctData is the
 ''' junction record (JunctionCommon.BuildData with CustomJctDataOnly); the raw data sets the
-''' component names (pump curves, …) travel with it, 1-based.
+''' component names (pump curves, …) travel with it, 1-based. The library is kept in the model
+''' file (CUSTOM records, BuildData).
 ''' </summary>
 Partial Friend Class CustomJct
 
@@ -49,6 +50,44 @@ Partial Friend Class CustomJct
             Return GetRawData(Config)
         End Get
     End Property
+
+    ''' <summary>
+    ''' The CUSTOM record of the model file: JctType, CustomName, DBSourceNum, NumRawDataSets, per
+    ''' slot its RefKey ("" for an empty slot) and data set (RawDataSet.BuildDataSetData), then
+    ''' JctData to the end of the record.
+    ''' </summary>
+    Friend Function BuildData() As String
+        Dim SB As New System.Text.StringBuilder
+        SB.Append(CDecimalWrite(ToSTR(JctType)))
+        SB.Append("," & RemoveFluidComma(CustomName, "", True))
+        SB.Append("," & CDecimalWrite(ToSTR(DBSourceNum)))
+        SB.Append("," & CDecimalWrite(ToSTR(NumRawDataSets)))
+        For k As Integer = 1 To NumRawDataSets
+            Dim DataSet As RawDataSet = If(GetRawData(k), New RawDataSet)
+            SB.Append("," & RemoveFluidComma(DataSet.RefKey, "", True) & "," & DataSet.BuildDataSetData(True))
+        Next
+        SB.Append("," & JctData)
+        Return SB.ToString
+    End Function
+
+    ''' <summary>Reads the record BuildData writes; ErrFlag is not 0 when a field is missing or malformed.</summary>
+    Friend Sub ParseData(ByVal DataString As String, ByRef ErrFlag As Integer)
+        Dim IPos As Integer = 1, E As Integer, NumSets As Integer
+        Dim Sep As GlobalDeclarations.sepTypeEnum = GlobalDeclarations.sepTypeEnum.SepTypeComma
+        Dim Text As String = ""
+        GetIntegerData(DataString, IPos, Sep, JctType, E) : ErrFlag = ErrFlag Or E
+        GetStringData(DataString, IPos, Sep, Text, E) : ErrFlag = ErrFlag Or E
+        CustomName = AddFluidComma(Text, True)
+        GetIntegerData(DataString, IPos, Sep, DBSourceNum, E) : ErrFlag = ErrFlag Or E
+        GetIntegerData(DataString, IPos, Sep, NumSets, E) : ErrFlag = ErrFlag Or E
+        For k As Integer = 1 To NumSets
+            GetStringData(DataString, IPos, Sep, Text, E) : ErrFlag = ErrFlag Or E
+            Dim DataSet As New RawDataSet With {.RefKey = AddFluidComma(Text, True)}
+            DataSet.ParseDataSetData(DataString, IPos)
+            If DataSet.RefKey.Length > 0 Then SetRawData(k, DataSet)
+        Next
+        If IPos > DataString.Length Then ErrFlag = ErrFlag Or 1 Else JctData = DataString.Substring(IPos - 1)
+    End Sub
 
     ''' <summary>
     ''' Makes the component's data ready to be given to a junction: its raw data sets become the

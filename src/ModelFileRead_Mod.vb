@@ -320,6 +320,8 @@ Partial Friend Module ModelFileRead_Mod
     '   PIPE,…           one pipe, Pipe_Cls.BuildData's record, in PipeObj order
     '   JUNCTION,…       one junction, JunctionCommon.BuildData's record with the type's own
     '                    record at its end, in JctObj order
+    '   CUSTOM,…         one component of the model component library, CustomJct.BuildData's
+    '                    record, in CustomJctObj order
     Private Const ModelFileHeader As String = "MODEL FILE"
     Private Const ModelFileVersion As Integer = 1
 
@@ -399,6 +401,11 @@ Partial Friend Module ModelFileRead_Mod
                         MaxPipeIndex += 1
                         PipeObj(MaxPipeIndex) = New Pipe_Cls
                         PipeObj(MaxPipeIndex).ParseData(Record, ErrFlag)
+                    Case "CUSTOM"
+                        NumCustomJcts += 1
+                        ReDim Preserve CustomJctObj(NumCustomJcts)
+                        CustomJctObj(NumCustomJcts) = New CustomJct
+                        CustomJctObj(NumCustomJcts).ParseData(Record, ErrFlag)
                     Case "ARCHIVE"
                         ScenarioMgr.ActiveScenario.OutputArchive.Add(Record)
                     Case "JUNCTION"
@@ -465,6 +472,9 @@ Partial Friend Module ModelFileRead_Mod
         For i As Integer = 1 To MaxJctIndex
             Lines.Add("JUNCTION," & JctObj(i).BuildData())
         Next
+        For i As Integer = 1 To NumCustomJcts
+            If CustomJctObj(i) IsNot Nothing Then Lines.Add("CUSTOM," & CustomJctObj(i).BuildData())
+        Next
         Lines.Add(AnalysisSetup.MiscDataRecordKind & "," & AnalysisSetup.BuildMiscDataRecord())
         Lines.AddRange(BuildDesignRequirementRecords())
         If KeepOutput Then
@@ -489,8 +499,8 @@ Partial Friend Module ModelFileRead_Mod
 
     ''' <summary>
     ''' Empties the model: no pipes or junctions, default system and solution data with one
-    ''' default project fluid, no groups, the base scenario only, no design requirement sets, no
-    ''' NFPA group and no results. The project's name is kept.
+    ''' default project fluid, no groups, the base scenario only, no design requirement sets, an
+    ''' empty component library, no NFPA group and no results. The project's name is kept.
     ''' </summary>
     Friend Sub ClearModelData()
         MaxPipeIndex = 0
@@ -505,6 +515,8 @@ Partial Friend Module ModelFileRead_Mod
         WkspGroups = New GroupManager
         ScenarioMgr = New ScenarioManager
         ClearDesignRequirementSets()
+        NumCustomJcts = 0
+        CustomJctObj = New CustomJct() {Nothing}
         OutputData.NFPAGroupName = ""
         OutputData.IsThereOutput = False
         SetComponentTypeLists()

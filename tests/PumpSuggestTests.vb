@@ -80,6 +80,15 @@ Public Class PumpSuggestTests
         AddLibraryPump("Close Pump", Through + 0.03 * H, 0)
         AddLibraryPump("High Pump", Through + 0.08 * H, 0)
         AddLibraryPump("Short Pump", Through, 0.9 * Q)
+        ' The library and the results are saved with the model and read back on Open.
+        ProjectPathName = IO.Path.ChangeExtension(ProjectPathName, ".saved.fth")
+        Assert.True(SaveBuildFile(0, 0, True, False, True, ProjectPathName))
+        NumCustomJcts = 0
+        Dim ErrorText As String = ""
+        Using Dialogs As New DialogWatcher
+            Assert.True(OpenNamedBuildFile(False, ErrorText), ErrorText)
+        End Using
+        Assert.Equal(3, NumCustomJcts)
         Assert.Equal({"Operating point: " & FormattedNumber(Q, Q, Q, -1) & " gal/min, " & FormattedNumber(H, H, H, -1) & " feet", "Close Pump"}, OpenFromMenu())
     End Sub
 
