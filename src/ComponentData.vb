@@ -240,7 +240,7 @@ Friend Module ComponentData
             Next
             Dim ErrFlag As Integer
             Jct.JctIndex = JctIndexes(j)
-            Jct.ParseData(Comp.JctData, ErrFlag)
+            Jct.ParseData(Comp.JctData, ErrFlag, True)
             If KeepConnections Then
                 Jct.Number = Number
                 Jct.Name = Name
@@ -251,6 +251,7 @@ Friend Module ComponentData
                     Jct.PipeNumber(k) = Pipes(k)
                 Next
             End If
+            If Not CustomIsTemporary Then Jct.CustomName = Comp.CustomName
             For k As Integer = 1 To Comp.NumRawDataSets
                 If Comp.IsThereRawData(k) Then SetRawData(Comp.GetRawData(k), 1)
             Next

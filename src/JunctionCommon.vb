@@ -215,8 +215,9 @@ Partial Friend Class JunctionCommon
     ''' Reads the record BuildData writes (with the name). JctIndex must be set first, and the
     ''' junction must already stand in JctObj at that index, because the type's reader reads and
     ''' writes the junction there. ErrFlag is not 0 when a field is missing or malformed.
+    ''' CustomOnly reads a record written with CustomJctDataOnly (a library component's JctData).
     ''' </summary>
-    Friend Sub ParseData(ByVal DataString As String, ByRef ErrFlag As Integer)
+    Friend Sub ParseData(ByVal DataString As String, ByRef ErrFlag As Integer, Optional ByVal CustomOnly As Boolean = False)
         Dim IPos As Integer = 1
         Dim Sep As Integer = GlobalDeclarations.sepTypeEnum.SepTypeComma
         Dim FieldErr As Integer
@@ -224,7 +225,6 @@ Partial Friend Class JunctionCommon
         Dim NewJctType As Integer
         Dim NumPipes As Integer
         Dim DataVersion As Integer
-        Dim CustomOnly As Boolean = False
 
         ErrFlag = 0
         GetIntegerData(DataString, IPos, Sep, Number, FieldErr) : ErrFlag = ErrFlag Or FieldErr
@@ -413,7 +413,7 @@ Partial Friend Class JunctionCommon
             Pipes(k) = PipeNumber(k) : Indexes(k) = PipeIndex(k)
         Next
         Dim ErrFlag As Integer
-        ParseData(Custom.JctData, ErrFlag)
+        ParseData(Custom.JctData, ErrFlag, True)
         Number = KeepNumber : Name = KeepName : JctIndex = KeepIndex
         Elevation = KeepElevation : ElevationUnits = KeepElevationUnits
         ThisIsATempObj = KeepTemp

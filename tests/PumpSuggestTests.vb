@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Tools > Pump Suggestion on the pump line of tests/data (tanks at 100 and 150 ft, a pump with head
 ''' curve 150 - 5E-05 Q² in feet and gal/min) run behind the demo gate: the library pumps whose curve
-''' passes through the pump's operating point, and the refusal without results.
+''' passes through the pump's operating point (with the library saved and read back with the model), a
+''' library pump given to the junction, and the refusal without results.
 ''' </summary>
 Public Class PumpSuggestTests
 
@@ -90,6 +91,18 @@ Public Class PumpSuggestTests
         End Using
         Assert.Equal(3, NumCustomJcts)
         Assert.Equal({"Operating point: " & FormattedNumber(Q, Q, Q, -1) & " gal/min, " & FormattedNumber(H, H, H, -1) & " feet", "Close Pump"}, OpenFromMenu())
+    End Sub
+
+    <Fact>
+    Public Sub LibraryPump_GivenToTheJunctionChangesItsCurveAndKeepsItsOtherData()
+        ProjectPathName = IO.Path.Combine(IO.Path.GetDirectoryName(ProjectPathName), "Pump Suggestion.fth")
+        IO.File.Copy(IO.Path.Combine(Data, "Pump Suggestion.fth"), ProjectPathName, True)
+        Dim ErrorText As String = ""
+        Assert.True(OpenNamedBuildFile(False, ErrorText), ErrorText)
+        Dim Before As String = JctObj(PumpIndex).BuildData()
+        UpdateCustomJcts(GetCustomCompIndex("Close Pump"), 1, {0, PumpIndex}, False, True)
+        ' The library record leaves out the optimisation flag and cost description: read as a full record, the fields after them slid.
+        Assert.Equal(Before.Replace(",3,150,", ",3,152.111,").Replace(",None,,0,0,0", ",None,Close Pump,0,0,0"), JctObj(PumpIndex).BuildData())
     End Sub
 
     <Fact>
