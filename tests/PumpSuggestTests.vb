@@ -10,11 +10,7 @@ Public Class PumpSuggestTests
     Private Const PumpIndex As Integer = 2
 
     Sub New()
-        EXE_Mode = False
-        SetVersionInfo()
-        If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
-        If FORMMenus Is Nothing Then FORMMenus = New Menus_Form
-        If FORMWorkspace Is Nothing Then FORMWorkspace = New Workspace_Form
+        StartBehindTheGate()
         If FORMOutput Is Nothing Then FORMOutput = New Output_Form
         Dim Folder As String = IO.Path.Combine(IO.Path.GetTempPath(), "pump-suggest-tests")
         IO.Directory.CreateDirectory(Folder)
