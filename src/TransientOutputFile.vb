@@ -472,58 +472,30 @@ Friend Class TransientOutputFile
         Next
 
         ' Summary tables
-        Dim Rows() As Integer
-        Dim NumRows As Integer
         If Not TanksOnly Then
-            Rows = SummaryRows(TransObjTypeEnum.TransObjTypePump)
-            NumRows = Rows.Length - 1
-            If NumRows > 0 Then
-                Dim SumVals(NumRows) As Double
-                Dim ViscDataExist As Boolean = False
-                For Id = 1 To LastId(PumpSumOutputParams, 55)
-                    Dim OutType As pumpsumOutputEnum = CType(Id, pumpsumOutputEnum)
-                    If FillArray(SumVals, Sub() SolveMod.GetPumpSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, ViscDataExist, False, -1, False)) Then
-                        StoreRows(Values, TransObjTypeEnum.TransObjTypePump, Id, SumVals, NumRows)
-                    End If
-                Next
-            End If
-
-            Rows = SummaryRows(TransObjTypeEnum.TransObjTypeValve)
-            NumRows = Rows.Length - 1
-            If NumRows > 0 Then
-                Dim SumVals(NumRows) As Double
-                For Id = 1 To LastId(ValveSumOutputParams, 26)
-                    Dim OutType As Integer = Id
-                    If FillArray(SumVals, Sub() SolveMod.GetValveSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False)) Then
-                        StoreRows(Values, TransObjTypeEnum.TransObjTypeValve, Id, SumVals, NumRows)
-                    End If
-                Next
-            End If
-
-            Rows = SummaryRows(TransObjTypeEnum.TransObjTypeHex)
-            NumRows = Rows.Length - 1
-            If NumRows > 0 Then
-                Dim SumVals(NumRows) As Double
-                For Id = 1 To LastId(HexSumOutputParams, 22)
-                    Dim OutType As Integer = Id
-                    If FillArray(SumVals, Sub() SolveMod.GetHexSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False)) Then
-                        StoreRows(Values, TransObjTypeEnum.TransObjTypeHex, Id, SumVals, NumRows)
-                    End If
-                Next
-            End If
+            Dim ViscDataExist As Boolean = False
+            StoreSummaryTable(Values, TransObjTypeEnum.TransObjTypePump, LastId(PumpSumOutputParams, 55),
+                Sub(Rows, NumRows, SumVals, OutType) SolveMod.GetPumpSumOutputVars(NumRows, Rows, SumVals, CType(OutType, pumpsumOutputEnum), NoUnits, AllObjects, ViscDataExist, False, -1, False))
+            StoreSummaryTable(Values, TransObjTypeEnum.TransObjTypeValve, LastId(ValveSumOutputParams, 26),
+                Sub(Rows, NumRows, SumVals, OutType) SolveMod.GetValveSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False))
+            StoreSummaryTable(Values, TransObjTypeEnum.TransObjTypeHex, LastId(HexSumOutputParams, 22),
+                Sub(Rows, NumRows, SumVals, OutType) SolveMod.GetHexSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False))
         End If
+        StoreSummaryTable(Values, TransObjTypeEnum.TransObjTypeTank, LastId(TankSumOutputParams, 16),
+            Sub(Rows, NumRows, SumVals, OutType) SolveMod.GetTankSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False))
+    End Sub
 
-        Rows = SummaryRows(TransObjTypeEnum.TransObjTypeTank)
-        NumRows = Rows.Length - 1
-        If NumRows > 0 Then
-            Dim SumVals(NumRows) As Double
-            For Id = 1 To LastId(TankSumOutputParams, 16)
-                Dim OutType As Integer = Id
-                If FillArray(SumVals, Sub() SolveMod.GetTankSumOutputVars(NumRows, Rows, SumVals, OutType, NoUnits, AllObjects, False, -1, False)) Then
-                    StoreRows(Values, TransObjTypeEnum.TransObjTypeTank, Id, SumVals, NumRows)
-                End If
-            Next
-        End If
+    ''' <summary>Keeps summary table ObjType (ids 1 to LastIdValue) of the objects it lists; Read(Rows, NumRows, Values, Id) is the table's reader.</summary>
+    Private Sub StoreSummaryTable(ByVal Values As Dictionary(Of Long, Double), ByVal ObjType As TransObjTypeEnum, ByVal LastIdValue As Integer,
+                                  ByVal Read As Action(Of Integer(), Integer, Double(), Integer))
+        Dim Rows() As Integer = SummaryRows(ObjType)
+        Dim NumRows As Integer = Rows.Length - 1
+        If NumRows <= 0 Then Exit Sub
+        Dim SumVals(NumRows) As Double
+        For Id As Integer = 1 To LastIdValue
+            Dim OutType As Integer = Id
+            If FillArray(SumVals, Sub() Read(Rows, NumRows, SumVals, OutType)) Then StoreRows(Values, ObjType, Id, SumVals, NumRows)
+        Next
     End Sub
 
     ''' <summary>The highest id of an output parameter table (its upper bound), or Default before the tables are set up.</summary>
