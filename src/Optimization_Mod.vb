@@ -640,22 +640,36 @@ Friend Module Optimization_Mod
                         mvarObjective += P.LengthTotalFeet * UniquePipeSet.Pipe(CostingUniquePipe(mvarDVPipe(k))).UnitCost(OptimizationData.ObjectiveCostType(c))
                 End Select
             Next c
-            Dim V As Double = If(A > 0, Math.Abs(P.OutputFlowPipe) / (A * P.rho), 0)
-            For n As Integer = 1 To P.NumConstraints
-                Dim SetIndex As Integer = PipeConstraints.GetConstraintSetIndex(P.ConstraintName(n))
-                If SetIndex < 1 Then Continue For
-                Dim CSet As DesignRequirement = PipeConstraints.ConstraintSet(SetIndex)
-                For j As Integer = 1 To CSet.NumConstraintParams
-                    Dim Limit As Double = CSet.ConstraintValue(j) * Convert_To_FPS(CSet.ConstraintUnits(j))
-                    If Limit <= 0 Then Continue For
-                    Select Case PipeConstraints.ConstraintType(CSet.ConstraintType(j))
-                        Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL : mvarMaxConstraint = Math.Max(mvarMaxConstraint, (V - Limit) / Limit)
-                        Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MIN_VEL_OVERALL : mvarMaxConstraint = Math.Max(mvarMaxConstraint, (Limit - V) / Limit)
-                    End Select
-                Next j
-            Next n
+            Dim V As Double = SolvedVelocityFPS(P)
+            For Each Req In RequirementsOf(P)
+                Dim CSet As DesignRequirement = Req.Item1, j As Integer = Req.Item2
+                Dim Limit As Double = CSet.ConstraintValue(j) * Convert_To_FPS(CSet.ConstraintUnits(j))
+                If Limit <= 0 Then Continue For
+                Select Case PipeConstraints.ConstraintType(CSet.ConstraintType(j))
+                    Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL : mvarMaxConstraint = Math.Max(mvarMaxConstraint, (V - Limit) / Limit)
+                    Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MIN_VEL_OVERALL : mvarMaxConstraint = Math.Max(mvarMaxConstraint, (Limit - V) / Limit)
+                End Select
+            Next
         Next k
     End Sub
+
+    ' Each requirement (its set and its index in the set) of the requirement sets pipe P names.
+    Private Iterator Function RequirementsOf(ByVal P As Pipe_Cls) As IEnumerable(Of Tuple(Of DesignRequirement, Integer))
+        For n As Integer = 1 To P.NumConstraints
+            Dim SetIndex As Integer = PipeConstraints.GetConstraintSetIndex(P.ConstraintName(n))
+            If SetIndex < 1 Then Continue For
+            Dim CSet As DesignRequirement = PipeConstraints.ConstraintSet(SetIndex)
+            For j As Integer = 1 To CSet.NumConstraintParams
+                Yield Tuple.Create(CSet, j)
+            Next j
+        Next n
+    End Function
+
+    ' The solved velocity of pipe P in ft/s (0 for no flow area).
+    Private Function SolvedVelocityFPS(ByVal P As Pipe_Cls) As Double
+        Dim A As Double = P.Area(diaChangeEnum.diaSolverReduced)
+        Return If(A > 0, Math.Abs(P.OutputFlowPipe) / (A * P.rho), 0)
+    End Function
 #End Region
 
 #Region " Goal seek search "
@@ -928,23 +942,18 @@ Friend Module Optimization_Mod
             .TextMatrix(0, 0) = "Pipe" : .TextMatrix(0, 1) = "Name" : .TextMatrix(0, 2) = "Design Requirement" : .TextMatrix(0, 3) = "Actual" : .TextMatrix(0, 4) = "Status"
             For r As Integer = 1 To MaxPipeIndex
                 Dim P As Pipe_Cls = PipeObj(PipeIndexFromRow(r))
-                Dim A As Double = P.Area(diaChangeEnum.diaSolverReduced)
-                Dim V As Double = If(A > 0, Math.Abs(P.OutputFlowPipe) / (A * P.rho), 0)
-                For n As Integer = 1 To P.NumConstraints
-                    Dim SetIndex As Integer = PipeConstraints.GetConstraintSetIndex(P.ConstraintName(n))
-                    If SetIndex < 1 Then Continue For
-                    Dim CSet As DesignRequirement = PipeConstraints.ConstraintSet(SetIndex)
-                    For j As Integer = 1 To CSet.NumConstraintParams
-                        Dim Line As String = ToSTR(P.Number) & vbTab & P.Name & vbTab & PipeConstraints.ConstraintTypeName(CSet.ConstraintType(j)) & " = " & ToSTR(CSet.ConstraintValue(j)) & " " & CSet.ConstraintUnits(j)
-                        Dim Actual As Double = V * Convert_From_FPS(CSet.ConstraintUnits(j))
-                        Select Case PipeConstraints.ConstraintType(CSet.ConstraintType(j))
-                            Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual <= CSet.ConstraintValue(j), "OK", "Violated")
-                            Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MIN_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual >= CSet.ConstraintValue(j), "OK", "Violated")
-                            Case Else : Line &= vbTab & NA & vbTab & NA
-                        End Select
-                        .AddItem(Line)
-                    Next j
-                Next n
+                Dim V As Double = SolvedVelocityFPS(P)
+                For Each Req In RequirementsOf(P)
+                    Dim CSet As DesignRequirement = Req.Item1, j As Integer = Req.Item2
+                    Dim Line As String = ToSTR(P.Number) & vbTab & P.Name & vbTab & PipeConstraints.ConstraintTypeName(CSet.ConstraintType(j)) & " = " & ToSTR(CSet.ConstraintValue(j)) & " " & CSet.ConstraintUnits(j)
+                    Dim Actual As Double = V * Convert_From_FPS(CSet.ConstraintUnits(j))
+                    Select Case PipeConstraints.ConstraintType(CSet.ConstraintType(j))
+                        Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MAX_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual <= CSet.ConstraintValue(j), "OK", "Violated")
+                        Case DesignRequirementMgr.pipeconstEnums.CNPIPE_MIN_VEL_OVERALL : Line &= vbTab & FormatStandard(Actual) & vbTab & If(Actual >= CSet.ConstraintValue(j), "OK", "Violated")
+                        Case Else : Line &= vbTab & NA & vbTab & NA
+                    End Select
+                    .AddItem(Line)
+                Next
             Next r
             .AutoSizeCols()
         End With
