@@ -5,6 +5,10 @@
 Friend Module TestStart
 
     Friend Sub StartBehindTheGate()
+        ' Under Mono, libgdiplus frees fonts and other drawing objects that the finalizer thread
+        ' collects without a lock; let the last test's garbage go now, while nothing draws.
+        GC.Collect()
+        GC.WaitForPendingFinalizers()
         EXE_Mode = False
         SetVersionInfo()
         If FORMMDI Is Nothing Then FORMMDI = New MDI_Form
