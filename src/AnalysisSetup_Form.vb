@@ -1,6 +1,6 @@
 ''' <summary>
 ''' Analysis Setup, opened on one section. The fluid section picks a pipe's fluid from the project
-''' fluids and sets its temperature and pressure: the pipe given to SetFluidPropertiesPipe is
+''' fluids (or keeps its own) and sets its temperature and pressure: the pipe given to SetFluidPropertiesPipe is
 ''' changed only when the user presses OK (DialogResult OK); Cancel leaves it as it was.
 ''' </summary>
 Friend Class AnalysisSetup_Form
@@ -90,6 +90,8 @@ Friend Class AnalysisSetup_Form
                 End If
                 If Selected < 0 And .ProjectFluid(I).FluidName = FluidPipe.FluidName Then Selected = I - 1
             Next I
+            ' A fluid that is not a project fluid (a group's own) is listed after them.
+            If Selected < 0 And Not EmptyString(FluidPipe.FluidName) Then Selected = CMB_Fluid.Items.Add(FluidPipe.FluidName)
         End With
         If Selected < 0 And CMB_Fluid.Items.Count > 0 Then Selected = 0
         CMB_Fluid.SelectedIndex = Selected
@@ -124,9 +126,11 @@ Friend Class AnalysisSetup_Form
         End If
 
         With FluidPipe
-            .FluidIndex = FluidIdx
-            .FluidName = ComponentData.SystemData.ProjectFluid(FluidIdx).FluidName
-            .FluidType = ComponentData.SystemData.ProjectFluid(FluidIdx).FluidType
+            If FluidIdx <= ComponentData.SystemData.NumberOfProjectFluids Then
+                .FluidIndex = FluidIdx
+                .FluidName = ComponentData.SystemData.ProjectFluid(FluidIdx).FluidName
+                .FluidType = ComponentData.SystemData.ProjectFluid(FluidIdx).FluidType
+            End If
             .FluidTemperature = CSng(TXT_Temperature.Text)
             .FluidTemperatureUnits = CStr(CMB_TemperatureUnits.SelectedItem)
             .FluidPressure = CSng(TXT_Pressure.Text)

@@ -166,6 +166,12 @@ Partial Friend Class Group_Cls
         End Get
     End Property
 
+    Friend ReadOnly Property JctTag(ByVal Index As Integer) As Integer
+        Get
+            Return mvarJctTags(Index)
+        End Get
+    End Property
+
     ''' <summary>Index in PipeObj of the group's pipe Index (0 when the pipe no longer exists).</summary>
     Friend ReadOnly Property PipeIndex(ByVal Index As Integer) As Integer
         Get

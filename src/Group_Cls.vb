@@ -45,6 +45,11 @@ Friend Class Group_Cls
             TemperatureUnits = .TemperatureUnits
             Pressure = .Pressure
             PressureUnits = .PressureUnits
+            mvarPipeTags = New List(Of Integer)(.mvarPipeTags)
+            mvarPipeIndexes = New List(Of Integer)(.mvarPipeIndexes)
+            mvarJctTags = New List(Of Integer)(.mvarJctTags)
+            mvarJctIndexes = New List(Of Integer)(.mvarJctIndexes)
+            SubGroups = New List(Of String)(.SubGroups)
         End With
     End Sub
 

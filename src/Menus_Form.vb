@@ -143,6 +143,8 @@ Friend Class Menus_Form
             AddHandler .BTN_OK.Click, Sub() Host.Close()
             AddHandler .BTN_Cancel.Click, Sub() Host.Close()
         End With
+        ' Mono's ShowDialog disables every other open Form, the window inside the page too.
+        AddHandler Host.Shown, Sub() Page.FluidGroupForm.Enabled = True
         Host.ShowDialog(FORMMDI)
     End Sub
 

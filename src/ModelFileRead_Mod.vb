@@ -674,7 +674,9 @@ Partial Friend Module ModelFileRead_Mod
 
     ''' <summary>
     ''' GROUP record: GroupName, GroupType, Apply, Fluidname, FluidType, Temperature,
-    ''' TemperatureUnits, Pressure, PressureUnits.
+    ''' TemperatureUnits, Pressure, PressureUnits, the number of member pipes and their numbers,
+    ''' the number of member junctions and their numbers (a record without the members reads as
+    ''' a group without members).
     ''' </summary>
     Private Function BuildGroupRecord(ByVal Group As Group_Cls) As String
         Dim SB As New System.Text.StringBuilder
@@ -688,6 +690,14 @@ Partial Friend Module ModelFileRead_Mod
             SB.Append("," & .TemperatureUnits.Trim)
             SB.Append("," & CDecimalWrite(ToSTR(.Pressure)))
             SB.Append("," & .PressureUnits.Trim)
+            SB.Append("," & CDecimalWrite(ToSTR(.NumPipes)))
+            For k As Integer = 1 To .NumPipes
+                SB.Append("," & CDecimalWrite(ToSTR(.PipeTag(k))))
+            Next
+            SB.Append("," & CDecimalWrite(ToSTR(.NumJcts)))
+            For k As Integer = 1 To .NumJcts
+                SB.Append("," & CDecimalWrite(ToSTR(.JctTag(k))))
+            Next
         End With
         Return SB.ToString
     End Function
@@ -711,6 +721,15 @@ Partial Friend Module ModelFileRead_Mod
             GetStringData(DataString, IPos, Sep, .TemperatureUnits, E, True) : ErrFlag = ErrFlag Or E
             GetSingleData(DataString, IPos, Sep, .Pressure, E) : ErrFlag = ErrFlag Or E
             GetStringData(DataString, IPos, Sep, .PressureUnits, E, True) : ErrFlag = ErrFlag Or E
+            For Members As Integer = 1 To 2
+                Dim Count As Integer = 0
+                GetIntegerData(DataString, IPos, Sep, Count, E) : If E <> 1 Then ErrFlag = ErrFlag Or E
+                For k As Integer = 1 To Count
+                    Dim Tag As Integer
+                    GetIntegerData(DataString, IPos, Sep, Tag, E) : ErrFlag = ErrFlag Or E
+                    If Members = 1 Then .AddPipeTag(Tag) Else .AddJctTag(Tag)
+                Next
+            Next
         End With
     End Sub
 

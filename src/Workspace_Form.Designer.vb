@@ -38,7 +38,7 @@ Partial Class Workspace_Form
         Me.LVW_Objects.GridLines = True
         Me.LVW_Objects.HideSelection = False
         Me.LVW_Objects.Location = New System.Drawing.Point(0, 0)
-        Me.LVW_Objects.MultiSelect = False
+        Me.LVW_Objects.MultiSelect = True
         Me.LVW_Objects.Name = "LVW_Objects"
         Me.LVW_Objects.Size = New System.Drawing.Size(440, 500)
         Me.LVW_Objects.TabIndex = 1

@@ -36,6 +36,24 @@ Public Class ModelTests
         Assert.Equal(1, WkspGroups.NumGroups)
     End Sub
 
+    ''' <summary>A group keeps its pipes and junctions through Save and Open; the NFPA path follows the pipes read back.</summary>
+    <Fact>
+    Public Sub GroupMembers_SurviveSaveAndOpen()
+        Assert.Equal("", Open(IO.Path.Combine(Examples, "Jet Pump.fth")))
+        WkspGroups(1).AddJctTag(2)
+        Dim Saved As String = IO.Path.Combine(IO.Path.GetTempPath(), "model-group.fth")
+        Assert.True(SaveBuildFile(0, 0, True, False, True, Saved))
+        Assert.Equal("", Open(Saved))
+        Dim PathPipes() As Integer = Nothing
+        Dim NumPathPipes As Integer
+        With WkspGroups(1)
+            .BuildNFPAFlowPipeList(.NumPipes, PathPipes, NumPathPipes)
+            Assert.Equal({1, 2}, PathPipes.Skip(1).Take(NumPathPipes))
+            Assert.Equal(2, .NumPipes)
+            Assert.True(.IsJctInGroup(2))
+        End With
+    End Sub
+
     <Fact>
     Public Sub ModelFile_ReportsAMalformedRecordAndLeavesTheModelEmpty()
         Dim Bad As String = IO.Path.Combine(IO.Path.GetTempPath(), "model-bad.fth")
