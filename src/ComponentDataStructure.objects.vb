@@ -61,8 +61,8 @@ Partial Friend Class SolutionData_Cls
     Friend MaxPressureLimit As Single = -99999.0F
     Friend MinPressureLimit As Single = -99999.0F
     Friend MaxMinPressureLimitUnits As String = "psia"
-    Friend MaxTemperatureLimit As Single
-    Friend MinTemperatureLimit As Single
+    Friend MaxTemperatureLimit As Single = -99999.0F
+    Friend MinTemperatureLimit As Single = -99999.0F
     Friend MaxMinTemperatureLimitUnits As String = "deg. F"
     Friend MaxIterBetweenFlowChangeLowering As Integer = 1000
     Friend UseAutoRelaxWhenFixed As Boolean

@@ -120,11 +120,18 @@ Partial Friend Class General_Info_Form
 
     End Sub
 
-    ' The help system answers the form's HelpRequested event for HelpTopic. Callers with their own
-    ' help (HelpTopic None) add a Click handler to BTN_Help instead.
+    ' BTN_Help raises the form's HelpRequested event, answered below with the page of HelpTopic.
+    ' Callers with their own help (HelpTopic None) add a Click handler to BTN_Help instead.
     Private Sub BTN_Help_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BTN_Help.Click
 
         If HelpTopic <> HelpSource.HelpEnum.None Then OnHelpRequested(New HelpEventArgs(Control.MousePosition))
+
+    End Sub
+
+    Private Sub General_Info_Form_HelpRequested(ByVal eventSender As System.Object, ByVal hlpevent As HelpEventArgs) Handles MyBase.HelpRequested
+
+        If HelpTopic <> HelpSource.HelpEnum.None Then AFTHelp(HelpTopic).OpenHelpFile()
+        hlpevent.Handled = True
 
     End Sub
 

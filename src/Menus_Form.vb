@@ -36,6 +36,10 @@ Friend Class Menus_Form
         ShowOrderForm()
     End Sub
 
+    Private Sub tb_Help_ChangeDemoOption_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_Help_ChangeDemoOption.Click
+        ConfirmDemoForm()
+    End Sub
+
     Private Sub tb_Help_Support_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_Help_Support.Click
         ShowSupportForm()
     End Sub

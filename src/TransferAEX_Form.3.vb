@@ -254,9 +254,7 @@ Partial Friend Class TransferAEX_Form
             Do While Not FluidPropertiesFound And Not CanAdvance ' Find type RATED condition.
                 xmlElement = xmlDoc.GetElementsByTagName("eqRot:centrifugalPump/eqRot:operatingCondition/eqRot:condition/etl:propertyType").Item(StateIndex)
                 If xmlElement Is Nothing Then
-                    ' TempProp is set to 0 so the RATED test below fails and the loop ends through
-                    ' CanAdvance.
-                    TempProp = 0 ' This is not the one we want, exit the loop
+                    TempProp = "" ' no RATED condition: the test below fails and CanAdvance ends the loop
                     CanAdvance = True
                     ValueColor = Drawing.Color.Red
                     LBL_RatedCapacityData.Text = "Unspecified"

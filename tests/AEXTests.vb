@@ -128,4 +128,20 @@ Public Class AEXTests
         Import.Close()
     End Sub
 
+    <Fact>
+    Public Sub Import_RefusesAnXmlFileThatIsNotADatasheet()
+        Dim Path As String = IO.Path.Combine(WorkDir, "not-a-datasheet.xml")
+        IO.File.WriteAllText(Path, "<notes><note>pump room</note></notes>")
+        Dim Pump As Integer = OpenPumpLine(False)
+        Dim Name As String = JctObj(Pump).Name
+        Dim Import As TransferAEX_Form = ImportWindow(Path)
+        Assert.Equal("Unspecified", Import.LBL_RatedCapacityData.Text)
+        Using Dialogs As New DialogWatcher
+            Import.BTN_OK.PerformClick()
+            Assert.Contains("AEX Import was Cancelled", Assert.Single(Dialogs.Shown))
+        End Using
+        Assert.Equal(Name, JctObj(Pump).Name)
+        Import.Close()
+    End Sub
+
 End Class

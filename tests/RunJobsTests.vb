@@ -96,7 +96,7 @@ Public Class RunJobsTests
     End Sub
 
     <Fact>
-    Public Sub ResultsAsInitialGuesses_CopiesTheRunsFlowsAndPressures()
+    Public Sub ResultsAsInitialGuesses_CopiesTheRunsFlowsPressuresAndTemperatures()
         OpenAndRun("Two Tanks.fth")
         OutputData.SaveModel = 0
         ParameterData.FlowType = FlowTypeEnum.Mass
@@ -106,6 +106,10 @@ Public Class RunJobsTests
         Assert.Equal(CSng(PipeObj(1).OutputFlowPipe), PipeObj(1).InitialFlow, 2)
         Assert.Equal("psia", JctObj(2).InitialPressureUnits)
         Assert.Equal(CSng(JctObj(2).OutputPressureStag), JctObj(2).InitialPressure, 3)
+        For j As Integer = 1 To MaxJctIndex
+            Assert.Equal("deg. F", JctObj(j).InitialTemperatureUnits)
+            Assert.Equal(70.0F, JctObj(j).InitialTemperature, 3)       ' the fluid's, heat transfer off
+        Next
     End Sub
 
     <Fact>
