@@ -19,7 +19,7 @@ Friend Class CheckList_UC
         LBL_Title.SetBounds(8, 8, 180, 18)
         Controls.Add(LBL_Title)
         For i As Integer = 0 To ItemText.Length - 1
-            CHK_Item(i) = New CheckBox With {.Text = ItemText(i), .AutoCheck = False}
+            CHK_Item(i) = New CheckBox With {.Text = ItemText(i), .AutoCheck = False, .AutoSize = True}
             CHK_Item(i).SetBounds(12, 34 + 26 * i, 180, 22)
             Controls.Add(CHK_Item(i))
         Next

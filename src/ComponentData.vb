@@ -412,14 +412,14 @@ Friend Module ComponentData
     End Enum
 
     ''' <summary>
-    ''' Pipe pressure codes. As MaxMinPipePress ranges: p1/p2 the stagnation pressure at the inlet
+    ''' Pipe pressure codes. As MaxMinPipePress ranges: p1/p2 the static pressure at the inlet
     ''' and outlet, pPMAX/pPMIN the highest and lowest along the pipe. As pipe output parameter IDs
     ''' (openOutputParameters): pP1 the inlet HGL, pP1a the inlet stagnation pressure, pDP the
     ''' total pressure drop.
     ''' </summary>
     Friend Enum PipeParamNum
-        p1 = 3
-        p2 = 4
+        p1 = 1
+        p2 = 2
         pPMAX = 5
         pPMIN = 6
         pP1a = 11

@@ -30,13 +30,15 @@ Partial Friend Class MDI_Form
     Friend SlurryModulesAccess As slurrymodulesAccessEnum = slurrymodulesAccessEnum.slurrymodulesDisable
 
     ''' <summary>
-    ''' Starts an empty model: no project file, no pipes or junctions, default system data, and
-    ''' an empty workspace.
+    ''' Starts an empty model: no project file, no pipes or junctions, default system data, an
+    ''' empty workspace, and no results (the output window and the windows built from it are
+    ''' cleared and closed).
     ''' </summary>
     Public Sub MNU_FileNew()
         ProjectName = "Untitled"
         ProjectPathName = ""
         ClearModelData()
+        ClearOutputWindows(True, True, False, False, False)
         FORMWorkspace.DiagramWS.AFTClear()
         FORMWorkspace.FillObjectList()
         Me.Text = AppNameVer

@@ -1054,13 +1054,14 @@ Partial Module Output_Mod
 
     ''' <summary>
     ''' Gives the controls of every page of a tab control the border Style (0 none, 1 single line,
-    ''' 2 or more sunken), so the tables sit flush in their pages.
+    ''' 2 or more sunken), so the tables sit flush in their pages. A list is set only when its
+    ''' style differs: setting it again gives the list back the height it had when first docked.
     ''' </summary>
     Friend Sub SetControlBorders(ByVal Tab As AFTTab, ByVal Style As Integer)
         Dim Border As BorderStyle = If(Style <= 0, BorderStyle.None, If(Style = 1, BorderStyle.FixedSingle, BorderStyle.Fixed3D))
         For Each Page As TabPage In Tab.TabPages
             For Each Ctrl As Control In Page.Controls
-                If TypeOf Ctrl Is ListBox Then CType(Ctrl, ListBox).BorderStyle = Border
+                If TypeOf Ctrl Is ListBox AndAlso CType(Ctrl, ListBox).BorderStyle <> Border Then CType(Ctrl, ListBox).BorderStyle = Border
                 If TypeOf Ctrl Is Panel Then CType(Ctrl, Panel).BorderStyle = Border
             Next
         Next

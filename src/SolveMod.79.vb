@@ -270,7 +270,8 @@ Partial Module SolveMod
 
         ' Display work runs for interactive use, or in batch mode only when exporting.
         If Not BatchMode Or BatchExport Then
-            FORMOutput.LST_GeneralOutput.Visible = False
+            ' The general list is not hidden here: its page comes first, so it is shown as soon
+            ' as it is added below, and a list moved into a shown page while hidden stays blank.
             FORMOutput.TREE_Warnings.Visible = False
             FORMOutput.TREE_DesignAlerts.Visible = False
             FORMOutput.LST_GeneralOutput.Items.Clear()

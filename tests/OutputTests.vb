@@ -136,6 +136,33 @@ Public Class OutputTests
     End Sub
 
     <Fact>
+    Public Sub OutputControl_OK_LeavesTheGeneralListShownFillingItsPage()
+        RunTwoTanks()
+        FORMOutput.Show()
+        ' The General page is the one shown, before and after.
+        FORMOutput.TAB_GeneralOutput.SelectedIndex = 0
+        WithOutputControl(0, "Volumetric Flow Rate", Sub(D) D.CMB_Units.SelectedItem = "ft3/sec")
+        Dim List As ListBox = FORMOutput.LST_GeneralOutput
+        Dim Page As AFTTabPage = FORMOutput.TAB_GeneralOutput.TabPageFromKey("General")
+        FORMOutput.TAB_GeneralOutput.SelectedTab = Page
+        Assert.Same(Page, List.Parent)
+        ' On screen the list lies where its page puts it (not left in a window no longer shown).
+        Assert.True(Page.RectangleToScreen(List.Bounds).Contains(List.RectangleToScreen(List.ClientRectangle)))
+        Assert.Equal(Page.ClientSize, List.Size)
+        FORMOutput.Hide()
+    End Sub
+
+    <Fact>
+    Public Sub GeneralList_StaticPressureExtremesAreThePipeTablesStaticValues()
+        RunTwoTanks()
+        Dim Pipes As AFTGrid = FORMOutput.GRD_PipeOutput
+        Dim Lines As List(Of String) = FORMOutput.LST_GeneralOutput.Items.Cast(Of Object).Select(Function(o) CStr(o)).ToList()
+        Dim Shown As Func(Of String, String) = Function(Start) Lines.Single(Function(L) L.StartsWith(Start)).Split(" "c)(4)
+        Assert.Equal(Pipes.TextMatrix(1, Column(Pipes, "P Static In")), Shown("Maximum Static Pressure"))
+        Assert.Equal(Pipes.TextMatrix(1, Column(Pipes, "P Static Out")), Shown("Minimum Static Pressure"))
+    End Sub
+
+    <Fact>
     Public Sub CopyOfASelectionDraggedUpward_GivesTheTablesText()
         RunTwoTanks()
         FORMOutput.Show()

@@ -284,6 +284,12 @@ Namespace C1.Win.C1FlexGrid
 
         Protected Function RowHeightOf(ByVal Row As Integer) As Integer
             Dim H As Integer = RowList(Row).Height
+            ' A header row of the default height is as high as its cell with the most lines.
+            If H < 0 AndAlso Row < mFixedRows Then
+                For Each Cell As CellInfo In RowList(Row).Cells
+                    H = Math.Max(H, TextRenderer.MeasureText(Cell.Text, Font).Height + 4)
+                Next
+            End If
             Return If(H < 0, DefaultRowHeight, H)
         End Function
 
@@ -649,6 +655,8 @@ Namespace C1.Win.C1FlexGrid
             End Using
 
             Dim TextRect As Rectangle = Rectangle.Inflate(Rect, -2, -1)
+            Dim Indent As Integer = TextIndent(R, C)
+            TextRect = New Rectangle(TextRect.Left + Indent, TextRect.Top, Math.Max(TextRect.Width - Indent, 0), TextRect.Height)
             If Cell.Checked <> 0 Then
                 Dim Box As Rectangle = CheckRectangle(Rect, Cell.PictureAlignment)
                 ControlPaint.DrawCheckBox(G, Box, If(Cell.Checked = 1, ButtonState.Checked, ButtonState.Normal) Or ButtonState.Flat)
@@ -672,6 +680,11 @@ Namespace C1.Win.C1FlexGrid
                 G.DrawLine(GridPen, Rect.Left, Rect.Bottom - 1, Rect.Right - 1, Rect.Bottom - 1)
             End Using
         End Sub
+
+        ''' <summary>Room kept left of a cell's text for what a derived grid draws there (none here).</summary>
+        Protected Overridable Function TextIndent(ByVal Row As Integer, ByVal Col As Integer) As Integer
+            Return 0
+        End Function
 
         ''' <summary>Text drawing flags for an alignment; "general" puts numbers right, other text left.</summary>
         Private Shared Function TextFlags(ByVal Align As TextAlignEnum, ByVal Text As String) As TextFormatFlags

@@ -216,6 +216,12 @@ Namespace C1.Win.C1FlexGrid.Classic
 
         '=== Painting and mouse =================================================================
 
+        ''' <summary>A subtotal row's outline cell draws its text right of the +/- box.</summary>
+        Protected Overrides Function TextIndent(ByVal Row As Integer, ByVal Col As Integer) As Integer
+            If OutlineBar <> OutlineBarSettings.flexOutlineBarNone AndAlso Col = OutlineColumn AndAlso GetRow(Row).Subtotal Then Return OutlineBoxSize + 3
+            Return 0
+        End Function
+
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
             Dim R1, C1, R2, C2 As Integer
