@@ -45,12 +45,13 @@ Partial Friend Class MDI_Form
     End Sub
 
     ''' <summary>
-    ''' Asks for a model file (CMDialogOpen) and opens it. A file that cannot be read is
-    ''' reported and leaves an empty, untitled model.
+    ''' Asks for a model file (CMDialogOpen) and opens it, clearing the former model's results. A
+    ''' file that cannot be read is reported and leaves an empty, untitled model.
     ''' </summary>
     Public Sub MNU_FileOpen()
         If CMDialogOpen.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
         ProjectPathName = CMDialogOpen.FileName
+        ClearOutputWindows(True, True, False, False, False)
         Cursor.Current = Cursors.WaitCursor
         If Not OpenNamedBuildFile() Then
             ProjectName = "Untitled"
