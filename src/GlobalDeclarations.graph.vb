@@ -111,6 +111,7 @@ Partial Friend Module GlobalDeclarations
     Friend Sub ShowGraphResults()
         If FORMGraph.IsDisposed Then FORMGraph = New Graph_Form
         If FORMMDI IsNot Nothing AndAlso FORMMDI.IsMdiContainer AndAlso FORMGraph.MdiParent Is Nothing AndAlso Not FORMGraph.Visible Then FORMGraph.MdiParent = FORMMDI
+        FORMGraph.ListGraphTypes()
         FORMGraph.FillChoices()
         FORMGraph.Show()
         FORMGraph.BringToFront()

@@ -11,10 +11,23 @@ Friend Class GraphData_Form
         Friend FlowEndOfCurve As Single
     End Class
 
-    ''' <summary>Scenarios whose results can be graphed: the current one (the file of the current results).</summary>
+    ''' <summary>
+    ''' Scenarios whose results can be graphed: the current one (the file of the current results).
+    ''' For the transient graphs, also the results file's index of each pipe by its number.
+    ''' </summary>
     Friend Sub SetupScenarios(ByVal AllScenarios As Boolean, ByVal Transient As Boolean)
+        Dim Scenario As Integer = ComponentData.ScenarioMgr.CurrentNumber
         FORMGraph.ScenarioIDXsExisting.Clear()
-        FORMGraph.ScenarioIDXsExisting.Add(ComponentData.ScenarioMgr.CurrentNumber)
+        FORMGraph.ScenarioIDXsExisting.Add(Scenario)
+        If Not Transient Then Exit Sub
+        Dim WasOpen As Boolean = TransOutFile.FileIsOpen
+        If Not WasOpen Then TransOutFile.OpenFile(False, Scenario, True, False)
+        Dim FilePipes As New Dictionary(Of Integer, Integer)
+        For i As Integer = 1 To TransOutFile.NumObjects(TransObjTypeEnum.TransObjTypePipe)
+            FilePipes(TransOutFile.ObjectTag(TransObjTypeEnum.TransObjTypePipe, i)) = i
+        Next
+        FORMGraph.GraphGrTransObj.TransOutInfoPipes(Scenario) = FilePipes
+        If Not WasOpen Then TransOutFile.CloseFile(False)
     End Sub
 
     ''' <summary>

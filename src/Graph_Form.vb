@@ -1,10 +1,10 @@
 ''' <summary>
 ''' The graph results window (FORMGraph). The user picks a graph (profile along a flow path, pump
-''' vs system curve, transient pipe history), its data (the pipes of the path in path order, the
-''' pump, the parameter and units) and presses Generate: the graph data is built from the results
-''' file by BuildAFTGraphDataFromInstruction and drawn into GraphUC by its Plot. The graph code sets
-''' RunningSolverForSystemCurve while it runs the solver for a system curve, so the solver leaves
-''' the fluid properties as they are.
+''' vs system curve; after a transient run, pipe, tank and junction histories), its data (the
+''' pipes of the path in path order, the pump, the parameter and units) and presses Generate: the
+''' graph data is built from the results file by BuildAFTGraphDataFromInstruction and drawn into
+''' GraphUC by its Plot. The graph code sets RunningSolverForSystemCurve while it runs the solver
+''' for a system curve, so the solver leaves the fluid properties as they are.
 ''' </summary>
 Friend Class Graph_Form
     Inherits System.Windows.Forms.Form
@@ -30,8 +30,11 @@ Friend Class Graph_Form
     Friend ReadOnly LBL_Objects As New Label
     Friend WithEvents BTN_Generate As New Button
 
-    ''' <summary>The graph kinds offered, in CMB_GraphType order.</summary>
-    Private ReadOnly GraphTypes() As GraphTypeEnum = {GraphTypeEnum.Profile, GraphTypeEnum.PumpVsSystemCurve, GraphTypeEnum.TransientPipe}
+    ''' <summary>The graph kinds, in CMB_GraphType order; the transient ones (from the third) are offered after a transient run (ListGraphTypes).</summary>
+    Private ReadOnly GraphTypes() As GraphTypeEnum = {GraphTypeEnum.Profile, GraphTypeEnum.PumpVsSystemCurve, GraphTypeEnum.TransientPipe, GraphTypeEnum.TransientXTS, GraphTypeEnum.TransientXTS}
+    Private ReadOnly GraphTypeNames() As String = {"Profile along a flow path", "Pump vs system curve", "Transient pipe history", "Transient tank history", "Transient junction history"}
+    ''' <summary>The output parameter ids of the transient graphs' parameters, in CMB_Parameter order.</summary>
+    Private ReadOnly ParamIDs As New List(Of Integer)
     ''' <summary>Object indexes listed in LST_Objects (pipes or pumps).</summary>
     Private ReadOnly ListedIndexes As New List(Of Integer)
 
@@ -46,7 +49,7 @@ Friend Class Graph_Form
                        End Sub
         AddLabel("Graph")
         CMB_GraphType.DropDownStyle = ComboBoxStyle.DropDownList
-        CMB_GraphType.Items.AddRange(New Object() {"Profile along a flow path", "Pump vs system curve", "Transient pipe history"})
+        ListGraphTypes()
         CMB_GraphType.SetBounds(8, Y, 214, 22) : Y += 30
         AddLabel("Parameter")
         CMB_Parameter.DropDownStyle = ComboBoxStyle.DropDownList
@@ -63,6 +66,11 @@ Friend Class Graph_Form
         Controls.Add(GraphUC)
         Controls.Add(Side)
         AddHandler CMB_GraphType.SelectedIndexChanged, Sub() FillChoices()
+        AddHandler CMB_Parameter.SelectedIndexChanged, Sub()
+                                                           ' A transient parameter is shown in its unit family's base unit.
+                                                           Dim Param As OutputParameter = TransientParam(CMB_Parameter.SelectedIndex)
+                                                           If Param IsNot Nothing Then TXT_Units.Text = If(Param.UnitType >= 0, UnitFamily(Param.UnitType).BaseUnit, "")
+                                                       End Sub
         AddHandler LST_Objects.ItemCheck, Sub(s, a)
                                               Dim Idx As Integer = ListedIndexes(a.Index)
                                               If a.NewValue = CheckState.Checked Then
@@ -106,15 +114,45 @@ Friend Class Graph_Form
             Return GraphTypes(Math.Max(0, CMB_GraphType.SelectedIndex))
         End Get
         Set(ByVal Value As GraphTypeEnum)
+            ListGraphTypes()
             CMB_GraphType.SelectedIndex = Array.IndexOf(GraphTypes, Value)
         End Set
     End Property
+
+    ''' <summary>The object type of a transient tank or junction history.</summary>
+    Private ReadOnly Property XTSObjType As ComponentData.objtypesEnum
+        Get
+            Return If(CMB_GraphType.SelectedIndex = 3, ComponentData.objtypesEnum.objtypeTankTransient, ComponentData.objtypesEnum.objtypeJctTransient)
+        End Get
+    End Property
+
+    ''' <summary>Offers the graph kinds: the transient histories only with the transient module on and a transient analysis.</summary>
+    Friend Sub ListGraphTypes()
+        Dim Count As Integer = If(XTSEnabled AndAlso FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeTransientXTS, GraphTypes.Length, 2)
+        If CMB_GraphType.Items.Count = Count Then Exit Sub
+        CMB_GraphType.Items.Clear()
+        CMB_GraphType.Items.AddRange(GraphTypeNames.Take(Count).ToArray())
+        CMB_GraphType.SelectedIndex = 0
+    End Sub
+
+    ''' <summary>The results table entry of transient parameter Index in CMB_Parameter; Nothing for other graphs.</summary>
+    Private Function TransientParam(ByVal Index As Integer) As OutputParameter
+        If Index < 0 OrElse Index >= ParamIDs.Count Then Return Nothing
+        Select Case GraphType
+            Case GraphTypeEnum.TransientPipe
+                Return PipeTransOutputParams(ParamIDs(Index))
+            Case GraphTypeEnum.TransientXTS
+                Return If(XTSObjType = ComponentData.objtypesEnum.objtypeTankTransient, TankTransSumOutputParams(ParamIDs(Index)), JctTransOutputParams(ParamIDs(Index)))
+        End Select
+        Return Nothing
+    End Function
 
     ''' <summary>Lists the parameters and objects of the chosen graph kind.</summary>
     Friend Sub FillChoices()
         CMB_Parameter.Items.Clear()
         LST_Objects.Items.Clear()
         ListedIndexes.Clear()
+        ParamIDs.Clear()
         Checked.Clear()
         Select Case GraphType
             Case GraphTypeEnum.Profile
@@ -136,12 +174,27 @@ Friend Class Graph_Form
                     End If
                 Next
             Case GraphTypeEnum.TransientPipe
-                CMB_Parameter.Items.AddRange(New Object() {"Pressure Stagnation", "Pressure Static"})
-                TXT_Units.Text = "psia"
+                ' By the inlet's output id; the outlet station reads the outlet's.
+                ParamIDs.AddRange({openOutputParameters.PipePStagIn, openOutputParameters.PipePStaticIn, openOutputParameters.PipeVolFlow, openOutputParameters.PipeMassFlow})
+                CMB_Parameter.Items.AddRange(New Object() {"Pressure Stagnation", "Pressure Static", "Volumetric Flow Rate", "Mass Flow Rate"})
                 LBL_Objects.Text = "Pipes (inlet and outlet)"
                 For P As Integer = 1 To MaxPipeIndex
                     LST_Objects.Items.Add(PipeObj(P).NumberAndName(True, 1, False))
                     ListedIndexes.Add(P)
+                Next
+            Case GraphTypeEnum.TransientXTS
+                Dim Tanks As Boolean = XTSObjType = ComponentData.objtypesEnum.objtypeTankTransient
+                Dim Table() As OutputParameter = If(Tanks, TankTransSumOutputParams, JctTransOutputParams)
+                For Id As Integer = 1 To Table.Length - 1
+                    If Table(Id).TextOnlyOutput OrElse Table(Id).OutputCtrlName = "" Then Continue For
+                    ParamIDs.Add(Id)
+                    CMB_Parameter.Items.Add(Table(Id).OutputCtrlName)
+                Next
+                LBL_Objects.Text = If(Tanks, "Tanks", "Junctions")
+                For J As Integer = 1 To MaxJctIndex
+                    If Tanks AndAlso JctObj(J).JctType <> 2 Then Continue For
+                    LST_Objects.Items.Add(JctObj(J).NumberAndName(True, 1, False))
+                    ListedIndexes.Add(J)
                 Next
         End Select
         If CMB_Parameter.Items.Count > 0 Then CMB_Parameter.SelectedIndex = 0
@@ -209,11 +262,15 @@ Friend Class Graph_Form
                 Instr.NumberOfPointsPerCurve = 21
                 Return Instr
             Case Else
-                Dim Instr As New AFTGraphFunctions.AFTGraphInstruction_Standard With {.GraphType = GraphTypeEnum.TransientPipe}
-                For Each P In Checked
-                    Instr.PipeStationsByIndex.Add(P, New List(Of Integer) From {0, -1})
-                Next
-                Dim Param As New AFTGraphFunctions.AFTGraphParameterInfo With {.ParameterName = CStr(CMB_Parameter.SelectedItem), .ParameterID = Math.Max(0, CMB_Parameter.SelectedIndex) + 1,
+                Dim Instr As New AFTGraphFunctions.AFTGraphInstruction_Standard With {.GraphType = GraphType, .TransientXTSObjType = XTSObjType}
+                If GraphType = GraphTypeEnum.TransientXTS Then
+                    Instr.JctIndices.AddRange(Checked)
+                Else
+                    For Each P In Checked
+                        Instr.PipeStationsByIndex.Add(P, New List(Of Integer) From {0, -1})
+                    Next
+                End If
+                Dim Param As New AFTGraphFunctions.AFTGraphParameterInfo With {.ParameterName = CStr(CMB_Parameter.SelectedItem), .ParameterID = ParamIDs(Math.Max(0, CMB_Parameter.SelectedIndex)),
                     .XUnits = "seconds", .YUnits = Units}
                 Instr.Parameters.Add(Param)
                 Return Instr
@@ -221,7 +278,7 @@ Friend Class Graph_Form
     End Function
 
     ''' <summary>The flow (pump flow units) where a pump curve ends: its runout flow, else its graph limit, else where its head falls to 0.</summary>
-    Private Shared Function EndOfCurveFlow(ByVal Config As PumpConfig) As Single
+    Friend Shared Function EndOfCurveFlow(ByVal Config As PumpConfig) As Single
         If Config.RunoutFlow > 0 Then Return Config.RunoutFlow
         If Config.MaxGraphX > 0 Then Return Config.MaxGraphX
         Dim Q As Double = 1
@@ -236,6 +293,8 @@ Friend Class Graph_Form
         ErrorMessages.Clear()
         Dim Instr = BuildInstruction()
         If Instr Is Nothing Then Exit Sub
+        ' The graph code sets up the results' scenarios for the transient pipe and junction graphs, not for these.
+        If Instr.GraphType = GraphTypeEnum.TransientXTS Then FORMGraphData.SetupScenarios(False, True)
         LastGraphData = AFTGraphFunctions.BuildAFTGraphDataFromInstruction(Instr)
         If LastGraphData.Count = 0 Then
             ShowMessage("No graph could be built from the results for this choice.")

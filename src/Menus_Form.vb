@@ -122,6 +122,10 @@ Friend Class Menus_Form
         ShowGraphResults()
     End Sub
 
+    Private Sub tb_View_SelectGraphData_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_View_SelectGraphData.Click
+        ShowGraphResults()
+    End Sub
+
     Private Sub tb_Analysis_FluidGroups_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles tb_Analysis_FluidGroups.Click
         ShowFluidGroups()
     End Sub

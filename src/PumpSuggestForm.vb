@@ -157,6 +157,9 @@ Friend Class PumpSuggestForm
         Dim ScratchIndex As Integer
         CreateJctObject("", 0, 17, False, ScratchIndex)
         JctObj(0).SetInternalToCustomJct(Pump)
+        Dim Config As PumpConfig = JctObj(0).JPump.PumpConfig(JctObj(0).JPump.CurrentConfig)
+        ' A curve with no graph limit is graphed over its flow range, to where it ends.
+        If Config.MaxGraphX <= 0 Then Config.MaxGraphX = Graph_Form.EndOfCurveFlow(Config)
         Using Graph As New PumpSuggestGraph_Form
             Graph.FormJctObj = JctObj(0)
             Graph.LocalCustomJctObj = Pump

@@ -87,6 +87,10 @@ Partial Module AFTGraphFunctions
                 Dim Values(NumDataTimeSteps) As Single 'Initialize to zero.
 
                 'Make sure transient output file stores the data.
+                ' The file keeps a pipe's end values: an outlet station reads the parameter's outlet output id.
+                Dim FileParamID As Integer = ParamInfo.ParameterID
+                If IsOutEnd Then FileParamID = PipeProfileParameters.Where(Function(P) P.InletPipeOutputType = ParamInfo.ParameterID).Select(Function(P) P.OutletPipeOutputType).DefaultIfEmpty(FileParamID).First()
+                TransOutFile.GetRangeValues(TransObjTypeEnum.TransObjTypePipe, FORMGraph.GraphGrTransObj.TransOutInfoPipes(ScenarioIndex)(ElementNum), FileParamID, ArraySize, ValueArray, FirstTime, LastTime, -1, -1, "None", True, True, Values)
                 If ArraySize > NumDataTimeSteps Then WriteLog()
 
                 Dim SeriesTimes As New List(Of Single)

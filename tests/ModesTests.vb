@@ -88,6 +88,33 @@ Public Class ModesTests
     End Sub
 
     <Fact>
+    Public Sub TransientGraph_PipeHistoryPlotsTheFlowWrittenAtEachStep()
+        OpenCopy("Two Tanks.fth")
+        XTSEnabled = True
+        ChooseAnalysisType(True)
+        ComponentData.TransientControl.SetTimes(0, 5, 1, "seconds")
+        MakeUpperTankFinite()
+        RunSolver(runsolverEnum.runsolverNewRun)
+        ' In the graph window as the user picks it: the mass flow (lbm/sec) history of pipe 1.
+        FORMGraph.GraphType = GraphTypeEnum.TransientPipe
+        FORMGraph.FillChoices()
+        FORMGraph.CMB_Parameter.SelectedIndex = FORMGraph.CMB_Parameter.Items.IndexOf("Mass Flow Rate")
+        FORMGraph.SelectObjects(1)
+        Using Dialogs As New DialogWatcher
+            FORMGraph.Generate()
+            Assert.Empty(Dialogs.Shown)
+        End Using
+        Dim F As New TransientOutputFile
+        F.OpenFile(False, ScenarioMgr.CurrentNumber, False, False)
+        For Each Station As AFTGraphFunctions.AFTSeries In FORMGraph.LastGraphData(0).Series      ' inlet and outlet
+            Assert.Equal({0.0F, 1, 2, 3, 4, 5}, Station.XData)
+            Assert.Equal(Enumerable.Range(0, 6).Select(Function(s) CSng(F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, 4, , s))), Station.YData)
+        Next
+        Assert.Equal(2, FORMGraph.LastGraphData(0).Series.Count)
+        F.CloseFile(False)
+    End Sub
+
+    <Fact>
     Public Sub Transient_WithoutTheModuleTheRunStaysSteady()
         OpenCopy("Two Tanks.fth")
         XTSEnabled = False

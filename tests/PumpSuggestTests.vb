@@ -102,6 +102,46 @@ Public Class PumpSuggestTests
     End Sub
 
     <Fact>
+    Public Sub SuggestedPumpGraph_DrawsTheCurveOverItsFlowRangeThroughTheOperatingPoint()
+        ProjectPathName = IO.Path.Combine(IO.Path.GetDirectoryName(ProjectPathName), "Pump Suggestion.fth")
+        IO.File.Copy(IO.Path.Combine(Data, "Pump Suggestion.fth"), ProjectPathName, True)
+        Dim ErrorText As String = ""
+        Assert.True(OpenNamedBuildFile(False, ErrorText), ErrorText)
+        ' Tools > Pump Suggestion, a double-click on the suggested pump (Close Pump: 152.111 - 5E-05 Q² ft, no runout), its graph read and closed.
+        Dim Curve As DevExpress.XtraCharts.Series = Nothing, Tick As DevExpress.XtraCharts.Series = Nothing
+        Dim Driver As New Timer With {.Interval = 100}, Reader As New Timer With {.Interval = 100}     ' a timer does not tick again inside its own tick
+        AddHandler Driver.Tick, Sub()
+                                    Dim List As PumpSuggestForm = Application.OpenForms.OfType(Of PumpSuggestForm).FirstOrDefault()
+                                    If List Is Nothing OrElse Not List.Modal Then Exit Sub
+                                    Driver.Stop()
+                                    List.GRD_Pumps.Row = 1
+                                    GetType(Control).GetMethod("OnDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(List.GRD_Pumps, {EventArgs.Empty})
+                                    List.Close()
+                                End Sub
+        AddHandler Reader.Tick, Sub()
+                                    Dim Graph As PumpSuggestGraph_Form = Application.OpenForms.OfType(Of PumpSuggestGraph_Form).FirstOrDefault()
+                                    If Graph Is Nothing OrElse Not Graph.Modal Then Exit Sub
+                                    Curve = Graph.GRA_Curve.Series(0) : Tick = Graph.GRA_Curve.Series(1)
+                                    Graph.Close()
+                                End Sub
+        Try
+            Driver.Start() : Reader.Start()
+            FORMMenus.tb_Tools_PumpSuggestion.PerformClick()
+        Finally
+            Driver.Dispose() : Reader.Dispose()
+        End Try
+        ' From no flow to where the head falls to 0 (past the operating flow), each point on the curve; the tick's corner is the operating point.
+        Assert.Equal(51, Curve.Points.Count)
+        Assert.Equal(0.0, Curve.Points(0).Argument)
+        Assert.InRange(Curve.Points(50).Argument, Math.Sqrt(152.111 / 0.00005), 1.05 * Math.Sqrt(152.111 / 0.00005))
+        For Each Point As DevExpress.XtraCharts.SeriesPoint In Curve.Points
+            Assert.Equal(152.111 - 0.00005 * Point.Argument ^ 2, Point.Values(0), 2)
+        Next
+        Assert.Equal(1262, Tick.Points(1).Argument, 0)
+        Assert.Equal(70.37, Tick.Points(1).Values(0), 2)
+    End Sub
+
+    <Fact>
     Public Sub PumpSuggestion_RefusesAModelWithoutResults()
         AddLibraryPump("Close Pump", 150, 0)
         Dim Shown As List(Of String) = OpenFromMenu()

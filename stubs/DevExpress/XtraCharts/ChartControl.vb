@@ -218,7 +218,9 @@ Namespace DevExpress.XtraCharts
             ResizeRedraw = True
         End Sub
 
+        ''' <summary>The series or a range changed: the automatic ranges follow the series (callers read them before the chart is drawn).</summary>
         Friend Sub Changed()
+            UpdateRanges()
             Invalidate()
         End Sub
 
