@@ -65,9 +65,9 @@ Partial Friend Module GlobalDeclarations
         GraphProfileTemperatureOuterSurf = 13
     End Enum
 
-    ''' <summary>Transient pipe graph parameters (ids of the transient pipe table: 1, 2 pressures, 5 mass flow, 11, 12 velocity).</summary>
+    ''' <summary>Transient pipe graph parameters (output ids of the results file's pipe table, openOutputParameters: 4 mass flow; 11, 12 the inlet and outlet stagnation pressures, which the pipe history takes as pressures).</summary>
     Friend Enum PipeParamEnum
-        massflow = 5
+        massflow = 4
         VelocityInFPS = 11
         VelocityInMPS = 12
     End Enum
