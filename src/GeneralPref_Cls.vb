@@ -16,4 +16,7 @@ Friend Class GeneralPref_Cls
     Friend NFPAAmbientPressure As Single = 1
     Friend NFPAAmbientPressureUnits As String = "atm"
 
+    ''' <summary>True: transient data tables are extrapolated beyond their last point.</summary>
+    Friend ExtrapolateData As Boolean
+
 End Class

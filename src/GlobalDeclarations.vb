@@ -1,6 +1,8 @@
 ''' <summary>
 ''' Program-wide state: the edition and version set by Version.SetVersionInfo, the open model's
 ''' name and size, and the global windows.
+''' The enums and registers of the data model that the solver, the output and the graphs use
+''' on pipes, junctions and the system data.
 ''' </summary>
 Friend Module GlobalDeclarations
 
@@ -2007,4 +2009,656 @@ Friend Module GlobalDeclarations
         optobjCostTypePipeFluidWeight = 8
     End Enum
 
+    ''' <summary>
+    ''' Slurry output table ids (SlurryOutputParams(1 to 56), the ID of each row): GetSlurryOutputVars
+    ''' answers them one by one in the order of the table (21 and 50 to 52 are hidden rows). The
+    ''' slurryout* names are other names of the same ids; slurryoutErrorCode and
+    ''' slurryoutCausedClosure are the pipe fields of the results file (144 solution status, 145
+    ''' special condition) that the slurry rows read their status from.
+    ''' </summary>
+    Friend Enum SlurryOutputEnum
+        slurryoutName = 1
+        cSlurryFineSolidsConc_Sm = 2
+        cSlurryFineSolidsConc_Cm = 3
+        cSlurrySpGr_Sm = 4
+        cSlurryDensTDSolid_Sm = 5
+        cSlurrySpGr_Sf = 6
+        cSlurryFrictLoss_if = 7
+        cSlurryFrictLoss_jm = 8
+        cSlurryFrictLoss_jf = 9
+        cSlurryFluidViscosityDynamic_Cm = 10
+        cSlurryFluidViscosityDynamic_Cp = 11
+        cSlurryDepoVel_V50 = 12
+        cSlurryDepoVel_Vt50 = 13
+        cSlurryDepoVel_Vsm50 = 14
+        cSlurryTDSolidDiamMax_M = 15
+        cSlurryDepoVel_d50 = 16
+        cSlurryDepoVel_d85 = 17
+        cSlurryIDOD = 18
+        cSlurryFrictLen_if = 19
+        cSlurryFrictLen_jm = 20
+        cSlurryPipeDeltaP = 22
+        cSlurryPipeV1 = 23
+        cSlurryPipeSolidsFlow = 24
+        cSlurryPipeSolidsMassFlow = 25
+        slurryoutMdotSolids = 25
+        cSlurryPipeLiquidMassFlow = 26
+        cSlurryPipeFluidFlow = 27
+        cSlurryPipeSolidsFluidFlow = 28
+        slurryoutQSolids = 28
+        cSlurryPipeLiquidFluidFlow = 29
+        cSlurryEquivQhcGpm = 30
+        cSlurryFrictAngle = 31
+        cSlurryReynoldsWater = 32
+        slurryoutRe = 32
+        cSlurryTotalSolidsMassFlow = 33
+        cSLRfm = 34
+        cSLRfw = 35
+        cSLRi_24 = 36
+        cSLRim_ji = 37
+        cSLREquivQhgpm = 38
+        cSLRFpi_Vsm50 = 39
+        cSlurryVelocity_Sm_Min = 40
+        cSLRim_ji_min = 41
+        cSLRq_Sq_min = 42
+        cSLRMsm150_Min = 43
+        cSlurryVelocity_Sf_Min = 44
+        cSLRim_jf_min = 45
+        cSLRq_Sf_min = 46
+        cSLRMsf150_Min = 47
+        cSlurryLambdaV1 = 48
+        cSlurryVelocity_Sm_Max = 49
+        cSLRFp_Vsm50 = 50
+        cSLRV1 = 51
+        cSLRV2 = 52
+        cSLRXfine = 53
+        cSLRXpseudoph = 54
+        cSLRXhetero = 55
+        cSLRXstrat = 56
+        slurryoutErrorCode = 144
+        slurryoutCausedClosure = 145
+    End Enum
+
+    ''' <summary>
+    ''' Profile graph parameters as the graphs read them from the results file (profile ids, as
+    ''' GraphProfileEnum: PressureStag is 1, the id the profile reads elevations with; EGL 0, mass
+    ''' flow 4, velocity 10, volumetric flow 11). A pipe's flow and velocity are one value for both
+    ''' ends, so the Up and Down names have the same ids.
+    ''' </summary>
+    Friend Enum transFilePipeEnum
+        transFilePipeVolFlow = 11
+        transFilePipeVolFlowUp = 11
+        transFilePipeMassFlow = 4
+        transFilePipeMassFlowUp = 4
+        transFilePipeVelocityUp = 10
+        transFilePipeVelocityDown = 10
+        transFilePipePressureStag = 1
+        transFilePipeEGL = 0
+    End Enum
+
+    ''' <summary>SpecialConditionSolver of a junction: 0 both the pressure and the temperature are solved, 1 (closed) neither.</summary>
+    Friend Enum TempPressSolverEnum
+        SolveBoth = 0
+        SkipBoth = 1
+    End Enum
+
+    ' Cost report columns (CostReportOutputParams IDs, OutputData.DisplayOrderCostReport().ParamID).
+    ' 14 (downtime) and 18, 19 have no name in the report code.
+    Friend Const optparamTypeNum As Integer = 1
+    Friend Const optparamPipeName As Integer = 2
+    Friend Const optparamMatNonRecurCost As Integer = 10
+    Friend Const optparamInstNonRecurCost As Integer = 11
+    Friend Const optparamNonRecurCost As Integer = 12
+    Friend Const optparamMaintCost As Integer = 13
+    Friend Const optparamOpCost As Integer = 15
+    Friend Const optparamRecurCost As Integer = 16
+    Friend Const optparamTotalCost As Integer = 17
+    Friend Const optparamFlowVolume As Integer = 20
+    Friend Const optparamInnerSurface As Integer = 21
+    Friend Const optparamPipeWeight As Integer = 22
+    Friend Const optparamPipeFluidWeight As Integer = 23
+
+    ''' <summary>The cost report columns again, as the multi-scenario cost report names them (same IDs as the optparam* constants).</summary>
+    Friend Enum optResultsParameterIDs
+        optparamIDNodeType = 1
+        optparamIDNodeName = 2
+        optparamIDTotalRecurringCostMaterial = 10
+        optparamIDTotalRecurringCostInstallation = 11
+        optparamID_PipeCostBasis = 12
+        optparamIDTotalRecurringCostMaintenance = 13
+        optparamIDTotalCostOperation = 15
+        optparamID_PumpCostTotalRecurring = 16
+        optparamID_PumpCostTotal = 17
+        optparamIDVolume_PerTime = 20
+        optparamIDInSurfaceArea_PerPipe = 21
+        optparamIDPipeWeight_PerPipe = 22
+        optparamID_PipeFluidWeight_PerPipe = 23
+    End Enum
+
+    ''' <summary>
+    ''' Tank summary output ids (TankSumOutputParams IDs): 3 to 12 as the table lists them;
+    ''' the temperature, gas mass and the second gas volume read by GetTankSumOutputVars are the
+    ''' hidden rows 13 to 15.
+    ''' </summary>
+    Friend Enum OutputUnknownParamEnum
+        OutputTankStageFt = 3
+        OutputTankElev_Ft = 4
+        OutputTankDispPressHGL = 5
+        OutputTankGasVolFt3 = 6
+        OutputTankLiqVolFt3 = 7
+        OutputTankLiqMass = 8
+        OutputTankQinAV = 9
+        OutputTankMdotIn = 10
+        OutputTankVtotal = 11
+        OutputTankMtotal = 12
+        OutputJctTemperature = 13
+        OutputTankGasMass = 14
+        OutputTankVgas = 15
+    End Enum
+
+    ''' <summary>Heat exchanger summary ids of the text-only rows (HexSumOutputParams IDs).</summary>
+    Friend Enum hexsumOutputEnum
+        hexsumName = 8
+        hexsumFluid = 16
+        hexsumHexType = 18
+    End Enum
+
+    ''' <summary>
+    ''' Junction ModelStatus codes under the names the control valve and pump code uses: 0 the
+    ''' junction model is on (flowing, jctstatusFlowing). A control pump tripped at no flow and
+    ''' the pump special check are states this program never sets, so they have codes of their own.
+    ''' </summary>
+    Friend Enum ModelStatusEnum
+        ModelTypeOn = 0
+        ControlNoFlowTripPump = 12
+        PumpSpecialCheck = 13
+    End Enum
+
+    ''' <summary>
+    ''' Junction ModelStatus codes the valve table tests: Blocked is the plugged state
+    ''' (jctstatusPluggedPipe, 10) and every code above it; HeadLossZero is a state this program
+    ''' never sets.
+    ''' </summary>
+    Friend Enum FNFModelStatusEnum
+        Blocked = 10
+        HeadLossZero = 14
+    End Enum
+
+    ''' <summary>Tank.TankType codes as the event code names them: 1 the finite open (atmospheric) tank.</summary>
+    Friend Enum TankEnum
+        Atmospheric = 1
+    End Enum
+
+    ''' <summary>Tank.TankType codes again: 0 the constant pressure (infinite) reservoir, 1 the finite open tank (same code as TankEnum.Atmospheric).</summary>
+    Friend Enum TankTypeName
+        CONSTPRESS = 0
+        Spherical = 1
+    End Enum
+
+    ''' <summary>Known-state codes of the Chempak look-ups: the temperature itself (1); 2 and up are Chempak property codes.</summary>
+    Friend Enum PropertyEnum
+        property_temp = 1
+    End Enum
+
+    ''' <summary>The scale tables of a cost database that can be set to use the next higher cost.</summary>
+    Friend Enum scaletableEnum
+        scaletablePower = 1
+        scaletableCv = 2
+    End Enum
+
+    ''' <summary>A check box state as a cost database keeps it (same codes as System.Windows.Forms.CheckState).</summary>
+    Friend Enum CheckStateEnum
+        checkstateUnchecked = 0
+        checkstateChecked = 1
+    End Enum
+
+    ''' <summary>The global multipliers of a cost database, from 1 (Database_Cls.UserCostMultiplier).</summary>
+    Friend Enum globalmultEnum
+        globalmultPipeMaterial = 1
+        globalmultPipeInstallation = 2
+        globalmultPipeMaintenance = 3
+        globalmultComponentMaterial = 4
+        globalmultComponentInstallation = 5
+        globalmultComponentMaintenance = 6
+    End Enum
+
+    ''' <summary>Database_Cls.DBCategory of a database the user made himself (its multipliers are not listed).</summary>
+    Friend Const cataUser As Integer = 1
+
+    ''' <summary>PathObj index of the folder of the thermophysical property database (the Chempak data).</summary>
+    Friend Const gtopdbIndex As Integer = 1
+
+    ''' <summary>The program's data folders, 1-based: 1 (gtopdbIndex) the property database, in the application folder.</summary>
+    Friend PathObj() As ProgramFolder = {Nothing, New ProgramFolder(AppDomain.CurrentDomain.BaseDirectory)}
+
+#Region " Graphs "
+    ''' <summary>The graph kinds of the graph window.</summary>
+    Friend Enum GraphTypeEnum
+        Profile = 0
+        TransientPipe = 1
+        TransientJct = 2
+        TransientXTS = 3
+        Forces = 4
+        PumpVsSystemCurve = 5
+        SlurrySystemCurve = 6
+    End Enum
+
+    ''' <summary>
+    ''' Junction output ids (GetJctOutputVars OutType) the pump graphs read: static pressure (1),
+    ''' HGL (7) and EGL (9) at side 1, EGL at side 2 (10), mass flow (29) and volumetric flow (30).
+    ''' </summary>
+    Friend Enum TypeOutputEnum
+        output_static_pressure = 1
+        output_HGL = 7
+        output_EGL = 9
+        output_SWL = 10
+        output_Mdotj = 29
+        output_Qj = 30
+    End Enum
+
+    ''' <summary>Which value of a profile point: the max or min over the run, the steady value, an animation frame, a design-alert limit.</summary>
+    Friend Enum paramValEnum
+        paramValMax = 0
+        paramValMin = 1
+        paramValMaxMin = 2
+        paramValSteadyState = 3
+        paramValAnimateOutfile = 4
+        paramValAnimateSolver = 5
+        paramValDesignAlertMax = 6
+        paramValDesignAlertMin = 7
+    End Enum
+
+    ''' <summary>Which grade line of a profile.</summary>
+    Friend Enum paramValGradelineEnum
+        paramValGradelineNone = 0
+        paramValGradelineHGL = 1
+        paramValGradelineEGL = 2
+    End Enum
+
+    ''' <summary>
+    ''' The profile graph parameters (ParameterID of a profile graph, the index of
+    ''' PipeProfileParameters). Lengths: EGL, Elevation, HGL; pressures 5 and 6; temperatures 9, 12, 13.
+    ''' </summary>
+    Friend Enum GraphProfileEnum
+        GraphProfileEGL = 0
+        GraphProfileElevation = 1
+        GraphProfileFrictionFactor = 2
+        GraphProfileHGL = 3
+        GraphProfileMassFlowrate = 4
+        GraphProfilePressureStagnation = 5
+        GraphProfilePressureStatic = 6
+        GraphProfileResidenceTime = 7
+        GraphProfileReynoldsNumber = 8
+        GraphProfileTemperature = 9
+        GraphProfileVelocity = 10
+        GraphProfileVolumetricFlowrate = 11
+        GraphProfileTemperatureWall = 12
+        GraphProfileTemperatureOuterSurf = 13
+    End Enum
+
+    ''' <summary>Transient pipe graph parameters (output ids of the results file's pipe table, openOutputParameters: 4 mass flow; 11, 12 the inlet and outlet stagnation pressures, which the pipe history takes as pressures).</summary>
+    Friend Enum PipeParamEnum
+        massflow = 4
+        VelocityInFPS = 11
+        VelocityInMPS = 12
+    End Enum
+
+    ''' <summary>Transient junction graph parameters (ids of the transient junction table).</summary>
+    Friend Enum JctParamEnum
+        P = 59
+        PStatic = 60
+        PDynamic = 62
+        PInitial = 63
+        HstPHI = 69
+        JctCVP = 70
+        JctCVpressure = 71
+        JctCVpressureatBeginOfTimeStep = 72
+        JctCVpressureatEndOfTimeStep = 82
+        JctVacuumRelief = 4
+        Q = 67
+        QFP = 68
+        QNet = 3
+        OutletFlowInj = 7
+        JctVolMdot = 65
+        JctHstMdot = 66
+        JctTankMdot = 6
+        JctActiveZoneIndex = 92
+    End Enum
+
+    ''' <summary>The most points a graph series draws; longer series are thinned.</summary>
+    Friend Const GraphMaxTotalPoints As Integer = 10000
+
+    ''' <summary>The graph set-up data (scenarios and time ranges).</summary>
+    Friend FORMGraphData As New GraphData_Form
+
+    ''' <summary>The progress and cancel box of the graph builders (Graph.FormGraphCancel).</summary>
+    Friend ReadOnly Property FormGraphCancel As Graph.GraphCancel_Form
+        Get
+            Return Graph.GraphForms.FormGraphCancel
+        End Get
+    End Property
+
+    ''' <summary>View > Graph Results: shows the graph window in the main window, its choices listing the model's pipes and pumps.</summary>
+    Friend Sub ShowGraphResults()
+        If FORMGraph.IsDisposed Then FORMGraph = New Graph_Form
+        If FORMMDI IsNot Nothing AndAlso FORMMDI.IsMdiContainer AndAlso FORMGraph.MdiParent Is Nothing AndAlso Not FORMGraph.Visible Then FORMGraph.MdiParent = FORMMDI
+        FORMGraph.ListGraphTypes()
+        FORMGraph.FillChoices()
+        FORMGraph.Show()
+        FORMGraph.BringToFront()
+    End Sub
+#End Region
+
+    ''' <summary>
+    ''' Which diameter of a pipe a size is asked for: as entered, as the solver uses it (after
+    ''' sizing) and either of them reduced by scaling on the wall.
+    ''' </summary>
+    Friend Enum diaChangeEnum
+        diaInput = 0
+        diaSolver = 1
+        diaSolverReduced = 2
+        diaInputReduced = 3
+    End Enum
+
+    ''' <summary>The heat transfer model of a pipe (Pipe_Cls.HeatTransferModel).</summary>
+    Friend Enum HT
+        Adiabatic = 0
+        Isothermal = 1
+        Convection = 2
+        HeatFlux = 3
+        FixedHeatRate = 4
+        Convection_HeatFlux = 5
+        Convection_HeatTrace = 6
+        BuriedPipe = 7
+    End Enum
+
+    ''' <summary>
+    ''' The state of a junction or a pipe in the model (ModelStatus, GetJctState): 0 flowing
+    ''' and 1 closed, as the solver also writes them as numbers.
+    ''' </summary>
+    Friend Enum jctstatusEnum
+        jctstatusFlowing = 0
+        jctstatusClosed = 1
+        jctstatusOpen = 2
+        jctstatusTankDrainedClosing = 3
+        jctstatusTankDrainedOpening = 4
+        jctstatusInadequate = 5
+        jctstatusOnSuctionSide = 6
+        jctstatusClosing = 7
+        jctstatusPressureKnown = 8
+        jctstatusPipeBreak = 9
+        jctstatusPluggedPipe = 10
+    End Enum
+
+    ''' <summary>How the pipe's roughness or friction is given (Pipe_Cls.RoughnessTypeSelect, friction models), by the
+    ''' type codes of the pipe output text (SolveMod.41.vb): 0 absolute roughness (no case of its own: Colebrook), 1 eps/D,
+    ''' 2 smooth, 3 Hazen-Williams C, 4 friction factor given, 5 MIT crude, 6 Miller, 8 Weymouth (0.032/d^(1/3)).</summary>
+    Friend Enum RoughnessSelectionEnum
+        EpsOverD = 1
+        Hydraulic_Grade_Line = 3
+        E_Factor = 2
+        HighE_FactorReduced = 8
+        Fann_Constant = 4
+        MIT_Crude = 5
+        Miller = 6
+    End Enum
+
+    ''' <summary>The viscosity model of the fluid (ViscosityData.adh); 5/7/8/9/10 are slurry models (5 settling slurry, as ChkFluidSolids and the slurry outputs test it; 9 the regime fractions).</summary>
+    Friend Enum ViscosityIndexEnum
+        NEWTONIAN = 0
+        BINGHAM_PLASTIC = 1
+        POWER_LAW = 2
+        HERSCHEL_BULKHEY = 3
+        DUFFY = 4
+        WILSON_ADDIE_CLIFT = 5
+        BINGHAM = 6
+        WASPMethod = 7
+        TWO_LAYER = 8
+        FourComponentModel = 9
+        NSLSCALEUP = 10
+    End Enum
+
+    ''' <summary>How the ambient pressure varies with elevation (SystemData.AmbientPressureVariation).</summary>
+    Friend Enum AmbientPressureVariationEnum
+        ConstantPressure = 0
+        SubZeroDensity = 1
+        UseTable = 2
+    End Enum
+
+    ''' <summary>Where a pressure value is taken from (GetPAmbientAt's callers pass 0 for the user data).</summary>
+    Friend Enum PressureDataEnum
+        UseFromUserData = 0
+        UseFromSolver = 1
+    End Enum
+
+    ''' <summary>Where the fluid properties come from (the values of SystemData.VariableProperties).</summary>
+    Friend Enum enumVariableProperties
+        SystemProperties = 0
+        FluidProperties = 1
+        ChemPak = 2
+        MultiPhase = 3
+    End Enum
+
+    ''' <summary>How widely fluid properties vary (0 constant, per group, per pipe, per junction).</summary>
+    Friend Enum VarPropEnum
+        ConstFluidProp = 0
+        FluidPropPerPipe = 1
+        FluidPropPerGroup = 2
+        FluidPropPerJct = 3
+    End Enum
+
+    ' Other names the code gives the codes of SystemData.VariableProperties (0 constant
+    ' properties, 1 variable, 2 variable with heat transfer, 3 with heat transfer and several fluids).
+    Friend Const VariableP_Off As Integer = 0
+
+    Friend Enum PropertiesEnum
+        PropertiesConstant = 0
+        PropertiesTempDependent = 1
+    End Enum
+
+    Friend Enum VariablePropertiesEnum
+        FIXED = 0
+        TABLES = 1
+        varpropOn = 1
+    End Enum
+
+    Friend Enum VariablePropertiesTypeEnum
+        vpConstant = 0
+        vpFluidLibrary = 1
+        vpFluidLibraryWithEnergy = 2
+        vpFluidLibraryWithEnergyAndMultipleFluids = 3
+    End Enum
+
+    Friend Enum vbVariableProp
+        CteProperties = 0
+        VariableWAveTempProperties = 1
+        VariableWTempProfileProperties = 2
+        VariableWMatProperties = 3
+    End Enum
+
+    ''' <summary>Up to VariabilityPV the properties depend on pressure and volume only (no energy balance).</summary>
+    Friend Enum SystemPropertyVariabilityEnum
+        VariabilityPV = 1
+        VariabilityPH_PT = 2
+    End Enum
+
+    ''' <summary>SystemData.ConstantDensity: -1 one constant density, 0 not.</summary>
+    Friend Enum vbConstantDensity
+        Non_ConstantDensity = 0
+        ConstantDensity = -1
+    End Enum
+
+    ''' <summary>Solution status codes the back-substitution (XferSolutionVars and friends) writes on pipes and junctions.</summary>
+    Friend Enum SolutionStatusEnum
+        StatusNotSet = 0
+        StatusPipe_OK_Solved = 1
+        StatusPipeLastJunctionNotSolved_UsingLastJunction = 2
+        StatusPipeLastJunctionNotSolved_UsingLastJunctionAndOpposite = 3
+        StatusPipeLastJunctionNotSolved_UsingLastJunctionWasReversed = 4
+        StatusJctLastPipeNotSolved_UsingLastPipe = 5
+        StatusJctLastPipeNotSolved_UsingLastPipeAndOtherPipe = 6
+        StatusJctLastPipeNotSolved_UsingLastPipeWasReversed = 7
+        SETJCT_PRESSURE_FLOW = 11
+        SETLEG_PRESSURE = 12
+        SETLEG_PRESSURE_FLOW = 13
+        SETPRESSURE_RECOVERY_FLOW = 14
+    End Enum
+
+    ''' <summary>Solution status codes of the isolated-tank checks (SolveMod.106).</summary>
+    Friend Enum SolStatusName
+        None = 0
+        IsolatedTankConnectedToPipeRun = 21
+        TankBackFlowIsolatesPipeRun = 22
+        ReducingFlowFromTank = 23
+    End Enum
+
+    ''' <summary>The cross-section of a pipe (Pipe_Cls.Geometry): 3 is a helical coil.</summary>
+    Friend Enum GeometryEnum
+        circular = 0
+        rectangular = 1
+        general = 2
+        helicalCoil = 3
+    End Enum
+
+    ''' <summary>The objects selected in the workspace.</summary>
+    Friend SelectedObjs As New SelectedObjects_Cls
+
+    ''' <summary>The tags (numbers) in use by junctions and by pipes.</summary>
+    Friend JctTagRegister As New TagRegister_Cls
+    Friend PipeTagRegister As New TagRegister_Cls
+
 End Module
+
+''' <summary>A data folder of the program (PathObj).</summary>
+Friend Class ProgramFolder
+
+    ''' <summary>The folder's full path.</summary>
+    Friend CurrentPath As String = ""
+
+    Friend Sub New(ByVal Path As String)
+        CurrentPath = Path
+    End Sub
+
+End Class
+
+''' <summary>Flow or mass flow (as FlowTypeEnum).</summary>
+Friend Enum VolMassFlowType
+    TYPE_VOLFLOW = 0
+    TYPE_MASSFLOW = 1
+End Enum
+
+''' <summary>Pump kinds the system curve switches a pump to (as PumpTypeEnum: 1 fixed flow).</summary>
+Friend Enum PumpTypes
+    TYPE_CURVE_PUMP = 0
+    TYPE_FLOW_PUMP = 1
+    TYPE_MASSFLOW_PUMP = 1
+End Enum
+
+''' <summary>How a pump is defined: PumpCurve (0) a curve pump; above it, fixed flow or others.</summary>
+Friend Enum PumpDefParamEnum
+    PumpCurve = 0
+End Enum
+
+''' <summary>ControlValve.ClosedType: 0 never closes (controls), 1 not closed (fully open), 2 closed.</summary>
+Friend Enum ControlValveClosedType
+    TYPE_NEVER_CLOSES = 0
+    TYPE_NOT_CLOSED = 1
+End Enum
+
+''' <summary>Junction special conditions the system curve sets (as SpecCondEnum; 2 always fully open).</summary>
+Friend Enum SpecialConditionTypeEnum
+    NO_SPECIAL_CONDITION = 0
+    ALWAYS_FULL_OPEN = 2
+End Enum
+
+''' <summary>Unit kinds of output parameters (OutputParameter.UnitType; 6 pressure).</summary>
+Friend Enum ModUnitTypeEnum
+    ModUnitTypePressAbs = 6
+End Enum
+
+''' <summary>The system data class names (SystemData.VariableProperties).</summary>
+Friend NotInheritable Class SystemCharacteristicsData
+    ''' <summary>VariableProperties: 0 constant (the current global) properties, 1 variable.</summary>
+    Friend Enum GlobalOrLocalProperty
+        CurrentGlobal = 0
+        Local = 1
+    End Enum
+End Class
+
+''' <summary>The workspace selection: indexes in PipeObj and JctObj of the selected objects, 1-based.</summary>
+Friend Class SelectedObjects_Cls
+
+    Private mvarPipes As New List(Of Integer)
+    Private mvarJcts As New List(Of Integer)
+
+    Friend ReadOnly Property NumSelectedPipes As Integer
+        Get
+            Return mvarPipes.Count
+        End Get
+    End Property
+
+    Friend ReadOnly Property NumSelectedJcts As Integer
+        Get
+            Return mvarJcts.Count
+        End Get
+    End Property
+
+    ''' <summary>The index in PipeObj of selected pipe k (1 to NumSelectedPipes).</summary>
+    Friend Function GetSelectedPipe(ByVal k As Integer) As Integer
+        Return mvarPipes(k - 1)
+    End Function
+
+    ''' <summary>The index in JctObj of selected junction k (1 to NumSelectedJcts).</summary>
+    Friend Function GetSelectedJct(ByVal k As Integer) As Integer
+        Return mvarJcts(k - 1)
+    End Function
+
+    Friend Sub AddPipe(ByVal PipeIndex As Integer)
+        If Not mvarPipes.Contains(PipeIndex) Then mvarPipes.Add(PipeIndex)
+    End Sub
+
+    Friend Sub AddJct(ByVal JctIndex As Integer)
+        If Not mvarJcts.Contains(JctIndex) Then mvarJcts.Add(JctIndex)
+    End Sub
+
+    Friend Sub Clear()
+        mvarPipes.Clear()
+        mvarJcts.Clear()
+    End Sub
+
+End Class
+
+''' <summary>
+''' The tags (numbers) of one kind of object: those in use and those of deleted objects that
+''' are held back until CleanUpDeletedTags frees them.
+''' </summary>
+Friend Class TagRegister_Cls
+
+    Private mvarUsed As New HashSet(Of Integer)
+    Private mvarDeleted As New HashSet(Of Integer)
+
+    Friend Sub AddTag(ByVal Tag As Integer)
+        mvarUsed.Add(Tag)
+        mvarDeleted.Remove(Tag)
+    End Sub
+
+    ''' <summary>Marks a tag as deleted; it stays taken until CleanUpDeletedTags.</summary>
+    Friend Sub DeleteTag(ByVal Tag As Integer)
+        If mvarUsed.Remove(Tag) Then mvarDeleted.Add(Tag)
+    End Sub
+
+    Friend Function IsTagUsed(ByVal Tag As Integer) As Boolean
+        Return mvarUsed.Contains(Tag) Or mvarDeleted.Contains(Tag)
+    End Function
+
+    ''' <summary>Frees the tags of deleted objects (before a run: the results name only live objects).</summary>
+    Friend Sub CleanUpDeletedTags()
+        mvarDeleted.Clear()
+    End Sub
+
+    Friend Sub Clear()
+        mvarUsed.Clear()
+        mvarDeleted.Clear()
+    End Sub
+
+End Class

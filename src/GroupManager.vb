@@ -57,4 +57,20 @@ Friend Class GroupManager
         List.BindEnd()
     End Sub
 
+    ''' <summary>The index of the group named GroupName (case ignored) and, when GroupType is given (not -1), of that Group_Cls.grouptypeEnum type; 0 when there is none.</summary>
+    Friend Function GetGroupNameIndex(ByVal GroupName As String, Optional ByVal GroupType As Integer = -1) As Integer
+        For i As Integer = 1 To NumGroups
+            If GroupType >= 0 AndAlso Item(i).GroupType <> GroupType Then Continue For
+            If String.Equals(Item(i).GroupName.Trim, GroupName.Trim, StringComparison.OrdinalIgnoreCase) Then Return i
+        Next
+        Return 0
+    End Function
+
+    ''' <summary>SetObjectIndices of every group.</summary>
+    Friend Sub SetObjectIndices()
+        For i As Integer = 1 To NumGroups
+            Item(i).SetObjectIndices()
+        Next
+    End Sub
+
 End Class

@@ -91,4 +91,83 @@ Friend Class Group_Cls
         Loop
     End Sub
 
+    ''' <summary>Numbers (tags) of the group's pipes and junctions, 1-based; SetObjectIndices finds their indexes.</summary>
+    Private mvarPipeTags As New List(Of Integer) From {0}
+    Private mvarJctTags As New List(Of Integer) From {0}
+    Private mvarPipeIndexes As New List(Of Integer) From {0}
+    Private mvarJctIndexes As New List(Of Integer) From {0}
+    ''' <summary>Names of the groups inside this one.</summary>
+    Friend SubGroups As New List(Of String)
+
+    Friend Sub AddPipeTag(ByVal Tag As Integer)
+        If Not mvarPipeTags.Contains(Tag) Then mvarPipeTags.Add(Tag) : mvarPipeIndexes.Add(0)
+    End Sub
+
+    Friend Sub AddJctTag(ByVal Tag As Integer)
+        If Not mvarJctTags.Contains(Tag) Then mvarJctTags.Add(Tag) : mvarJctIndexes.Add(0)
+    End Sub
+
+    Friend Function NumPipes() As Integer
+        Return mvarPipeTags.Count - 1
+    End Function
+
+    Friend Function NumJcts() As Integer
+        Return mvarJctTags.Count - 1
+    End Function
+
+    Friend ReadOnly Property NumSubGroups As Integer
+        Get
+            Return SubGroups.Count
+        End Get
+    End Property
+
+    Friend ReadOnly Property PipeTag(ByVal Index As Integer) As Integer
+        Get
+            Return mvarPipeTags(Index)
+        End Get
+    End Property
+
+    Friend ReadOnly Property JctTag(ByVal Index As Integer) As Integer
+        Get
+            Return mvarJctTags(Index)
+        End Get
+    End Property
+
+    ''' <summary>Index in PipeObj of the group's pipe Index (0 when the pipe no longer exists).</summary>
+    Friend ReadOnly Property PipeIndex(ByVal Index As Integer) As Integer
+        Get
+            Return mvarPipeIndexes(Index)
+        End Get
+    End Property
+
+    Friend ReadOnly Property JctIndex(ByVal Index As Integer) As Integer
+        Get
+            Return mvarJctIndexes(Index)
+        End Get
+    End Property
+
+    Friend Function IsPipeInGroup(ByVal Tag As Integer) As Boolean
+        Return mvarPipeTags.IndexOf(Tag, 1) > 0
+    End Function
+
+    Friend Function IsJctInGroup(ByVal Tag As Integer) As Boolean
+        Return mvarJctTags.IndexOf(Tag, 1) > 0
+    End Function
+
+    ''' <summary>Finds the index in PipeObj / JctObj of every pipe and junction of the group from its tag.</summary>
+    Friend Sub SetObjectIndices()
+        For k As Integer = 1 To NumPipes()
+            mvarPipeIndexes(k) = 0
+            For i As Integer = 1 To MaxPipeIndex
+                If PipeObj(i).Number = mvarPipeTags(k) Then mvarPipeIndexes(k) = i : Exit For
+            Next
+        Next
+        For k As Integer = 1 To NumJcts()
+            mvarJctIndexes(k) = 0
+            For j As Integer = 1 To MaxJctIndex
+                If JctObj(j).Number = mvarJctTags(k) Then mvarJctIndexes(k) = j : Exit For
+            Next
+        Next
+    End Sub
+
 End Class

@@ -83,4 +83,24 @@ Friend Class OutputData_Cls
         GAUGE = 1
     End Enum
 
+    ''' <summary>True once a run has produced output.</summary>
+    Friend IsThereOutput As Boolean
+    ''' <summary>1: results become the initial guesses after a run.</summary>
+    Friend AutoTransfer As Integer
+    ''' <summary>1: output goes to the printer / to a file after a run.</summary>
+    Friend OutputToPrinter As Integer
+    Friend OutputToFile As Integer
+    ''' <summary>0 single scenario, otherwise the multi-scenario display.</summary>
+    Friend MultiScenDisplay As Integer
+    ''' <summary>-1: the mass and energy balance is shown in detail.</summary>
+    Friend BalanceDetail As Integer
+    ''' <summary>1: the model is saved with the initial guesses taken from the results.</summary>
+    Friend SaveModel As Integer
+    Friend DetailedOptControls As Boolean
+    Friend ShowOptOnly As Boolean
+    Friend HighlightOpt As Boolean
+    Friend DontShowZeroCost As Boolean
+    Friend GroupPipeCosts As Boolean
+    Friend ShowSubTotalsOnly As Boolean
+
 End Class

@@ -38,4 +38,15 @@ Friend Class ParameterData_Cls
     ''' <summary>Largest number of data points the model's tables (the spec windows' grids) hold.</summary>
     Friend MaxDataPointsInTablesThisModel As Integer = 50
 
+    ''' <summary>The unit families of PreferredUnits.</summary>
+    Friend Enum UnitType
+        LENGTH = 0
+        PRESSURE = 6
+        TEMP = 7
+        DENSITY = 8
+        TIME = 24
+    End Enum
+    ''' <summary>0 engineering (US) units, 1 metric.</summary>
+    Friend UnitSystem As Integer
+
 End Class

@@ -30,4 +30,23 @@ Friend Class SolutionData_Cls
     ''' <summary>The number of heat transfer sections of each pipe (10 by default, as for heat exchangers).</summary>
     Friend NumPipeThermSections As Integer = 10
 
+    ''' <summary>Temperature/enthalpy tolerance: type 0 relative, 1 absolute; with its units.</summary>
+    Friend TemperatureEnthalpyType As Integer
+    Friend AbsTemperatureEnthalpy As Single = 0.0001F
+    Friend RelTemperatureEnthalpy As Single = 0.0001F
+    Friend TemperatureEnthalpyUnits As String = "deg. R"
+    ''' <summary>Pressure and temperature limits of the run (below -9999 none).</summary>
+    Friend MaxPressureLimit As Single = -99999.0F
+    Friend MinPressureLimit As Single = -99999.0F
+    Friend MaxMinPressureLimitUnits As String = "psia"
+    Friend MaxTemperatureLimit As Single = -99999.0F
+    Friend MinTemperatureLimit As Single = -99999.0F
+    Friend MaxMinTemperatureLimitUnits As String = "deg. F"
+    Friend MaxIterBetweenFlowChangeLowering As Integer = 1000
+    Friend UseAutoRelaxWhenFixed As Boolean
+    Friend UseExhaustivePressureTolerance As Boolean
+    ''' <summary>Multiplier on the settling velocity for the initial flow guess of slurries.</summary>
+    Friend VsmMultiplier As Single = 2.0F
+    Friend NumHEXThermSections As Integer = 10
+
 End Class

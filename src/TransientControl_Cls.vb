@@ -31,4 +31,18 @@ Partial Friend Class TransientControl_Cls
     ''' <summary>Relaxation of the finite tank level iteration of a time step: new = old + Relaxation·(candidate − old); 1 takes the candidate.</summary>
     Friend Relaxation As Single = 1.0F
 
+    Friend StopTimeSeconds As Single
+    ''' <summary>Time step as entered and in seconds; TotalTimeSteps of the run; output every Frequency steps.</summary>
+    Friend TimeStep As Single = 1.0F
+    Friend TimeStepUnits As String = "seconds"
+    Friend TimeStepSeconds As Single = 1.0F
+    Friend TotalTimeSteps As Integer
+    Friend Frequency As Integer = 1
+    Friend TimeUnits As String = "seconds"
+    Friend MaxIterations As Integer = 100
+    Friend RelativeTolerance As Single = 0.0001F
+    Friend AbsoluteTolerance As Single = 0.001F
+    Friend AbsoluteToleranceUnits As String = "feet"
+    Friend AbsoluteToleranceFt As Single
+
 End Class

@@ -53,10 +53,6 @@ Partial Module SolveMod
     ''' <summary>Set once the vacuum valve message has been shown in this run.</summary>
     Friend VacValveMgsShown As Boolean
 
-End Module
-
-Partial Module SolveMod
-
     ''' <summary>The name of roughness type RoughType (RoughnessSelectionEnum) for the types reported by name: 5 the MIT crude oil and 6 the Miller slurry friction correlations.</summary>
     Friend Function GetRoughText(ByVal RoughType As Integer) As String
         Select Case RoughType
@@ -209,10 +205,6 @@ Partial Module SolveMod
         Next i
         WriteDebugLineToFile(Text.ToString(), 0, "", 1, 0, False)
     End Sub
-
-End Module
-
-Partial Module SolveMod
 
     ''' <summary>
     ''' Darby three-K constants (K1, Ki, Kd, for K = K1/Re + Ki·(1 + Kd/D^0.3) with D in inches)

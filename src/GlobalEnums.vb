@@ -1,4 +1,10 @@
+''' <summary>Code lists shared across the program, named by module (GlobalEnums.X).</summary>
 Partial Friend Module GlobalEnums
+
+    ''' <summary>Demo options compared with DemoType; same codes as DemoTypeEnum (never 4).</summary>
+    Friend Enum DemoVersion
+        DEMOFathomD = 2
+    End Enum
 
     ''' <summary>Junction SpecialCondition of a relief valve set as a flow condition (same code as JunctionCommon.specialConditionEnum.FixedFlowValve).</summary>
     Friend Enum BoundaryCondition

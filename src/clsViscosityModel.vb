@@ -1,3 +1,4 @@
+''' <summary>The fluid's viscosity model (SystemData.ViscosityData, Pipe_Cls.ViscosityData).</summary>
 Partial Friend Class clsViscosityModel
 
     Private mvarConstantUnits(10) As String
@@ -61,5 +62,32 @@ Partial Friend Class clsViscosityModel
     Friend Function StockTextBH(ByVal PulpType As Integer) As String
         Return "Brecht and Heller Stock " & CStr(PulpType)
     End Function
+
+    ''' <summary>The pulp (stock) models among the viscosity models.</summary>
+    Friend Enum PipeModel
+        Newtonian = 0
+        DuffyHendricks = 4
+        BrechtHeller = 6
+    End Enum
+    ''' <summary>The model (ViscosityIndexEnum), 0 Newtonian.</summary>
+    Friend adh As Integer = ViscosityIndexEnum.NEWTONIAN
+    Friend ViscosityModel As Integer
+    Friend ViscosityMethod As Integer
+    Friend PulpType As Integer
+    Friend C1 As Single
+    Friend C2 As Single
+    Friend NonNewtNum As Single
+    Friend KPowerLawSolver, nPowerLawSolver As Double
+    Friend KHerschelBulkleySolver, nHerschelBulkleySolver, SyHerschelBulkleySolver As Double
+    Friend SyBinghamSolver, RcBinghamSolver As Double
+    Private mvarConstants(10) As Single
+    Friend Property ViscosityConstant(ByVal Index As Integer) As Single
+        Get
+            Return mvarConstants(Index)
+        End Get
+        Set(ByVal Value As Single)
+            mvarConstants(Index) = Value
+        End Set
+    End Property
 
 End Class

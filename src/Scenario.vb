@@ -1,4 +1,31 @@
+''' <summary>One scenario: its name and its path down the scenario tree, names joined by "/".</summary>
 Partial Friend Class Scenario
+    Friend Name As String = ""
+    Friend FullPath As String = ""
+    ''' <summary>Index in ScenarioMgr.Scenario of the parent scenario; 0 for the base scenario.</summary>
+    Friend ParentIndex As Integer
+
+    ''' <summary>The sections of the system properties that a child scenario may take from its parent; 999 is all of them.</summary>
+    Friend Enum SysPropSameAsParentSection
+        Fluid = 1
+        AllSections = 999
+    End Enum
+
+    ''' <summary>True for each section (SysPropSameAsParentSection) that follows the parent scenario.</summary>
+    Friend SysPropsSameAsParent As New HashSet(Of SysPropSameAsParentSection)
+
+    ''' <summary>
+    ''' Makes a section of the system properties (or all of them, 999) follow the parent
+    ''' scenario. The base scenario has no parent and is left as it is.
+    ''' </summary>
+    Friend Sub SetSysPropsSameAsParent_Fathom(ByVal Section As SysPropSameAsParentSection)
+        If ParentIndex <= 0 Then Exit Sub
+        If Section = SysPropSameAsParentSection.AllSections Then
+            SysPropsSameAsParent.Add(SysPropSameAsParentSection.Fluid)
+        Else
+            SysPropsSameAsParent.Add(Section)
+        End If
+    End Sub
 
     ''' <summary>Prefix of the archive lines that keep one object's results: "OBJECT,type,level,tag,value,value,…".</summary>
     Friend Const ArchiveObject As String = "OBJECT,"
@@ -160,5 +187,85 @@ Partial Friend Class Scenario
         If Field < 1 Or Field > List(Index).Length Then Return ""
         Return List(Index)(Field - 1)
     End Function
+
+    Friend Const ArchiveGeneral As String = "GENERAL,"
+    Friend Const ArchiveFile As String = "OUTFILE,"
+    Friend Const ArchiveResult As String = "RESULT,"
+    Friend Const ArchiveMessage As String = "MESSAGE,"
+
+    ''' <summary>File name (with extension, no folder) of the scenario's results file; it lies beside the model.</summary>
+    Friend TransientOutputFileName As String = ""
+    ''' <summary>Name, without extension, of the scenario's printed output file.</summary>
+    Friend ScenarioOutputFileName As String = ""
+    ''' <summary>True when the scenario is one of those a batch run of selected scenarios runs.</summary>
+    Friend IncludeInBatchFile As Boolean
+
+    ''' <summary>
+    ''' The scenario's saved run, one line each, in the order ArchiveOutput and
+    ''' ArchiveMsgMgrOutput write them: "GENERAL,type,record", "OUTFILE,name", "RESULT,results
+    ''' file line", "MESSAGE,message". The model file keeps these lines as they are.
+    ''' </summary>
+    Friend OutputArchive As New List(Of String)
+
+    ''' <summary>The full path of the results file, beside the model; "" when the scenario has none.</summary>
+    Friend ReadOnly Property TransientOutputFileNameFullPath As String
+        Get
+            Dim Name As String = TransientOutputFileName
+            If String.IsNullOrEmpty(Name) Then Name = ArchivedFileName()
+            If String.IsNullOrEmpty(Name) Then Return ""
+            Return CommonFiles.BuildFilePath(Name, 7, 0)
+        End Get
+    End Property
+
+    ''' <summary>True when the scenario's results file is there.</summary>
+    Friend ReadOnly Property DoesOutFileExist As Boolean
+        Get
+            Return CommonFiles.FileExists(TransientOutputFileNameFullPath)
+        End Get
+    End Property
+
+    ''' <summary>The archived messages (MessageMgr archive lines).</summary>
+    Friend Function GetAllMsgMgrArchiveLines() As List(Of String)
+        Return OutputArchive.Where(Function(l) l.StartsWith(ArchiveMessage)).Select(Function(l) l.Substring(ArchiveMessage.Length)).ToList()
+    End Function
+
+    ''' <summary>True when the scenario has an archived run whose results file is there or can be written back from the archive.</summary>
+    Friend Function HasArchivedOutput() As Boolean
+        If Not OutputArchive.Any(Function(l) l.StartsWith(ArchiveGeneral)) Then Return False
+        If DoesOutFileExist Then Return True
+        Return OutputArchive.Any(Function(l) l.StartsWith(ArchiveResult))
+    End Function
+
+    ''' <summary>Writes the results file again from the copy in the archive (a model saved with results, opened where its results file is missing).</summary>
+    Friend Sub RestoreResultsFile()
+        If String.IsNullOrEmpty(TransientOutputFileName) Then TransientOutputFileName = ArchivedFileName()
+        Dim Lines As List(Of String) = OutputArchive.Where(Function(l) l.StartsWith(ArchiveResult)).Select(Function(l) l.Substring(ArchiveResult.Length)).ToList()
+        If Lines.Count = 0 OrElse String.IsNullOrEmpty(TransientOutputFileName) Then Exit Sub
+        Try
+            IO.File.WriteAllLines(TransientOutputFileNameFullPath, Lines)
+        Catch ex As Exception
+            CommonFiles.WriteLog(ex)
+        End Try
+    End Sub
+
+    Private Function ArchivedFileName() As String
+        For Each Line As String In OutputArchive
+            If Line.StartsWith(ArchiveFile) Then Return Line.Substring(ArchiveFile.Length)
+        Next
+        Return ""
+    End Function
+
+    ''' <summary>
+    ''' Stores the current run in this (the active) scenario: with KeepOutput its results go to the
+    ''' scenario's archive (ScenarioMgr.ArchiveOutput, silently), then the model file is saved so
+    ''' the scenario keeps them.
+    ''' </summary>
+    Friend Sub UpdateCurrentScenarioSettings(ByVal KeepOutput As Boolean)
+        If KeepOutput AndAlso OutputData.IsThereOutput Then ScenarioMgr.ArchiveOutput(True)
+        SaveBuildFile(0, 0, True, False, True, Nothing)
+    End Sub
+
+    ''' <summary>Greater than 0: the scenario may be looked at but not changed (spec windows open read-only).</summary>
+    Friend ReadOnlyScenarioFlag As Integer
 
 End Class
