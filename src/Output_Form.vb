@@ -245,7 +245,7 @@ Partial Friend Class Output_Form
 
         LBL_Directions.Dock = DockStyle.Fill
         LBL_Directions.TextAlign = ContentAlignment.MiddleCenter
-        LBL_Directions.Text = "No output is available. Run the model (Run Model on the Analysis menu) to see its results here."
+        LBL_Directions.Text = "No output is available. Run the model (Run Model on the Run menu) to see its results here."
         LBL_Directions.Visible = True
 
         Controls.Add(pnlTabs)
