@@ -201,10 +201,10 @@ Partial Class TransferAEX_Form
                 ' the fluid and title are still imported but the pump is left as it was.
                 If OPT_AnalysisCase_Rated.Checked = True Then 'only bring over Rated Values if they chose Rated Table
                     JctObj(lngIndex).JPump.PumpType = 1
-                    ' RatedCapacity must be numeric text or "Unspecified", because CDbl fails on
-                    ' any other string. When unspecified, only the units become "None" and
+                    ' RatedCapacity holds the datasheet's number or the text "Unspecified", so it
+                    ' is compared as text. When unspecified, only the units become "None" and
                     ' DesignFlowHead keeps its old value.
-                    If RatedCapacity <> "Unspecified" Then
+                    If CStr(RatedCapacity) <> "Unspecified" Then
                         JctObj(lngIndex).JPump.DesignFlowHead = CDbl(RatedCapacity)
                         JctObj(lngIndex).JPump.DesignFlowHeadUnits = CStr(RatedCapacityUnits)
                     Else

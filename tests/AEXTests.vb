@@ -113,6 +113,25 @@ Public Class AEXTests
     End Sub
 
     <Fact>
+    Public Sub RatedImport_GivesThePumpTheRatedFlow_AndSaveKeepsIt()
+        Dim Pump As Integer = OpenPumpLine(False)
+        Dim Import As TransferAEX_Form = ImportWindow(IO.Path.Combine(Data, "Pump Datasheet.xml"))
+        Assert.True(Import.OPT_AnalysisCase_Rated.Checked)
+        Using Dialogs As New DialogWatcher
+            Import.BTN_OK.PerformClick()
+        End Using
+        Assert.False(Import.Visible)
+        Assert.True(SaveBuildFile(0, 0, True, False, True, ProjectPathName))
+        Dim ErrorText As String = ""
+        Assert.True(OpenNamedBuildFile(False, ErrorText), ErrorText)
+        With JctObj(Pump).JPump
+            Assert.Equal(1, .PumpType)
+            Assert.Equal(500.0F, .DesignFlowHead)
+            Assert.Equal("gal/min", .DesignFlowHeadUnits)
+        End With
+    End Sub
+
+    <Fact>
     Public Sub Import_RefusesADatasheetWithAnUnknownFlowUnit()
         Dim Path As String = IO.Path.Combine(WorkDir, "unknown-unit.xml")
         IO.File.WriteAllText(Path, IO.File.ReadAllText(IO.Path.Combine(Data, "Pump Datasheet.xml")).Replace("US_gal/min", "furlong/fortnight"))
