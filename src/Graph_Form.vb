@@ -67,9 +67,16 @@ Friend Class Graph_Form
         Controls.Add(Side)
         AddHandler CMB_GraphType.SelectedIndexChanged, Sub() FillChoices()
         AddHandler CMB_Parameter.SelectedIndexChanged, Sub()
-                                                           ' A transient parameter is shown in its unit family's base unit.
+                                                           ' A transient parameter is shown in its unit family's base unit; the profile's pressures in psia,
+                                                           ' the pump graph's pressure in psid, and heads, gradelines and elevation in feet.
                                                            Dim Param As OutputParameter = TransientParam(CMB_Parameter.SelectedIndex)
-                                                           If Param IsNot Nothing Then TXT_Units.Text = If(Param.UnitType >= 0, UnitFamily(Param.UnitType).BaseUnit, "")
+                                                           If Param IsNot Nothing Then
+                                                               TXT_Units.Text = If(Param.UnitType >= 0, UnitFamily(Param.UnitType).BaseUnit, "")
+                                                           ElseIf GraphType = GraphTypeEnum.Profile Then
+                                                               TXT_Units.Text = If(CMB_Parameter.SelectedIndex < 2, "psia", "feet")
+                                                           ElseIf GraphType = GraphTypeEnum.PumpVsSystemCurve Then
+                                                               TXT_Units.Text = If(CMB_Parameter.SelectedIndex = 1, "psid", "feet")
+                                                           End If
                                                        End Sub
         AddHandler LST_Objects.ItemCheck, Sub(s, a)
                                               Dim Idx As Integer = ListedIndexes(a.Index)
@@ -157,7 +164,6 @@ Friend Class Graph_Form
         Select Case GraphType
             Case GraphTypeEnum.Profile
                 CMB_Parameter.Items.AddRange(New Object() {"Pressure Stagnation", "Pressure Static", "HGL", "EGL", "Elevation"})
-                TXT_Units.Text = "psia"
                 LBL_Objects.Text = "Pipes of the path (in path order)"
                 For P As Integer = 1 To MaxPipeIndex
                     LST_Objects.Items.Add(PipeObj(P).NumberAndName(True, 1, False))
@@ -165,7 +171,6 @@ Friend Class Graph_Form
                 Next
             Case GraphTypeEnum.PumpVsSystemCurve
                 CMB_Parameter.Items.AddRange(New Object() {"Head (HGL)", "Pressure"})
-                TXT_Units.Text = "feet"
                 LBL_Objects.Text = "Pump"
                 For J As Integer = 1 To MaxJctIndex
                     If JctObj(J).JctType = 17 Then
