@@ -133,38 +133,43 @@ Friend Module CommonFiles
     ''' <summary>
     ''' Asks for a file to open with FORMMDI.CMDialogOpen (Title, Filter, DefaultExt, FileName as the
     ''' name first offered, InitialDirectory when given); the chosen name is left in
-    ''' FORMMDI.CMDialogOpen.FileName. Returns OK or Cancel.
+    ''' FORMMDI.CMDialogOpen.FileName. Returns OK or Cancel. The dialog's Title, Filter and DefaultExt
+    ''' are put back afterwards, as File > Open shows it with the model-file settings the designer gives it.
     ''' </summary>
     Friend Function DisplayOpenFileDialog(ByVal Title As String, ByVal Filter As String, ByVal DefaultExt As String, ByVal FileName As String,
                                           ByVal Owner As IWin32Window, ByVal InitialDirectory As String) As DialogResult
         Err.Clear()
         With FORMMDI.CMDialogOpen
+            Dim Kept() As String = {.Title, .Filter, .DefaultExt}
             .Title = Title
             .Filter = Filter
             .DefaultExt = DefaultExt.TrimStart("."c)
             .FileName = If(FileName Is Nothing OrElse FileName.Contains("*"), "", FileName)
             If Not String.IsNullOrEmpty(InitialDirectory) Then .InitialDirectory = InitialDirectory
             .CheckFileExists = True
-            Return .ShowDialog(Owner)
+            DisplayOpenFileDialog = .ShowDialog(Owner)
+            .Title = Kept(0) : .Filter = Kept(1) : .DefaultExt = Kept(2)
         End With
     End Function
 
     ''' <summary>
     ''' Asks for a file name to save to with FORMMDI.CMDialogSave, as DisplayOpenFileDialog; with
     ''' OverwritePrompt an existing file must be confirmed. The chosen name is left in
-    ''' FORMMDI.CMDialogSave.FileName.
+    ''' FORMMDI.CMDialogSave.FileName; Title, Filter and DefaultExt are put back afterwards.
     ''' </summary>
     Friend Function DisplaySaveFileDialog(ByVal Title As String, ByVal Filter As String, ByVal DefaultExt As String, ByVal FileName As String,
                                           ByVal Owner As IWin32Window, ByVal InitialDirectory As String, ByVal OverwritePrompt As Boolean) As DialogResult
         Err.Clear()
         With FORMMDI.CMDialogSave
+            Dim Kept() As String = {.Title, .Filter, .DefaultExt}
             .Title = Title
             .Filter = Filter
             .DefaultExt = DefaultExt.TrimStart("."c)
             .FileName = If(FileName Is Nothing OrElse FileName.Contains("*"), "", FileName)
             If Not String.IsNullOrEmpty(InitialDirectory) Then .InitialDirectory = InitialDirectory
             .OverwritePrompt = OverwritePrompt
-            Return .ShowDialog(Owner)
+            DisplaySaveFileDialog = .ShowDialog(Owner)
+            .Title = Kept(0) : .Filter = Kept(1) : .DefaultExt = Kept(2)
         End With
     End Function
 
