@@ -32,7 +32,8 @@ Partial Friend Class MDI_Form
     ''' <summary>
     ''' Starts an empty model: no project file, no pipes or junctions, default system data, an
     ''' empty workspace, and no results (the output window and the windows built from it are
-    ''' cleared and closed).
+    ''' cleared and closed). The workspace is maximized again, as in MNU_FileOpen: showing one
+    ''' of those windows over it had left it a small title bar.
     ''' </summary>
     Public Sub MNU_FileNew()
         ProjectName = "Untitled"
@@ -41,6 +42,7 @@ Partial Friend Class MDI_Form
         ClearOutputWindows(True, True, False, False, False)
         FORMWorkspace.DiagramWS.AFTClear()
         FORMWorkspace.FillObjectList()
+        FORMWorkspace.WindowState = FormWindowState.Maximized
         Me.Text = AppNameVer
     End Sub
 
@@ -60,6 +62,7 @@ Partial Friend Class MDI_Form
         Cursor.Current = Cursors.Default
         FORMWorkspace.DiagramWS.AFTClear()
         FORMWorkspace.FillObjectList()
+        FORMWorkspace.WindowState = FormWindowState.Maximized
         Me.Text = If(ProjectPathName.Length = 0, AppNameVer, AppNameVer & " - " & ProjectName)
     End Sub
 
