@@ -47,10 +47,11 @@ Partial Friend Class MDI_Form
     End Sub
 
     ''' <summary>
-    ''' Asks for a model file (CMDialogOpen) and opens it, clearing the former model's results. A
+    ''' Asks for a model file (CMDialogOpen, no name offered) and opens it, clearing the former model's results. A
     ''' file that cannot be read is reported and leaves an empty, untitled model.
     ''' </summary>
     Public Sub MNU_FileOpen()
+        CMDialogOpen.FileName = ""
         If CMDialogOpen.ShowDialog(Me) <> DialogResult.OK Then Exit Sub
         ProjectPathName = CMDialogOpen.FileName
         ClearOutputWindows(True, True, False, False, False)
