@@ -305,9 +305,20 @@ Friend Class Graph_Form
             ShowMessage("No graph could be built from the results for this choice.")
             Exit Sub
         End If
+        GraphUC.JunctionLabels.Clear()      ' a profile's Plot sets its path's; other graphs have none
         LastGraphData(0).Plot(GraphUC)
         GraphUC.DrawLabels()
         If ErrorMessages.Count > 0 Then ShowMessage(String.Join(vbCrLf, ErrorMessages))
+    End Sub
+
+    ''' <summary>Empties the chart when the results are gone: no series, titles, path labels or legend.</summary>
+    Friend Sub ClearGraph()
+        LastGraphData = Nothing
+        GRA_Data.Series.Clear()
+        GraphUC.RemoveSeriesNotShownLabel()
+        GraphUC.JunctionLabels.Clear()
+        GraphUC.GraphHeader.Text = ""
+        GraphUC.GraphAxisX.Title.Text = "" : GraphUC.GraphAxisY.Title.Text = "" : GraphAxisY2.Title.Text = ""
     End Sub
 
     Private Sub BTN_Generate_Click(ByVal sender As Object, ByVal e As EventArgs) Handles BTN_Generate.Click

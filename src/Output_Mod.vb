@@ -793,9 +793,12 @@ Partial Module Output_Mod
         If ClearDependent Then ClearOutputDependentWindows()
     End Sub
 
-    ''' <summary>Hides the windows built from the results: the graph window and the visual report.</summary>
+    ''' <summary>Clears and hides the windows built from the results: the graph window and the visual report.</summary>
     Friend Sub ClearOutputDependentWindows()
-        If FORMGraph IsNot Nothing AndAlso Not FORMGraph.IsDisposed Then FORMGraph.Hide()
+        If FORMGraph IsNot Nothing AndAlso Not FORMGraph.IsDisposed Then
+            FORMGraph.ClearGraph()
+            FORMGraph.Hide()
+        End If
         ClearVR()
     End Sub
 

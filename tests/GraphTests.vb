@@ -50,6 +50,16 @@ Public Class GraphTests
     End Sub
 
     <Fact>
+    Public Sub ClearingTheResults_EmptiesTheGraphWindowsChart()
+        Open("Graph Two Tanks.fth", True)
+        Generate(GraphTypeEnum.Profile, 1)
+        ClearOutputWindows(True, True, False, False, False)
+        Assert.Empty(FORMGraph.GRA_Data.Series)
+        Assert.Empty(FORMGraph.GraphUC.JunctionLabels)
+        Assert.Equal("", FORMGraph.GraphUC.GraphHeader.Text)
+    End Sub
+
+    <Fact>
     Public Sub PumpCurve_PointsLieOnThePumpsCurveFit()
         Open("Graph Pump.fth", False)
         FORMGraph.GraphType = GraphTypeEnum.PumpVsSystemCurve
