@@ -112,7 +112,7 @@ Partial Module AFTGraphFunctions
 					.ThisIsATempObj = True
 					.CopyMeFrom(JctObj(i), 5)
 
-					.SpecialCondition = 2
+					JctObj(i).SpecialCondition = 2
 				End With
 			End If
 		Next
@@ -216,7 +216,7 @@ Partial Module AFTGraphFunctions
 
 				Dim SaveHt As Single = 0
 				' Loop and build the pump curve.
-				Dim MdotOnPumpCurve As Integer
+				Dim MdotOnPumpCurve As Single
 				Dim x As Single
 				Dim y As Single
 
@@ -485,12 +485,12 @@ Partial Module AFTGraphFunctions
 
 						With Slurry
 							' Save the density/viscosity and then the flowrate in short-hand notation.
-							.SlurryRho = PipeObj(1).rho
-							.SlurryMdot = Math.Abs(PipeObj(1).OutputFlowPipe)
+							.SlurryRho = PipeObj(uIndexPipeC).rho
+							.SlurryMdot = Math.Abs(PipeObj(uIndexPipeC).OutputFlowPipe)
 							.SlurryQ = .SlurryMdot / .SlurryRho
-							.SlurryV = .SlurryQ / PipeObj(1).Area(diaChangeEnum.diaSolverReduced)
-							.SlurrySs = PipeObj(1).SLROutput_Ss
-							.SlurryCvd = PipeObj(1).SLROutput_Cvd
+							.SlurryV = .SlurryQ / PipeObj(uIndexPipeC).Area(diaChangeEnum.diaSolverReduced)
+							.SlurrySs = PipeObj(uIndexPipeC).SLROutput_Ss
+							.SlurryCvd = PipeObj(uIndexPipeC).SLROutput_Cvd
 
 							' * REBUILD THE FLOW CONVERSION BECAUSE THE DENSITY, VISCOSITY HAVE CHANGED
 							Select Case Instruction.SlurryFlowParamName
@@ -577,7 +577,7 @@ Partial Module AFTGraphFunctions
 		Next
 
 		' restore the original flow of the flow junction
-		If FlowJunctionIndex > 0 And FlowJCFlowKnownMdot > 0 Then
+		If FlowJunctionIndex > 0 Then
 			JctObj(FlowJunctionIndex).JFlowKnown.Flow = FlowJCFlowKnownMdot
 		End If
 		JctObj(uIndexSys).SystemCurveIsFixedFlow = False
