@@ -368,8 +368,6 @@ Partial Module AFTGraphFunctions
                         If ShowCorrection Then
                             GetCurvesToPlotByLoop.Item(GetCurvesToPlotByLoop.Count - 1).Add(PlotType.Correction)
                         End If
-                        If ShowAOR Then GetCurvesToPlotByLoop.Item(GetCurvesToPlotByLoop.Count - 1).Add(PlotType.AOR)
-                        If ShowPOR Then GetCurvesToPlotByLoop.Item(GetCurvesToPlotByLoop.Count - 1).Add(PlotType.POR)
                     End If
                     If ShowMinCurve Then
                         GetCurvesToPlotByLoop.Add(GetCurvesToPlotByLoop.Count, New List(Of PlotType))
