@@ -223,7 +223,7 @@ Partial Module AFTGraphFunctions
                     Dim PipeProfileValue(Tmin) As Single
 
                     Select Case ParamID
-                        Case transFilePipeEnum.transFilePipeVolFlow, transFilePipeEnum.transFilePipeEGL
+                        Case transFilePipeEnum.transFilePipeVolFlow, transFilePipeEnum.transFilePipeEGL, transFilePipeEnum.transFilePipeVolFlowUp, transFilePipeEnum.transFilePipeVelocityUp, transFilePipeEnum.transFilePipeVelocityDown
 
 
                             TransOutFile.GetRangeValues(TransObjTypeEnum.TransObjTypePipe, FilePipeIndex, PipeProfileParameters(ParamID).InletPipeOutputType, CommonTime, InletValue, 0.0F, -1.0F, 0, ComponentData.TransientControl.TotalTimeSteps, "None", True, False, Nothing)
