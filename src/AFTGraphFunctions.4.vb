@@ -190,14 +190,14 @@ Partial Module AFTGraphFunctions
                     ' compute DP w/r/t piping to get correction for this flow in straight pipe
                     Dim CorCalcDP As Single
                     If PlotSetByLoopMult(loopmultiplier).Contains(AFTGraphInstruction_PumpvSystem.PlotType.Corrected) Then
-                        Dim StPipeDeltaP As Single
+                        Dim StPipeDeltaP As Single = 0
                         Try
                             ' This always reads the first station entry, since H2OCol stays 0. A
-                            ' failed lookup is ignored and leaves StPipeDeltaP at its last value:
-                            ' zero before any success, otherwise the previous point's loss.
+                            ' failed lookup leaves StPipeDeltaP at zero for this point and is
+                            ' noted in the curve explanation.
                             StPipeDeltaP = Instruction.PumpStationInfo(H2OCol).PumpStationPipingdP.GetInterpolatedValue(CalcFlow * FlowUnitFactor, 1, True, False, 0)
                         Catch ex As Exception
-
+                            Instruction.CurveExplanation.Append(vbCr & "  WARNING: " & PumpTypeText & " Station Piping Loss could not be determined for Data Point #" & i & "; zero loss used (" & ex.Message & ")")
                         End Try
 
                         ' The station loss is scaled by the same HeadFactor as the pump DP, so
@@ -218,9 +218,9 @@ Partial Module AFTGraphFunctions
                     Dim plotdp As Single, plotflow As Single
                     Dim plotdpcor As Single
                     ' Past the cap, CalcFlow exceeds RunoutFlowAdj, so the tail repeats the runout
-                    ' point and the curve ends flat there. A non-positive runout disables the cap
-                    ' and plots every point as computed.
-                    If (CalcFlow <= RunoutFlowAdj) Or (RunoutFlowAdj <= 0) Then
+                    ' point and the curve ends flat there. A non-positive or undefined runout
+                    ' disables the cap and plots every point as computed.
+                    If (CalcFlow <= RunoutFlowAdj) Or Not (RunoutFlowAdj > 0) Then
                         plotdp = CalcDP
                         plotflow = CalcFlow
                         SaveFlowOfDP = CalcFlow
