@@ -172,12 +172,15 @@ Partial Module AFTGraphFunctions
 
       ' Get the factor to convert flow to m-dot for each pump to plot this data later
       For Each PumpTag In Instruction.PumpCurveSetByTag.Keys
+        If ComponentData.SystemData.VariableProperties <> 0 Then
+          Rho = GetRhoAtJct(PumpWorkingData(PumpTag).PumpIndex, Math.Abs(GlobalDeclarations.JctObj(PumpWorkingData(PumpTag).PumpIndex).PipeIndex(1)))
+        End If
         GetPumpConversionFactors(Instruction, PumpWorkingData(PumpTag), Rho)
       Next
 
-      Msg = "Operating point for each pump:"
+      Instruction.CurveExplanation.Append(vbCr & "Operating point for each pump:")
       For Each PumpTag In PumpWorkingData.Keys
-        Msg = Msg & vbCr & vbTab & GlobalDeclarations.JctObj(PumpWorkingData(PumpTag).PumpIndex).NumberAndName(True, 1, True)
+        Msg = vbTab & GlobalDeclarations.JctObj(PumpWorkingData(PumpTag).PumpIndex).NumberAndName(True, 1, True)
         Dim r As Double 'Depending on type, will hold either pressure or head.
         Dim AllOutputs(GlobalDeclarations.MaxJctIndex) As Double
         Select Case Instruction.FlowType
