@@ -73,10 +73,10 @@ Partial Module AFTGraphFunctions
         text = ""
         'Sum up the output flows in all the pumps so we have a sum and splitt it evenly
         Dim SumOutflows As Single = 0
-        ' RHO is overwritten for each pump. After the loop it holds the density of the last pump
-        ' visited, and that single value is passed to GetPumpConversionFactors for every pump
-        ' below.
+        ' RHO is overwritten for each pump. Each pump's density is kept in RhoByTag and passed to
+        ' GetPumpConversionFactors for that pump below.
         Dim RHO As Single
+        Dim RhoByTag As New Dictionary(Of Integer, Single)
         For Each I In PvS_WorkingDataDict.Keys
             Dim pumpdata = PvS_WorkingDataDict(I)
             ' Abs drops the sign so the value can index PipeObj. This pipe supplies both the
@@ -89,6 +89,7 @@ Partial Module AFTGraphFunctions
                 RHO = GetRhoAtJct(pumpdata.PumpIndex, pipeIndex)  'get the density at the pump when variable properties
             End If
             pumpdata.HToP = RHO * ComponentData.SystemData.Gravity * 0.0069444438888889  'computed once for all the data in one pump's curve
+            RhoByTag.Add(I, RHO)
 
             pumpdata.Speed = GetPumpSpeedLocal(pumpdata.PumpIndex, False)
             SumOutflows += PipeObj(pipeIndex).OutputFlowPipe
@@ -170,7 +171,7 @@ Partial Module AFTGraphFunctions
         For Each PumpTag In Instruction.PumpCurveSetByTag.Keys
             ' These factors must be set before the descent check and the point loop, which both
             ' read FactorFlowToMDot and FactorDPFromPSID.
-            GetPumpConversionFactors(Instruction, PvS_WorkingDataDict(PumpTag), RHO)
+            GetPumpConversionFactors(Instruction, PvS_WorkingDataDict(PumpTag), RhoByTag(PumpTag))
         Next
         'check all pumps have the same pump curve param set and then all can gen pump curves
         Dim PumpCurvesAreIdentical = CheckPumpCurvesIdentical(Instruction)
@@ -354,7 +355,7 @@ Partial Module AFTGraphFunctions
                     ReturnList.Add(ser)
                 End If
                 If ShowCorrected Then   'New feature
-                    Dim ser = New AFTSeries("", FlowList, BasePressureList, Nothing, GlobalDeclarations.GraphTypeEnum.PumpVsSystemCurve, 1)
+                    Dim ser = New AFTSeries("", FlowList, CorrectedPressuredList, Nothing, GlobalDeclarations.GraphTypeEnum.PumpVsSystemCurve, 1)
                     ser.Name = "Composite " + PumpTypeText + " Curve Corrected (All)"
                     ReturnList.Add(ser)
                 End If
@@ -409,6 +410,7 @@ Partial Module AFTGraphFunctions
                     ' This loop makes NumberOfGraphedPoints + 1 points at steps of
                     ' 1/NumberOfGraphedPoints, over the same offset-to-maximum span. Example: 10
                     ' gives 11 points at tenths of the range.
+                    FlowList.Clear()
                     For CurveStep = 1 To NumberOfGraphedPoints + 1
                         Dim SinglePumpFlow_Corrected As Single = (CurveStep - 1) / NumberOfGraphedPoints * (MaxFlowForGraph_Each - FlowOffset) + FlowOffset
                         If PumpSysCurveType = 1 Then
