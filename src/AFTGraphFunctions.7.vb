@@ -88,8 +88,8 @@ Partial Module AFTGraphFunctions
         If StartingFlow = 0 And Not EnableMisaVoFeatures Then StartingFlow = FlowIncrement
 
         For Each PCTag As Integer In Instruction.PumpCurveSetByTag.Keys
-            ' Density still holds the value from the last pump in the loop above, and that value
-            ' is passed for every pump.
+            ' With variable properties each pump gets its own density, as in the loop above.
+            If ComponentData.SystemData.VariableProperties <> 0 Then Density = GetRhoAtJct(PumpWorkData(PCTag).PumpIndex, Math.Abs(JctObj(PumpWorkData(PCTag).PumpIndex).PipeIndex(1)))
             GetPumpConversionFactors(Instruction, PumpWorkData(PCTag), Density)
         Next
 
@@ -263,10 +263,10 @@ Partial Module AFTGraphFunctions
                     'Setting sentinal value for loop; for express study mode only
                     For Each PCTag As Integer In Instruction.PumpCurveSetByTag.Keys
                         ' PtTag is the number of identical pumps combined into this key's curve:
-                        ' 1, 2, 3 in key order. The loop stops when PtTag reaches the pump count,
-                        ' so the last key never gets points, and a single pump gets none. Without
+                        ' 1, 2, 3 in key order. The loop stops once PtTag passes the pump count,
+                        ' so every key, including a single pump, can get points. Without
                         ' ShowCompositeCurveCombinations only the first key (one pump) is filled.
-                        If PtTag = Instruction.PumpCurveSetByTag.Count Then Exit For
+                        If PtTag > Instruction.PumpCurveSetByTag.Count Then Exit For
                         With PumpWorkData(PCTag)
 
                             If PtTag = 1 Or Instruction.ShowCompositeCurveCombinations Then
