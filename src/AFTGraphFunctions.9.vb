@@ -129,7 +129,7 @@ Partial Module AFTGraphFunctions
                     ' This applies only while FlowGuess is still the 0.01 default; the search then
                     ' restarts from the flow now in the pump's PipeIndex(2) pipe.
                     If NearRealNumbers(Slope, 0.0, 0.99999) And NearRealNumbers(FlowGuess, 0.01, 0.99999) Then
-                        dQ0 = PipeObj(JctObj(JctIndex).PipeIndex(2)).OutputFlowPipe
+                        dQ0 = PipeObj(Abs(JctObj(JctIndex).PipeIndex(2))).OutputFlowPipe
                         dQ1 = dQ0 * 1.1 'find slope at 10% above flow point 
                         dQm1 = dQ0 * 0.9 'and at 10% below flow point 
                         Dfdxm1 = PumpDP(JctIndex, dQ1, True, False, Speed, False, False)
@@ -151,6 +151,7 @@ Partial Module AFTGraphFunctions
                         ErrMsg = ErrMsg & " If you change the " & PumpTypeText & " data slghtly to make it sloped it may resolve this error."
                         ShowMessage(ErrMsg, vbOKOnly, vbExclamation, Nothing, HelpSource.HelpEnum.None, MessageBoxDefaultButton.Button1, Nothing)
                         ErrFlag = True
+                        Return CSng(dQ0)
                     End If
                 End If
                 ' A zero or rising slope means the point is not on a falling part of the curve, so
