@@ -99,6 +99,7 @@ Partial Module AFTGraphFunctions
                             'Open the Output file for the scenario(s) the user wants to plot.
                             'Only open the Transient files (do not open the Compositor file)
                             TransOutFile.OpenFile(False, ScenID, False, False)
+                            Try
 
                             'Add all Parameter (and Design Alert) series to the Graph Data (note, no linked parameter in this case)
                             GraphData.Series.AddRange(GetAllStandardGraphSeriesForScenario(Instruction, Param, ScenID, YAxisNum:=1, AddScenarioText:=MyGraphInstruction.TimeStepRangeByScenario.Keys.Count > 1))
@@ -113,9 +114,11 @@ Partial Module AFTGraphFunctions
                                 GraphData.Series.AddRange(GetAllStandardGraphSeriesForScenario(Instruction, LinkParam, ScenID, YAxisNum, AddScenarioText:=MyGraphInstruction.TimeStepRangeByScenario.Keys.Count > 1))
                             Next
 
+                            Finally
                             ' Closed before the next scenario's file is opened, so only one
                             ' scenario's transient file is open at a time.
                             TransOutFile.CloseFile(False)
+                            End Try
 
                         Next 'Scenario ID
 
