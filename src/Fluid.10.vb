@@ -468,6 +468,9 @@ Partial Class Fluid
 
                 Case 2
 
+                    ListBox.Items.Add(" ")
+                    ListBox.Items.Add("================================")
+                    ListBox.Items.Add("Rigidity Coefficient:")
                     Select Case Me.RigidityCoefCurveFitType
 
                         Case -3
@@ -481,9 +484,6 @@ Partial Class Fluid
                             If InfoFound = False Then
                                 ListBox.Items.Add("Not defined")
                             Else
-                                ListBox.Items.Add(" ")
-                                ListBox.Items.Add("================================")
-                                ListBox.Items.Add("Rigidity Coefficient:")
                                 ListBox.Items.Add("Rc " & "(" & Me.RigidityCoefUnits & ")" & " vs. " & XaxisHead)
                                 ListBox.Items.Add("Rc(" & XaxisUnits & ") = a + b" & XaxisUnits & " + c" & XaxisUnits & "^2 + d" & XaxisUnits & "^3 + e" & XaxisUnits & "^4")
 
@@ -509,6 +509,9 @@ Partial Class Fluid
                         Case Else
                     End Select
 
+                    ListBox.Items.Add(" ")
+                    ListBox.Items.Add("================================")
+                    ListBox.Items.Add("Yield Stress:")
                     Select Case Me.YieldStressCurveFitType
 
                         Case -3
@@ -522,9 +525,6 @@ Partial Class Fluid
                             If InfoFound = False Then
                                 ListBox.Items.Add("Not defined")
                             Else
-                                ListBox.Items.Add(" ")
-                                ListBox.Items.Add("================================")
-                                ListBox.Items.Add("Yield Stress:")
                                 ListBox.Items.Add("YS " & "(" & Me.YieldStressUnits & ")" & " vs. " & XaxisHead)
                                 ListBox.Items.Add("YS(" & XaxisUnits & ") = a + b" & XaxisUnits & " + c" & XaxisUnits & "^2 + d" & XaxisUnits & "^3 + e" & XaxisUnits & "^4")
 
@@ -655,24 +655,19 @@ Partial Class Fluid
     End Function
 
     ''' <summary>
-    ''' Every one of the five property fits is reset to -3, whichever fit type it held before, so
-    ''' interpolated (2) and function (-7) settings are replaced as well. Only the fit type and the
+    ''' Each of the five property fits that uses fit type 1 is reset to -3. Interpolated (2) and
+    ''' function (-7) settings are left as they are. Only the fit type and the
     ''' equation text change: the constant arrays keep their values. After this call a property
     ''' shows as a polynomial if any leftover constant is non-zero, and "Not defined" otherwise.
     ''' Rigidity coefficient and yield stress fits are not touched.
     ''' </summary>
     Friend Sub DeleteAwkData()
 
-        Me.DensityCurveFitType = -3
-        Me.DensityEquation = ""
-        Me.ViscosityCurveFitType = -3
-        Me.ViscosityEquation = ""
-        Me.VaporPressureCurveFitType = -3
-        Me.VaporPressureEquation = ""
-        Me.SpecificHeatCurveFitType = -3
-        Me.SpecificHeatEquation = ""
-        Me.ThermalConductivityCurveFitType = -3
-        Me.ThermalConductivityEquation = ""
+        If Me.DensityCurveFitType = 1 Then Me.DensityCurveFitType = -3 : Me.DensityEquation = ""
+        If Me.ViscosityCurveFitType = 1 Then Me.ViscosityCurveFitType = -3 : Me.ViscosityEquation = ""
+        If Me.VaporPressureCurveFitType = 1 Then Me.VaporPressureCurveFitType = -3 : Me.VaporPressureEquation = ""
+        If Me.SpecificHeatCurveFitType = 1 Then Me.SpecificHeatCurveFitType = -3 : Me.SpecificHeatEquation = ""
+        If Me.ThermalConductivityCurveFitType = 1 Then Me.ThermalConductivityCurveFitType = -3 : Me.ThermalConductivityEquation = ""
     End Sub
 
 End Class
