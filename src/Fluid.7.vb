@@ -22,7 +22,7 @@ Partial Friend Class Fluid
 
         Temp = New System.Text.StringBuilder
 
-        Temp.Append(FluidName)
+        Temp.Append(RemoveFluidComma(FluidName, "", True))
         Temp.Append("," & CDecimalWrite(ToSTR(FluidType)))
         ' The alias goes through RemoveFluidComma because a comma left in it would split it into
         ' two fields.
