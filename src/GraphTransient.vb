@@ -690,7 +690,7 @@ Friend Class GraphTransient
                                                 ' this point is read first and then turned into the
                                                 ' ambient pressure there. designLimitOffset holds
                                                 ' the elevation only between these lines.
-                                                designLimitOffset = GetSingleValue(ProfilePlots(Plot), PipeIndex, seg, GraphProfileEnum.GraphProfileElevation, TimeStep, IsMultiScenario)
+                                                designLimitOffset = GetSingleValue(ProfilePlots(Plot), Pipetag, seg, GraphProfileEnum.GraphProfileElevation, TimeStep, IsMultiScenario)
                                                 If IsMultiScenario Then
                                                     designLimitOffset = TransOutFile.GetPAmbientTransValue(designLimitOffset)
                                                 Else
@@ -855,7 +855,7 @@ Friend Class GraphTransient
                         Next SegNum
                         TempSeries.Visible() = TempPlotVisibility
                     Catch ex As Exception
-
+                        WriteLog(ex)
                     End Try
                 End If
             Next
@@ -2037,15 +2037,15 @@ Friend Class GraphTransient
                         If LastAxis = 1 Then
                             AxisEnd = NumProfilePlots
                         Else
-                            AxisEnd = NumProfilePlots * 2
+                            AxisEnd = NumProfilePlots
                         End If
                         Myparam = OutputParameter
                         TempFactorY = FactorY
                         TempOffSetY = OffSetY
                     Else
-                        ' Axis 2 reads plots NumProfilePlots + 1 through twice that count.
-                        AxisStart = NumProfilePlots + 1
-                        AxisEnd = NumProfilePlots * 2
+                        ' Axis 2 reads the same plots as axis 1.
+                        AxisStart = 1
+                        AxisEnd = NumProfilePlots
                         Myparam = OutputParameterY2
                         TempFactorY = mvarFactorYY2
                         TempOffSetY = mvarOffSetYY2
@@ -2166,6 +2166,8 @@ Friend Class GraphTransient
                             Next YFlowPathNum
                         End With
                     Next
+                    YMax = TempMax
+                    YMin = TempMin
             End Select
 
         Next
@@ -2217,7 +2219,7 @@ Friend Class GraphTransient
 
         Else
             Select Case OutputParameter
-                Case GraphProfileEnum.GraphProfileEGL, GraphProfileEnum.GraphProfileHGL
+                Case GraphProfileEnum.GraphProfileEGL, GraphProfileEnum.GraphProfileHGL, GraphProfileEnum.GraphProfileTemperature, GraphProfileEnum.GraphProfileTemperatureWall, GraphProfileEnum.GraphProfileTemperatureOuterSurf
 
                     TransOutVarsType = PipeProfileParameters(OutputParameter).InletPipeOutputType
                     TransOutFile.GetRangeValues(TransObjTypeEnum.TransObjTypePipe, TransientOutputFilePipeTStep, TransOutVarsType, NumTimeSteps, iTSArray, 0.0F, -1.0F, 0, ComponentData.TransientControl.TotalTimeSteps, "None", True, False, Nothing)
