@@ -522,6 +522,7 @@ Partial Friend Class JetPump_Form
         NewForm.SetupForm(objtypesEnum.objtypeJct, 0)
 
         UserResponse = NewForm.ShowDialog(Me)
+        NewForm.Dispose()
 
         'update the costs info list box
         If UserResponse = Windows.Forms.DialogResult.OK Then
@@ -713,6 +714,7 @@ Partial Friend Class JetPump_Form
 
             JumpToJctIndex = 0
             JumpToPipeIndex = 0
+            NewForm.Dispose()
             Exit Sub
 
         End If
@@ -756,6 +758,7 @@ Partial Friend Class JetPump_Form
             JumpToPipeIndex = 0
             JumpToJctIndex = 0
 
+            NewForm.Dispose()
             Exit Sub
 
         Else
@@ -819,6 +822,7 @@ Partial Friend Class JetPump_Form
 
         End If
 
+        NewForm.Dispose()
 
     End Sub
 
