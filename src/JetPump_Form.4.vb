@@ -433,6 +433,7 @@ Partial Friend Class JetPump_Form
         DAMgrForm = New DesignAlertMgr_Form()
         DAMgrForm.HideObjectList = True
         DAMgrForm.ShowDialog(Me)
+        DAMgrForm.Dispose()
         ' The manager dialog may add or remove alerts, so the list is rebuilt. The checks are then
         ' restored from the junction's stored alerts.
         DesignAlertMgr.FillDesignAlertCheckedList(LST_DesignAlerts)
