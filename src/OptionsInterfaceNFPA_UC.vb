@@ -127,7 +127,7 @@ Friend Class OptionsInterfaceNFPA_UC
         AFTLST_NFPAGroupSelect.Top = Label1.Bottom + 5
 
         'Adjust the NFPA Enable frame to meet the bottom of the listbox
-        FRM_EnableNFPA.Height = FRM_InitialValues.Top + AFTLST_NFPAGroupSelect.Bottom + 10
+        FRM_EnableNFPA.Height = AFTLST_NFPAGroupSelect.Bottom + 10
 
     End Sub
 
