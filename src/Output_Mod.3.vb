@@ -558,7 +558,8 @@ Partial Module Output_Mod
                 ' direction (positive reads as "(in)" in BuildDeltaString), so the sign is kept
                 ' while the tag is replaced.
                 JctDeltas(DeltaIndex).UpJct = NewTagValue * Math.Sign(JctDeltas(DeltaIndex).UpJct)
-            ElseIf Math.Abs(JctDeltas(DeltaIndex).DownJct) = OldTagValue Then
+            End If
+            If Math.Abs(JctDeltas(DeltaIndex).DownJct) = OldTagValue Then
                 JctDeltas(DeltaIndex).DownJct = NewTagValue * Math.Sign(JctDeltas(DeltaIndex).DownJct)
             End If
         Next DeltaIndex
