@@ -47,6 +47,7 @@ Partial Module Output_Mod
             ' Cancel returns before any row is touched. CheckResult is left at 0, so a caller in
             ' check mode must read the return value before trusting CheckResult.
             ChangeOutputControl = False
+            frmApply.Dispose()
             ' Exit Function here keeps the ticked list of a cancelled form from ever being
             ' applied.
             Exit Function
@@ -1096,6 +1097,8 @@ Partial Module Output_Mod
             ' CheckResult holds whatever had been reached before the throw. An out-of-range
             ' ParamID or UnitType index lands here too.
             ChangeOutputControl = False
+        Finally
+            frmApply.Dispose()
         End Try
 
     End Function
