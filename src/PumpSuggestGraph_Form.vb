@@ -56,10 +56,10 @@ Friend Class PumpSuggestGraph_Form
         MaxFlow = LocalConfig.MaxGraphX * GetConversionFactor(4, LocalPump.FlowUnits, ComponentData.ParameterData.PreferredUnits(4))
 
         ' Each ReDim without Preserve discards the array before it, so Consts ends sized to
-        ' NumCurveFitConsts and is then reused for the NPSH and efficiency constants.
+        ' the largest of the three counts and is then reused for the NPSH and efficiency constants.
         ReDim Consts(LocalConfig.NumEffCurveFitConsts - 1)
         ReDim Consts(LocalConfig.NumNPSHCurveFitConsts - 1)
-        ReDim Consts(LocalConfig.NumCurveFitConsts - 1)
+        ReDim Consts(Math.Max(LocalConfig.NumCurveFitConsts, Math.Max(LocalConfig.NumNPSHCurveFitConsts, LocalConfig.NumEffCurveFitConsts)) - 1)
 
         'Plot the Performance Curve from the curve fit or the raw data
         GRA_Curve.Series.Clear()
