@@ -230,9 +230,9 @@ Partial Module AFTGraphFunctions
             End If
 
             ' The loop runs LastStep+1 solves. Flow is (iPlotStep-1)*Flow_dDesired+StartPlotFlow,
-            ' so with StartPlotFlow 10, step 10 and 11 points it solves 10 through 110. Only the
-            ' first NumDataPoints-1 of these are plotted; the rest feed the station data and the
-            ' report.
+            ' so with StartPlotFlow 10, step 10 and 11 points it solves 10 through 110. The first
+            ' NumDataPoints of these are plotted, or NumDataPoints-1 when a zero start was moved
+            ' off zero; the rest feed the station data and the report.
             For iPlotStep As Integer = 1 To LastStep + 1
                 'for each plot step, alter flow setting and solve once for the fixed head result. A gradually varied flow solve.
                 'establish the flow for this run
@@ -347,7 +347,7 @@ Partial Module AFTGraphFunctions
                             If bMisaVoCurve Then
                                 EndOfCurveText = "  Corrected Data Point #" & iPlotStep & " System Pressure/Head = " & FormattedNumber(newSysPressure, newSysPressure, newSysPressure, -1) & " " & Instruction.PressureUnits
                                 Instruction.CurveExplanation.Append(vbCr & EndOfCurveText)
-                                EndOfCurveText = "  (" & PumpTypeText & " correction Pressure/Head = " & FormattedNumber(.PipingdH(iPlotStep), .PipingdH(iPlotStep), .PipingdH(iPlotStep), -1) & " " & Instruction.PressureUnits
+                                EndOfCurveText = "  (" & PumpTypeText & " correction Pressure/Head = " & FormattedNumber(.PipingdH(iPlotStep) * Press_F, .PipingdH(iPlotStep) * Press_F, .PipingdH(iPlotStep) * Press_F, -1) & " " & Instruction.PressureUnits
                                 EndOfCurveText &= " at flow = " & FormattedNumber(.FlowPoint(iPlotStep), .FlowPoint(iPlotStep), .FlowPoint(iPlotStep), -1) & " " & Instruction.FlowUnits & ")"
                                 Instruction.CurveExplanation.Append(vbCr & EndOfCurveText)
                             End If
@@ -358,9 +358,10 @@ Partial Module AFTGraphFunctions
                     'newline addition to write to report
                     Instruction.CurveExplanation.AppendLine()
 
-                    ' This keeps the plotted series to the first NumDataPoints-1 solves, so extra
-                    ' steps added for the end of curve never reach the system curve series.
-                    If iPlotStep <= NumDataPoints - 1 Then
+                    ' This keeps the plotted series to the first NumDataPoints solves (NumDataPoints-1
+                    ' when a zero start was moved off zero), so extra steps added for the end of
+                    ' curve never reach the system curve series.
+                    If iPlotStep <= NumDataPoints - 1 OrElse (iPlotStep = NumDataPoints AndAlso Instruction.FlowRange.Item2 <> 0.0) Then
                         PumpSystemCurveDataPoints.XData.Add(NewPumpCurveFixedFlow)
                         PumpSystemCurveDataPoints.YData.Add(SPressure)
                         If bPlotPipePowerCorrectedEfficiencyCurve Then
@@ -376,19 +377,19 @@ Partial Module AFTGraphFunctions
             ' When the corrected curve is requested it takes the place of the plain system curve
             ' under the same name, so only one system curve series is returned. An empty series is
             ' never added.
-            If Not bPlotPipePowerCorrectedEfficiencyCurve Then
+            If Not bPlotPipePowerCorrectedEfficiencyCurve AndAlso PumpSystemCurveDataPoints IsNot Nothing Then
                 PumpSystemCurveDataPoints.Name = GlobalDeclarations.LanguageObj.GetLangString(GlobalDeclarations.LangGroupEnum.langgroupGRAPH_INFO, "System Curve", "", "", "", "", "", "")
                 If PumpSystemCurveDataPoints.XData.Count > 0 Then PointSeriesDataLocal.Add(PumpSystemCurveDataPoints)
             End If
 
             'output pump v system curve to report
-            If bPlotPipePowerCorrectedEfficiencyCurve Then
+            If bPlotPipePowerCorrectedEfficiencyCurve AndAlso CorrectPumpCurveDataPoints IsNot Nothing Then
                 CorrectPumpCurveDataPoints.Name = GlobalDeclarations.LanguageObj.GetLangString(GlobalDeclarations.LangGroupEnum.langgroupGRAPH_INFO, "System Curve", "", "", "", "", "", "")
                 If CorrectPumpCurveDataPoints.XData.Count > 0 Then PointSeriesDataLocal.Add(CorrectPumpCurveDataPoints)
             End If
 
             'output pump v system curve to report
-            If bPlotPipePowerCorrectionCurve Then
+            If bPlotPipePowerCorrectionCurve AndAlso CurvePipePowerCorrectionDataPoints IsNot Nothing Then
                 ' CurrentSpeed is a fraction, so 0.85 labels as "@ 85%". Full speed adds no
                 ' suffix.
                 CurvePipePowerCorrectionDataPoints.Name = PumpTypeText & " Correction " & AddParen("J" & JctObj(iPump).Number.ToString & If(CurrentSpeed <> 1.0F, " @ " & CurrentSpeed * 100.0F & "%", ""), False)
