@@ -45,7 +45,7 @@ Partial Module AFTGraphFunctions
                 If Not String.IsNullOrEmpty(BadSeries) Then
                     'Display a label if any series that are not all nod values.
                     Dim BadLabel As New System.Windows.Forms.Label
-                    If Me.Series.Count > 0 Then
+                    If Me.Series.Exists(Function(s) s.PlotSeries AndAlso Array.IndexOf(BadSeries.Split(New String() {vbCrLf & "*"}, StringSplitOptions.RemoveEmptyEntries), s.Name) < 0) Then
                         BadLabel.Text = "The following series are not displayed, as they have no solution:" & vbCrLf & BadSeries
                     Else
                         BadLabel.Text = "The specified graph has no solution for any of the selected objects. No graph can be displayed."
@@ -72,7 +72,7 @@ Partial Module AFTGraphFunctions
                 Dim YQList As New List(Of Series)
                 For Each ser As AFTSeries In Series
                     If Not ser.PlotSeries Then Continue For
-                    Dim NewSeries As Series
+                    Dim NewSeries As Series = Nothing
                     If AnimationRedraw Then
                         'If redrawing an animation, update existing datapoints
                         Dim existingSeries As Series = Nothing
