@@ -343,7 +343,7 @@ Partial Module SolveMod
                         If VaporDataExists(JctObj(idx).FluidIndex) Then
                             Units_bk = "feet2"
                             PipeIndex(1) = idx
-                            GetValveSumOutputVars(1, PipeIndex, SumOutput, 10, Units, 1, True, -1, UseOutputFile)
+                            GetValveSumOutputVars(1, PipeIndex, SumOutput, 10, Units_bk, 1, True, -1, UseOutputFile)
                             TempArray(idx) = SumOutput(1)
                             ValveArea = TempArray(idx)
 
