@@ -105,6 +105,7 @@ Partial Module SolveMod
             If RowCount = 1 Then
                 .Height = 15
                 .Enabled = False
+                If Not SetupOutput Then .Redraw = RedrawSettings.flexRDDirect
             Else
                 ' Entries run from 0 to NumAppliedGoals so that list index equals grid row; entry
                 ' 0 is never filled.
