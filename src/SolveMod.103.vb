@@ -484,6 +484,8 @@ Partial Module SolveMod
             End If
         End If
 
+        dlg.Dispose()
+
         Exit Function
 
     End Function
