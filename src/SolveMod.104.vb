@@ -34,6 +34,7 @@ Partial Module SolveMod
         ' LegIndex holds the file number from FreeFile here, not a leg index.
         LegIndex = FreeFile()
         FileOpen(LegIndex, strin, OpenMode.Input, OpenAccess.Default, OpenShare.Shared)
+        Try
 
         For JctIndex = 1 To NumSolverLegObjs
             With SolverLegObj(JctIndex)
@@ -103,7 +104,9 @@ Partial Module SolveMod
             End With
         Next JctIndex
 
-        FileClose(LegIndex)
+        Finally
+            FileClose(LegIndex)
+        End Try
 
     End Sub
 
