@@ -410,7 +410,7 @@ Partial Module SolveMod
                 If FoundInArray = 0 Then  'this is a duplicate pressure reference
                   PipeDuplicates = PipeDuplicates + 1
                   ReDim Preserve PipeWithRefPressArray(PipeDuplicates)
-                  PipeWithRefPressArray(PipeDuplicates) = EvalPipe
+                  PipeWithRefPressArray(PipeDuplicates) = LocalPipeIndex
                 End If
               End If
               ' Overwrites any earlier reference, so the run takes the junction's pressure.
@@ -489,6 +489,7 @@ Partial Module SolveMod
       End With
       ' The dialog is modal, so the error code is set only after the user closes it.
       ErrForm.ShowDialog()
+      ErrForm.Dispose()
       SolverError = SolveMod.SolverErrorEnum.DUPLICATE_REF_PRESSURES
     End If
 
