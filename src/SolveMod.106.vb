@@ -128,7 +128,7 @@ Partial Module SolveMod
                             DP_JctHydro(CurrentJctIndex)
                             TempPressure = JctObj(CurrentJctIndex).OutputPressureStag
                         Else
-                            JctObj(CurrentJctIndex).OutputPressureStag = PipeObj(CurrentPipeIndex).OutputPressureStag(OtherPipeEndIndex) - _
+                            JctObj(CurrentJctIndex).OutputPressureStag = PipeObj(CurrentPipeIndex).OutputPressureStag(PipeEndIndex) + _
                             HToP(CurrentPipeIndex, G, True, False) * (JctObj(CurrentJctIndex).PipeElevationFeet(PipeObj(CurrentPipeIndex).Number) - _
                             JctObj(CurrentJctIndex).JctElevation(1))
                             TempPressure = JctObj(CurrentJctIndex).OutputPressureStag
