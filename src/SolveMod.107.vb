@@ -250,7 +250,7 @@ Partial Module SolveMod
                     ChainEnded = True 'OK for pump at group interconnect to another pump
                 Else
 
-                    If PipeObj(PipeIndex).PipeClosedBy.Length > 0 Or PipeObj(PipeIndex).OutputFlowPipe = 0 Then GoTo NextP        '  pipe closed or dead end, look no further
+                    If PipeObj(PipeIndex).PipeClosedBy.Length > 0 Or PipeObj(PipeIndex).OutputFlowPipe = 0 Then PipeIndex = 0 : GoTo NextP        '  pipe closed or dead end, look no further
 
                     ' The slot pipe is kept when its sign suits the direction: positive when
                     ' marching 1, negative when marching 2. Otherwise the pipe in the other slot
