@@ -143,12 +143,14 @@ Partial Module SolveMod
                             ' minimum stays 0 unless some entry is negative.
                             PipeMinAccHead = 0
                             PipeMaxAccHead = 0
-                            ' This scan covers every entry, including error entries whose
-                            ' PDAccHead holds a junction index. Those numbers also feed the range.
+                            ' This scan covers only pipe entries. Error entries, whose PDAccHead
+                            ' holds a junction index, do not feed the range.
                             For PipeNum = 1 To PumpObj.PDAccHeadPipeList.Count
-                                PipeAccHead = (PumpObj.PDAccHeadPipeList.Item(PipeNum).PDAccHead) * Convert_From_Feet(AccString)
-                                If PipeAccHead > PipeMaxAccHead Then PipeMaxAccHead = PipeAccHead
-                                If PipeAccHead < PipeMinAccHead Then PipeMinAccHead = PipeAccHead
+                                If PumpObj.PDAccHeadPipeList.Item(PipeNum).PipeTag > 0 Then
+                                    PipeAccHead = (PumpObj.PDAccHeadPipeList.Item(PipeNum).PDAccHead) * Convert_From_Feet(AccString)
+                                    If PipeAccHead > PipeMaxAccHead Then PipeMaxAccHead = PipeAccHead
+                                    If PipeAccHead < PipeMinAccHead Then PipeMinAccHead = PipeAccHead
+                                End If
                             Next PipeNum
                             For PipeNum = 1 To PumpObj.PDAccHeadPipeList.Count
                                 Dim AccHeadstr As String = "Pipe xxxx acceleration head"
