@@ -238,7 +238,7 @@ Partial Module SolveMod
                     Else
                         ' A stored value is taken as head in feet, so only the feet-to-display
                         ' factor applies here.
-                        If ConvertUnits = True Then JctConversionFactor = Convert_From_Feet(Units)
+                        If ConvertUnits = True Then JctConversionFactor = Convert_From_Feet(Units) Else JctConversionFactor = 1
 
                         If CDbl(SpecFlag) > GetSpecialOutputFlags(SpecialValueEnum.notCalculatedValue, True) Then
                             TempArray(n) = JctConversionFactor * SpecFlag
