@@ -228,7 +228,11 @@ Partial Module SolveMod
                                     ' of the first pipe that touches this junction, minus
                                     ' P_Exit(Jct). FindPipeEndpoint picks that end.
                                     Deltap = PipeObj(Pipe).OutputPressureStag(PipeEnd) - P_Exit(Jct)
-                                    TempArray(t) = ConvertPressure(Deltap, "", Units, -1)
+                                    If ConvertUnits Then
+                                        TempArray(t) = ConvertPressure(Deltap, "", Units, -1)
+                                    Else
+                                        TempArray(t) = Deltap
+                                    End If
                                 Else
                                     TempArray(t) = GetSpecialOutputFlags(3, False)
                                 End If
@@ -330,8 +334,12 @@ Partial Module SolveMod
                     Else
                         If JctValue > GetSpecialOutputFlags(0, True) Then
                             ' Rows read from the output file are taken as feet of head and
-                            ' converted with Convert_From_Feet.
-                            Factor = Convert_From_Feet(Units)
+                            ' converted with Convert_From_Feet unless ConvertUnits is False.
+                            If ConvertUnits Then
+                                Factor = Convert_From_Feet(Units)
+                            Else
+                                Factor = 1.0#
+                            End If
                             TempArray(t) = Factor * JctValue
                         Else
                             TempArray(t) = JctValue
