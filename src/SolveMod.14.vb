@@ -404,7 +404,9 @@ Partial Module SolveMod
                             TempArray(TankIndex) = 0.0#
                         Else
                             If JunctionNumber > 0 Then
-                                If TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
+                                If G Is Nothing Then
+                                    TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
+                                ElseIf TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
                                     TempArray(TankIndex) = Factor * G(JunctionNumber)
                                 End If
                             Else
@@ -437,7 +439,9 @@ Partial Module SolveMod
                             TempArray(TankIndex) = 0.0#
                         Else
                             If JunctionNumber > 0 Then
-                                If TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
+                                If G Is Nothing Then
+                                    TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
+                                ElseIf TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
                                     TempArray(TankIndex) = Factor * G(JunctionNumber)
                                 End If
                             Else
