@@ -184,7 +184,9 @@ Partial Module SolveMod
 
             Case pumpsumOutputEnum.pumpsumSteadyCurveType
                 '-----------NOT USED NOW
-                TempStrArray(J) = GetSpecialOutputTextNA()
+                For J = StartIndex To StopIndex
+                    TempStrArray(J) = GetSpecialOutputTextNA()
+                Next J
 
 
             Case Else
