@@ -81,10 +81,8 @@ Partial Module SolveMod
 
                     'Test whether it is true.
                     With CurEvent.Data
-                        ' Any exception while reading the object is swallowed here, and TestEvent
-                        ' below still runs. It then tests whatever CurrentValue, CurrentThreshold
-                        ' and CurrentOperator held before, which may be left over from the
-                        ' previous event in this loop.
+                        ' Any exception while reading the object counts as False, as for a
+                        ' missing simple event, and TestEvent below is not run for that event.
                         Try
                             'Get some defaults that may be different for different types of events.
                             FirstIndex = .EventFirstObjectIndex
@@ -413,7 +411,8 @@ Partial Module SolveMod
                             End Select
 
                         Catch ex As Exception
-
+                            ListEventResult.Add(False)
+                            Continue For
                         End Try
 
                         'Check for whether it is true.
