@@ -158,7 +158,7 @@ Partial Module SolveMod
                                 'Get the output variables:
                                 Select Case FORMMDI.AnalysisType
 
-                                    Case analysisTypeEnum.analysisTypeSteady
+                                    Case analysisTypeEnum.analysisTypeSteady, analysisTypeEnum.analysisTypeTransientWH
                                         If ParamID >= 0 Then
                                             Dim Vars(1) As Integer
                                             Vars(1) = PumpNum
