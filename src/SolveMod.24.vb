@@ -40,7 +40,7 @@ Partial Module SolveMod
 		Dim MinFlag As Boolean
 		Dim MaxFlag As Boolean
 		Dim OutObjIndex As Integer
-		Dim JctObjID(MaxJctIndex) As Integer
+		Dim JctObjID(2 * MaxJctIndex) As Integer
 		Dim NumComps As Integer
 		Dim GridParam As Integer
 		Dim MinMaxFlag As MaxMinEnum
@@ -490,9 +490,9 @@ Partial Module SolveMod
 
 				.Text = LanguageObj.GetLangString(LangGroupEnum.langgroupPUMP_INFO, "NFPA Report", "", "", "", "", "", "")
 
-				' The page size caps the control before it is added; Dock Fill then sizes it to
-				' the page.
-				NFPASpreadSheetControl.MaximumSize = .Size
+				' The control is left without a size cap before it is added; Dock Fill then sizes
+				' it to the page.
+				NFPASpreadSheetControl.MaximumSize = System.Drawing.Size.Empty
 				.Controls.Add(NFPASpreadSheetControl)
 
 				.BackColor = SystemColors.Control
