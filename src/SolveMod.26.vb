@@ -142,7 +142,7 @@ Partial Module SolveMod
                                 If OutputParamID <> 0 And Not SkipParam Then
                                     DAUnits = .Units
                                     Select Case GlobalDeclarations.FORMMDI.AnalysisType
-                                        Case GlobalDeclarations.analysisTypeEnum.analysisTypeSteady
+                                        Case GlobalDeclarations.analysisTypeEnum.analysisTypeSteady, GlobalDeclarations.analysisTypeEnum.analysisTypeTransientWH
                                             If OutputParamID >= 0 Then
                                                 Dim SingleJct(1) As Integer
                                                 SingleJct(1) = JctIndex
