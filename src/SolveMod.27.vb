@@ -164,6 +164,7 @@ Partial Module SolveMod
                                         Next k
                                     ElseIf .HeatRateCurveFitType = 2 Then
                                         RawDataSetIndex = ComponentData.RawDataManager.GetDataSetIndex(.HeatRateRawDataFileName)
+                                        Q_HeatExchanger = 0.0#
                                         ' When the named data set is not found, Q_HeatExchanger is
                                         ' not read from a table.
                                         If RawDataSetIndex > 0 Then
@@ -344,7 +345,7 @@ Partial Module SolveMod
                         FlowSum = FlowSum + .FlowJct
                         Temperature = Temperature_InFlowPipe(i)
                         CPAvg = CP_Fathom(Temperature, .OutputPressureStag, JctObj(i).FluidIndex)
-                        HSubJctSum = HSubJctSum + Abs(PipeObj(PipeIndex).OutputFlowPipe) * Enthalpy(CPAvg, Temperature, .OutputPressureStag, JctObj(i).FluidIndex)
+                        HSubJctSum = HSubJctSum + Abs(.FlowJct) * Enthalpy(CPAvg, Temperature, .OutputPressureStag, JctObj(i).FluidIndex)
                     End If
                     If FlowSum <> 0.0# Then
                         ' With one stream its temperature is used directly, without the round trip
