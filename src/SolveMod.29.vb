@@ -500,6 +500,7 @@ Partial Module SolveMod
 
 		End With
 		OptAssistantHelp.ShowDialog()
+		OptAssistantHelp.Dispose()
 
 	End Sub
 
