@@ -219,7 +219,7 @@ Partial Module SolveMod
             ' group number. With N = 2, rows 1-2 get 1 and rows 3-4 get 2. The display loop uses
             ' this number to start outline groups.
             For j = 1 To TotalNumRowsToUse
-                If j Mod MSOutputNumScenarios = 1 Then
+                If (j - 1) Mod MSOutputNumScenarios = 0 Then
                     ScIndex += 1
                 End If
                 NumColSpanArray(j) = ScIndex
