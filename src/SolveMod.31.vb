@@ -87,7 +87,7 @@ Partial Module SolveMod
         NumToppingJcts = 0
         FindToppingJcts()
         For TJIndex As Integer = 1 To NumToppingJcts
-            Dim ToppingPressureTmp As Double
+            Dim ToppingPressureTmp As Double = 0
             Dim dP As Double
             CurrentJctIndex = ToppingJctIndex(TJIndex)
             ' The first pipe at the source supplies the density and head-to-pressure factor for
