@@ -179,7 +179,7 @@ Partial Module SolveMod
         Else
           SetGridColAlignment(FORMOutput.GRD_PipeOptOutput, C1.Win.C1FlexGrid.TextAlignEnum.LeftBottom, ParamCount, 1, C1.Win.C1FlexGrid.TextAlignEnum.CenterTop)
         End If
-        With PipeOutputParams(OutputParams(ParamCount))
+        With PipeOptOutputParams(OutputParams(ParamCount))
           If .UnitType >= 0 Then
             ConvertFactor = GetUnitIndex(.UnitType, OutputUnits(ParamCount))
           Else
