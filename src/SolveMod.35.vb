@@ -440,6 +440,7 @@ Partial Module SolveMod
                             ' the turbulent band and does not recurse again.
                             fFriction1 = 64.0! / ComponentData.SystemData.ReTransLam
                             fFriction2 = f_factor(.PipeIndex, .TransTurbulent_MassFlow)
+                            If .DesignFactor <> 0.0! Then fFriction2 = fFriction2 / .DesignFactor
                             m = (fFriction2 - fFriction1) / (.TransTurbulent_MassFlow - .TransLaminar_MassFlow)
                             b = (fFriction1 - m * .TransLaminar_MassFlow)
                             f_factor = b + m * mdot
