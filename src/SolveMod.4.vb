@@ -131,7 +131,7 @@ Partial Module SolveMod
             ' The index is converted only when MultiScenDisplay is 0. The converted value is a
             ' position in that scenario's file, not in PipeObj, so it is only fit for the
             ' transient read below.
-            If TransFileIndex > 0 And GetDataFromTransientFile And (OutputData.MultiScenDisplay = 0) Then
+            If TransFileIndex > 0 And PipeIndex > 0 And GetDataFromTransientFile And (OutputData.MultiScenDisplay = 0) Then
                 'for the One File by Element option, convert the local tag set in the object to its network tag
                 With PipeObj(PipeIndex)
                     PipeIndex = GetTransFileIndexFromTag(TransFileIndex, GlobalDeclarations.TransObjTypeEnum.TransObjTypePipe, .Number, PipeIndex)
@@ -233,7 +233,7 @@ Partial Module SolveMod
             PipeIndex = MSPipeOutput.ObjIndex(OutputRow) 'multiple model runs only
             'get index for the transient file array for the requested scenario
             TransFileIndex = MSOutputTransFileIndex(MSPipeOutput.MSOutScenIndex(OutputRow))
-            If TransFileIndex > 0 And GetDataFromTransientFile And (OutputData.MultiScenDisplay = 0) Then
+            If TransFileIndex > 0 And PipeIndex > 0 And GetDataFromTransientFile And (OutputData.MultiScenDisplay = 0) Then
                 'for the One File by Element option, convert the local tag set in the object to its network tag
                 With PipeObj(PipeIndex)
                     PipeIndex = GetTransFileIndexFromTag(TransFileIndex, GlobalDeclarations.TransObjTypeEnum.TransObjTypePipeHT, .Number, PipeIndex)
