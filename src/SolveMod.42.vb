@@ -872,7 +872,7 @@ Partial Module SolveMod
                     Else
                         ' File values use the stored inlet ambient for gauge units. Flags pass
                         ' through unconverted.
-                        If TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
+                        If ConvertUnits AndAlso TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
                             If Not IsPressAbsolute(Units) Then
                                 GetPipeIndexOrValueFromOutFile(Index, I, openOutputParameters.PipePAmbientIn, TimeStep, UseOutput, TempPipeIndex, TempPAmb) 'Not a pipe PAmbient results are doubles
                             Else
@@ -1067,7 +1067,7 @@ Partial Module SolveMod
                                 oPipe = Nothing
                         End Select
                     Else
-                        If TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
+                        If ConvertUnits AndAlso TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
                             TempArray(I) = ConvertTemperature(TempValueDouble, "", Units)
                         Else
                             TempArray(I) = TempValueDouble
@@ -1194,6 +1194,7 @@ Partial Module SolveMod
                     If TempPipeIndex > 0 Then
                         If IsHeatTransferModeled() Then
                             oPipe = PipeObj(TempPipeIndex)
+                            TempTemperature = GetLogMeanTemperature(oPipe.OutputPipeTemperature(1), oPipe.OutputPipeTemperature(2), oPipe.AmbientTemperatureDegR)
                             If TempTemperature <> oPipe.AmbientTemperatureDegR Then
                                 TempArray(I) = TempConvFact * oPipe.OverallHeatTransferCoefficientSolver
                             Else
@@ -1415,7 +1416,7 @@ Partial Module SolveMod
                             TempArray(I) = GetSpecialOutputFlags(SpecialOutput.NotAvailable, False)
                         End If
                     Else
-                        If TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
+                        If ConvertUnits AndAlso TempValueDouble > GetSpecialOutputFlags(SpecialOutput.FlagLimit, True) Then
                             TempArray(I) = ConvertTemperature(TempValueDouble, "", Units)
                         Else
                             TempArray(I) = TempValueDouble
@@ -2049,7 +2050,7 @@ Partial Module SolveMod
                         If ConvertUnits Then
                             TempConvFact = Convert_From_USDollars(ParameterData.PreferredUnits(20))
                         End If
-                        ParamOrder = GetOutputParameterOrder(objtypesEnum.objtypePipe, openOutputParameters.PipeCost)
+                        ParamOrder = GetOutputParameterOrder(objtypesEnum.objtypePipe, openOutputParameters.PipeOriginalCost)
                         OutputData.DisplayOrderPipe(ParamOrder).OutputDisplayUnits = ParameterData.PreferredUnits(20)
                     Else
                         If ConvertUnits Then
