@@ -206,6 +206,11 @@ Partial Module SolveMod
         ' Stagnation pressure at end 1 of the discharge-side pipe, chosen the same way as in
         ' PumpDP.
         GetPumpDischargePressure = GlobalDeclarations.PipeObj(pipe).OutputPressureStag(1)
+        ' When static pressure is requested, the pipe's dynamic pressure is taken out.
+        If ReturnStaticPressure Then
+            Dim DischFlow As Double = GlobalDeclarations.PipeObj(pipe).OutputFlowPipe
+            GetPumpDischargePressure = GetPumpDischargePressure - DynPressureInPipe_Fathom(DischFlow, pipe)
+        End If
 
     End Function
 
