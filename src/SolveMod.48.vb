@@ -144,8 +144,11 @@ Partial Module SolveMod
                             ' ignore effects of elevation difference since motive head mirrors existing velocity head, *** 4/12.... leave in for now in case reverse
                             .JetPumpSupplyPressure = HToP(JctObj(JctIndex).PipeIndex(1), G, True, False) * .SupplyPressure * Convert_To_Feet(.SupplyPressureUnits)
                         End If
-                        ' This overwrites FlowJct without touching AnyLegSetFlowChanged.
-                        If .SupplyFlowType = GlobalDeclarations.ftypeConstant Then JctObj(JctIndex).FlowJct = PipeObj(JctObj(JctIndex).PipeIndex(1)).rho * .SupplyFlow * Convert_To_CFS(.SupplyFlowUnits)
+                        ' A changed supply flow sets AnyLegSetFlowChanged before FlowJct is overwritten.
+                        If .SupplyFlowType = GlobalDeclarations.ftypeConstant Then
+                            If JctObj(JctIndex).FlowJct <> PipeObj(JctObj(JctIndex).PipeIndex(1)).rho * .SupplyFlow * Convert_To_CFS(.SupplyFlowUnits) Then AnyLegSetFlowChanged = True
+                            JctObj(JctIndex).FlowJct = PipeObj(JctObj(JctIndex).PipeIndex(1)).rho * .SupplyFlow * Convert_To_CFS(.SupplyFlowUnits)
+                        End If
                     End With
 
                 Case GlobalDeclarations.jcttypeReliefValve
