@@ -110,7 +110,7 @@ Partial Module SolveMod
 
 			Call GlobalDeclarations.JctObj(JctIndex).JCheckValve.GetCvThetaLineConstants(JctIndex, ThetaS, LastCV, cvNeg, posC, CVpos)
 
-			DeriveResult = (phi1 * Cos(((ThetaS - ValveOrientationAngle) * radPerDegree)) + LeverTotalWeight * LeverCGLocation * Cos((ThetaS - ValveOrientationAngle - LeverAngleWhenClosed) * radPerDegree) + SpringConst * (ThetaSpring - ThetaS) + CVpos * ThetaS + posC - phi2 * mdot * Abs(mdot) / ((cvNeg * ThetaS + LastCV) ^ 2) + CVpos * ThetaS + posC)
+			DeriveResult = (phi1 * Cos(((ThetaS - ValveOrientationAngle) * radPerDegree)) + LeverTotalWeight * LeverCGLocation * Cos((ThetaS - ValveOrientationAngle - LeverAngleWhenClosed) * radPerDegree) + SpringConst * (ThetaSpring - ThetaS) + CVpos * ThetaS + posC - phi2 * mdot * Abs(mdot) / ((cvNeg * ThetaS + LastCV) ^ 2))
 			DeriveDerivative = ((2 * phi2 * cvNeg * mdot * (Abs(mdot))) / ((LastCV + cvNeg * ThetaS) ^ 3)) + (phi1 * Sin(((ValveOrientationAngle - ThetaS) * radPerDegree)) * radPerDegree) + (LeverTotalWeight * LeverCGLocation * radPerDegree * Sin((ValveOrientationAngle + LeverAngleWhenClosed - ThetaS) * radPerDegree)) - SpringConst + CVpos
 
 			If Abs(DeriveResult) >= Tolerance Then  ' if we need to --------------------------------------------------
@@ -205,7 +205,7 @@ Partial Module SolveMod
 
 
 				' Refreshes the line constants so cvNeg and LastCV belong to the final angle.
-				Call GlobalDeclarations.JctObj(JctIndex).JCheckValve.GetCvThetaLineConstants(JctIndex, Theta, LastCV, cvNeg, posC, CVpos)
+				Call GlobalDeclarations.JctObj(JctIndex).JCheckValve.GetCvThetaLineConstants(JctIndex, ThetaS, LastCV, cvNeg, posC, CVpos)
 				GlobalDeclarations.JctObj(JctIndex).JCheckValve.SteadyTheta = LastThetaSwingCheck
 				' Cv is linear in angle. For example, cvNeg = -0.5, LastCV = 50 and theta = 40
 				' give Cv = 30.
@@ -351,7 +351,7 @@ Partial Module SolveMod
 					Call GlobalDeclarations.JctObj(JctIndex).JCheckValve.GetCvLengthLineConstants(JctIndex, ThetaS, cvNeg, posC)
 
 					DeriveResult = DiskWeight * System.Math.Sin(ValveOrientationAngle * radPerDegree) + SpringConst * (ZeroForceLength - ThetaS) - phi2 * mdot * (System.Math.Abs(mdot)) / ((posC * ThetaS + cvNeg) ^ 2)
-					DeriveDerivative = ((phi2 * posC * mdot ^ 2) / ((cvNeg + posC * ThetaS) ^ 3)) - SpringConst
+					DeriveDerivative = (2 * (phi2 * posC * mdot ^ 2) / ((cvNeg + posC * ThetaS) ^ 3)) - SpringConst
 					X = ThetaS
 					If (iIter > 10000) Then
 						' Allows six tenfold step cuts (down to 0.000001) before giving up.
