@@ -36,6 +36,7 @@ Partial Module SolveMod
         If ErrorTrap Then On Error GoTo ErrorHandler
 
         BatchMode = True      'indicator that job submitted in batch mode
+        MousePointer = Cursor.Current
 
         ' Each batch starts with a fresh status list; entries are appended through
         ' AddStringToBatchErrorArray.
@@ -355,6 +356,7 @@ CloseBatchCandidate:
 ErrorHandler:
 
         ' From here on errors are ignored so that cleanup and the summary window still happen.
+        If Err.Number <> 0 Then FailedBatchRun = True
         If ErrorTrap Then On Error Resume Next
         If BatchRunTypeSelected = BatchRunTypeEnum.ProjectFileList Then
             ' In file-list mode the last batch model is unloaded and an empty project is set up,
@@ -382,8 +384,6 @@ ErrorHandler:
 
 
         'set mouse pointer back to default
-        'If the code gets here without crashing, then FailedBatchRun = 0, but code crashes
-        'in Vista/Win7 when "Cursor.current = MousePointer" is run and the MousePointer variable isn't initialized.
         Cursor.Current = Cursors.Default
 
         If SilentBatchRun Then ProgForm.Close()
