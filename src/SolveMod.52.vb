@@ -79,7 +79,7 @@ Partial Module SolveMod
                 NumTransPoints = ComponentData.TransientControl.TotalTimeSteps
                 SetupInitialSolverData(analysisTypeEnum.analysisTypeTransientXTS, True)
             End If
-            If Not CheckEventPipes() Then Exit Sub
+            If Not CheckEventPipes() Then GoTo ExitProc
             TimeStepsAccumToWrite = 0
         End If
 
