@@ -225,7 +225,7 @@ WriteError:
             If IsHeatTransferModeled() Then
                 Select Case SolutionData.TemperatureEnthalpyType
                     Case Is = 0
-                        .Text = "Temperature " & Format(SolutionData.AbsTemperatureEnthalpy, "0.0#####E+00") & " " & SolutionData.TemperatureEnthalpyUnits & " Absolute Change"
+                        .Text = "Temperature " & Format(SolutionData.AbsTemperatureEnthalpy, "0.0#####E+00") & " " & Units_Mod.GetCustomDisplayUnit(7, SolutionData.TemperatureEnthalpyUnits) & " Absolute Change"
                         .Text = .Text & vbCrLf & Pad1 & "Not used (Relative Change)"
                     Case Is = 1
                         .Text = "Temperature " & Format(SolutionData.RelTemperatureEnthalpy, "0.0#####E+00") & " Relative Change"
