@@ -373,14 +373,14 @@ Partial Module SolveMod
                         SpecialJctsInModel = True
                         ' All relief pressures are zeroed first, so any value this unit check or
                         ' the type branches skip stays 0.
+                        .PrCrack = 0.0
+                        .PrCrackLow = 0.0
+                        .PrCrackDiff = 0.0
+                        .PrBlowdown = 0.0
+                        .PrBlowdownDiff = 0.0
+                        .PrOverpressure = 0.0
+                        .PrOverpressureDiff = 0.0
                         If ((Not .UseRemoteSensing) And (UnitsExist(.CrackPressureUnits))) Or (.UseRemoteSensing And UnitsExist(.RemoteSetpointHighUnits)) Then
-                            .PrCrack = 0.0
-                            .PrCrackLow = 0.0
-                            .PrCrackDiff = 0.0
-                            .PrBlowdown = 0.0
-                            .PrBlowdownDiff = 0.0
-                            .PrOverpressure = 0.0
-                            .PrOverpressureDiff = 0.0
                             Select Case .CrackPressureType
                                 Case 0
                                     If .Balanced Then
