@@ -182,10 +182,10 @@ Partial Module SolveMod
                     ' is the inlet pressure plus HToP times 20. A rising pipe loses pressure the
                     ' same way.
                     PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) = PipeObj(PipeIndex).OutputPressureStag(InEndpoint) + HToP(PipeIndex, G, True, True) * (PipeObj(PipeIndex).PipeElevationFeet(InEndpoint) - PipeObj(PipeIndex).PipeElevationFeet(OutEndpoint))
-                    If InEndpoint = 2 Then
+                    If OutEndpoint = 2 Then
                         JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint)
                     Else
-                        JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) - DP_JctHydro(NextJct)
+                        JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) + DP_JctHydro(NextJct)
                     End If
 
                     'Now let's do the temperature in the pipe
@@ -244,7 +244,7 @@ Partial Module SolveMod
                     If OutEndpoint = 2 Then
                         JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint)
                     Else
-                        JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) - DP_JctHydro(NextJct)
+                        JctObj(NextJct).OutputPressureStag = PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) + DP_JctHydro(NextJct)
                     End If
 
                     'Now let's do the temperature in the pipe
@@ -399,9 +399,9 @@ Partial Module SolveMod
                             If InEndpoint = 1 Then
                                 PipeObj(PipeIndex).OutputPressureStag(InEndpoint) = PressureAtJunction + dp - DP_JctHydro(JctIndex)
                             Else
-                                ' In this branch dp is subtracted at inlet endpoint 2 and added at
-                                ' endpoint 1, where DP_JctHydro is also taken off.
-                                PipeObj(PipeIndex).OutputPressureStag(InEndpoint) = PressureAtJunction - dp
+                                ' In this branch dp is added at either inlet endpoint; at endpoint 1
+                                ' DP_JctHydro is also taken off.
+                                PipeObj(PipeIndex).OutputPressureStag(InEndpoint) = PressureAtJunction + dp
                             End If
                     End Select
                     PipeObj(PipeIndex).OutputPressureStag(OutEndpoint) = PipeObj(PipeIndex).OutputPressureStag(InEndpoint) + HToP(PipeIndex, G, True, True) * (PipeObj(PipeIndex).PipeElevationFeet(InEndpoint) - PipeObj(PipeIndex).PipeElevationFeet(OutEndpoint))
