@@ -706,7 +706,7 @@ ByRef OutputType As Integer, ByVal TimeStep As Integer) As Integer
                     SolverLoopObj(LoopIndex).LoopType = Loop_Cls.looptypeEnum.looptypeCalcPressure
                 End If
                 ' Below should no longer occur with enhanced pressure check for multiple pressure and pressure independent senario
-            ElseIf NumPressJcts = 2 Then
+            ElseIf NumPressJcts >= 2 Then
                 SolverLoopObj(LoopIndex).LoopType = Loop_Cls.looptypeEnum.looptypeNotIsolated
             End If
         Next LoopIndex
