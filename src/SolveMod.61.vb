@@ -53,12 +53,12 @@ Partial Module SolveMod
         Dim ChangedJctsState() As Integer
 
         ' In optimization mode (sizing mode above 1 with optimize level 4 or more) no junction is
-        ' checked. Leaving here returns the Boolean default False, because fRunSolver is only set
-        ' further down. Both sides of the And are always evaluated.
+        ' checked. Leaving here returns True, since no junction changed state. Both sides of the
+        ' And are always evaluated.
         If (GlobalDeclarations.FORMMDI.APS_ANS_SizingMode > 1) And (Optimization_Mod.OptimizationData.OptimizeLevel >= 4) Then
             'For network optimization, don't include junction status change.
             'This changes size margin in decision tree control procedure among other things.
-            Exit Function
+            Return True
         End If
 
         'Stop looking at control valves if one failed
