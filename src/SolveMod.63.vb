@@ -757,15 +757,15 @@ Partial Module SolveMod
                     'Perform momentum  flux calculate along each branch
                     If PipeIndex = Pi1 Then
                         ' The floor is applied to whichever of F1 and F3 is below EstMinV times
-                        ' the other. The test compares signed values, not magnitudes. Only one of
+                        ' the other. The test compares magnitudes, not signed values. Only one of
                         ' the two flows is adjusted per call.
-                        If FlowPipeTee(1) < EstMinV * FlowPipeTee(3) Then
+                        If Abs(FlowPipeTee(1)) < EstMinV * Abs(FlowPipeTee(3)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Sg3).rho / PipeObj(Pi1).rho
                             ' Rebuilds F1 as EstMinV × |F3| × ρ1/ρ3 and keeps F1's sign. Example:
                             ' F3 = 50 with equal densities gives ±0.05.
                             FlowPipeTee(1) = Sign(FlowPipeTee(1)) * D1 * Abs(FlowPipeTee(3) / RhoRatioSg1ToSg3)
-                        ElseIf FlowPipeTee(3) < EstMinV * FlowPipeTee(1) Then
+                        ElseIf Abs(FlowPipeTee(3)) < EstMinV * Abs(FlowPipeTee(1)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Pi1).rho / PipeObj(Sg3).rho
                             FlowPipeTee(3) = Sign(FlowPipeTee(3)) * D1 * Abs(FlowPipeTee(1) / RhoRatioSg1ToSg3)
@@ -773,11 +773,11 @@ Partial Module SolveMod
                         Sg1 = PipeObj(Pi1).rho
                         Log1 = FlowPipeTee(1) / (PipeObj(Pi1).Area(CodeBase.diaChangeEnum.diaSolverReduced) * Sg1)
                     Else
-                        If FlowPipeTee(2) < EstMinV * FlowPipeTee(3) Then
+                        If Abs(FlowPipeTee(2)) < EstMinV * Abs(FlowPipeTee(3)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Sg3).rho / PipeObj(Pi2).rho
                             FlowPipeTee(2) = Sign(FlowPipeTee(2)) * D1 * Abs(FlowPipeTee(3) / RhoRatioSg1ToSg3)
-                        ElseIf FlowPipeTee(3) < EstMinV * FlowPipeTee(2) Then
+                        ElseIf Abs(FlowPipeTee(3)) < EstMinV * Abs(FlowPipeTee(2)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Pi2).rho / PipeObj(Sg3).rho
                             FlowPipeTee(3) = Sign(FlowPipeTee(3)) * D1 * Abs(FlowPipeTee(2) / RhoRatioSg1ToSg3)
@@ -818,13 +818,13 @@ Partial Module SolveMod
 
                     'Perform momentum  flux calculate along each branch
                     If PipeIndex = Pi1 Then
-                        ' Same floor rule as Pattern 5: a signed comparison, with only one of the
+                        ' Same floor rule as Pattern 5: a magnitude comparison, with only one of the
                         ' two flows adjusted.
-                        If FlowPipeTee(1) < EstMinV * FlowPipeTee(3) Then
+                        If Abs(FlowPipeTee(1)) < EstMinV * Abs(FlowPipeTee(3)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Sg3).rho / PipeObj(Pi1).rho
                             FlowPipeTee(1) = Sign(FlowPipeTee(1)) * D1 * Abs(FlowPipeTee(3) / RhoRatioSg1ToSg3)
-                        ElseIf FlowPipeTee(3) < EstMinV * FlowPipeTee(1) Then
+                        ElseIf Abs(FlowPipeTee(3)) < EstMinV * Abs(FlowPipeTee(1)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Pi1).rho / PipeObj(Sg3).rho
                             FlowPipeTee(3) = Sign(FlowPipeTee(3)) * D1 * Abs(FlowPipeTee(1) / RhoRatioSg1ToSg3)
@@ -832,11 +832,11 @@ Partial Module SolveMod
                         Sg1 = PipeObj(Pi1).rho
                         Log1 = FlowPipeTee(1) / (PipeObj(Pi1).Area(CodeBase.diaChangeEnum.diaSolverReduced) * Sg1)
                     Else
-                        If FlowPipeTee(2) < EstMinV * FlowPipeTee(3) Then
+                        If Abs(FlowPipeTee(2)) < EstMinV * Abs(FlowPipeTee(3)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Sg3).rho / PipeObj(Pi2).rho
                             FlowPipeTee(2) = Sign(FlowPipeTee(2)) * D1 * Abs(FlowPipeTee(3) / RhoRatioSg1ToSg3)
-                        ElseIf FlowPipeTee(3) < EstMinV * FlowPipeTee(2) Then
+                        ElseIf Abs(FlowPipeTee(3)) < EstMinV * Abs(FlowPipeTee(2)) Then
                             D1 = EstMinV
                             RhoRatioSg1ToSg3 = PipeObj(Pi2).rho / PipeObj(Sg3).rho
                             FlowPipeTee(3) = Sign(FlowPipeTee(3)) * D1 * Abs(FlowPipeTee(2) / RhoRatioSg1ToSg3)
