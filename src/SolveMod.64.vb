@@ -617,6 +617,9 @@ Partial Module SolveMod
                             End If
                         End If
                     Case 1 'slab
+                        ' Flat layers have no area change, so Ro equals Ri for the heat-trace flux.
+                        Ri = .IDFeet(diaChangeEnum.diaSolverReduced) / 2
+                        Ro = Ri
                         For i = 2 To 5
                             If .HTResistance(.HTResistanceOrder(i)).Applied <> False Then
                                 WallK = CommonNumbers.Avg_D(TempProfile(i - 1), TempProfile(i))
