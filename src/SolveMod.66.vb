@@ -35,6 +35,7 @@ Partial Module SolveMod
         Dim Temp, Temp2 As Single
         Dim RefPropPressure, RefPropTemperature As Double
         Dim ChempakError As Integer
+        Dim PrevPumpCQ As Single
         For L = 1 To ComponentData.NumberOfComponentTypes(ComponentModule.enumComponentType.PUMP)
             J = JctPump(L).JctIndex
             ' The optional index defaults to 0, so a call without it updates every pump.
@@ -99,6 +100,7 @@ Partial Module SolveMod
                         If CalcSLR = True Or CalcWarman = True Or CalcSH = True Then
                             ' The factors are reset so that a branch that sets only some of them
                             ' leaves the rest at 1.
+                            PrevPumpCQ = .PumpCQ
                             .PumpCH = 1
                             .PumpCQ = 1
                             .PumpCE = 1
@@ -214,6 +216,7 @@ Partial Module SolveMod
 
                                 'calculate mux in the FlowPipe section of Sellgren's model
                                 If .ViscosityCorrection Then
+                                    .PumpCQ = PrevPumpCQ
                                     If PumpFlow < 0 Then
                                         ' Q_w divides by the PumpCQ from the previous pass. That
                                         ' value must be read before the reset that follows.
@@ -234,6 +237,7 @@ Partial Module SolveMod
                                     End If
                                     ' With no forward flow through the leg, the correction
                                     ' routines are not called.
+                                    NewCH = 1 : NewCQ = 1 : NewCE = 1
                                     If SolverLegObj(FlowLegIDX).FlowLeg > 0 Then
                                         ' Fixed-flow, H-type and RO pumps size from the solved
                                         ' pressure rise. Other pumps read head from their curve.
