@@ -211,6 +211,7 @@ Partial Module SolveMod
 					ShowNoOutputCaution()
 					Call TransOutFile.CloseFile(False)
 
+					FORMOutput.LoadingResults = False
 					Exit Sub
 				End If
 			End If
