@@ -89,8 +89,8 @@ Partial Module SolveMod
                             'Exit loop if we encounter a tank or a pump
                             If JctObj(JI).JctType = iJunctionComponentType.Tank OrElse JctObj(JI).JctType = iJunctionComponentType.Pump OrElse IsSubmergedPump(JI) Then
                                 ' Only a tank, a pump or a submerged pump ends the walk normally.
-                                ' Otherwise it ends only on the multiple-inflow case or on an
-                                ' exception.
+                                ' Otherwise it ends on the multiple-inflow case, at a dead end or
+                                ' on an exception.
                                 Exit Do
                             End If
 
@@ -145,6 +145,7 @@ Partial Module SolveMod
                                 ' At a junction with two or fewer pipes, the pipe that is not the
                                 ' one just walked is taken as the next pipe. The sign of its
                                 ' PipeNumber sets which end to step to next.
+                                TmpPipeIndex = -1
                                 For I = 1 To JctObj(JI).NumberOfPipes
                                     If JctObj(JI).PipeIndex(I) <> PipeIndex Then
                                         TmpPipeIndex = JctObj(JI).PipeIndex(I)
@@ -159,6 +160,9 @@ Partial Module SolveMod
                                     End If
                                 Next
                                 'we have a single new Adj Pipe
+                                If TmpPipeIndex = -1 Then
+                                    Exit Do
+                                End If
                                 PipeIndex = TmpPipeIndex
                                 PipeNumber = tmpNumber
                             End If
