@@ -189,6 +189,7 @@ Partial Module SolveMod
                     If BoundFlow(JctIndex) > 0 Then
                         ' get junction heat added
                         If JctObj(JctIndex).JctType = JunctionType.BoundaryJct Then
+                            GetJctOutputVars(JunctionEnthalpy, ParameterEnum.StrFlowEnthalpy, "BTU/s", JctIndex, True, TimeStep, False, ParameterEnum.TemperatureFluid, True)
                         Else
                             GetJctOutputVars(JunctionEnthalpy, ParameterEnum.StrFlowEnthalpy, "BTU/s", JctIndex, True, TimeStep, False, ParameterEnum.TemperatureFluid, True)
                         End If
