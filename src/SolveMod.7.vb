@@ -459,9 +459,9 @@ Partial Module SolveMod
 							If SystemData.ProjectFluid(FLI).NumSolidsAdded = 0 Then
 								TempArray(I) = GetSpecialOutputFlags(3, False)
 							Else
-								' Only the physical pipe length is used here; equivalent length is
-								' not added.
-								TempArray(I) = Conversion * PipeObj(ppci).SLROutput_jm * PipeObj(ppci).LengthTotalFeet
+								' The physical pipe length and the fitting equivalent length are
+								' both used here.
+								TempArray(I) = Conversion * PipeObj(ppci).SLROutput_jm * (PipeObj(ppci).LengthTotalFeet + PipeObj(ppci).PipeTotalEquivLengthFeet)
 							End If
 						End If
 					Else
