@@ -406,9 +406,9 @@ Partial Module SolveMod
                             NewClosedByTag = NewClosedByTag.Substring(Point)
                         End If
 
-                        ' IndexOf does a substring search on the tags gathered so far. A piece is
-                        ' appended only when it is not found.
-                        If ClosedByTag.IndexOf(ClosedByTagsToCheck) = -1 Then
+                        ' The tags gathered so far are searched for this piece as a whole tag. A
+                        ' piece is appended only when it is not found.
+                        If (ClosedByTag & "J").IndexOf(ClosedByTagsToCheck & "J") = -1 And ClosedByTag.IndexOf(ClosedByTagsToCheck & "P") = -1 Then
                             'not in the closed by list
                             ClosedByTag = ClosedByTag & ClosedByTagsToCheck
                             Changed = -1
