@@ -507,10 +507,10 @@ Partial Module SolveMod
                                 End If
                                 If JctObj(p).JPump.PressureType = 0 Then ' use feet rather than psi
                                     ' For PressureType 0 the BEP head is converted to feet.
-                                    ' Otherwise BEP_DH is used as stored.
+                                    ' Otherwise the BEP pressure is turned into head through PToH.
                                     HBEP = JctObj(p).JPump.BEP_DH * Convert_To_Feet(JctObj(p).JPump.PressureUnits)
                                 Else
-                                    HBEP = JctObj(p).JPump.BEP_DH
+                                    HBEP = ConvertPressure(JctObj(p).JPump.BEP_DH, JctObj(p).JPump.PressureUnits, "", -1) * PToH(n, G)
                                 End If
                             Else
                                 ' Without efficiency data the current operating point is taken as
