@@ -754,6 +754,7 @@ Partial Module SolveMod
                         refPressureneeded.ShowDialog()
                     End If
                 End If
+                refPressureneeded.Dispose()
             End If
 
         End If
