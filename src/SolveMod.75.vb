@@ -308,6 +308,9 @@ Partial Module SolveMod
                     And CInt(PipeObj(PipeNum).HTResistance(6).ConvectionCoeff) = 0 Then 'If there is not convection present for ambient then check the other sources
                     Dim IR As Integer
                     'see which convection is present
+                    fn2 = 0
+                    T_FilmIn = PipeObj(PipeNum).AmbientTemperatureDegR
+                    T_FilmOut = PipeObj(PipeNum).AmbientTemperatureDegR
                     For IR = HeatTransferResistanceEnum.HT2 To HeatTransferResistanceEnum.HT6
                         If PipeObj(PipeNum).HTResistance(PipeObj(PipeNum).HTResistanceOrder(IR)).Applied <> 0 Then
                             fn2 = PipeObj(PipeNum).HTResistanceOrder(IR)
@@ -346,9 +349,11 @@ Partial Module SolveMod
                     T_Outamb = Avg_D(T_FilmOut, T_Ambient)
 
                     'Get ambient fluid temps
+                    T_AmbientMin = 0
+                    T_AmbientMax = 0
                     Select Case PipeObj(PipeNum).AmbientFluidDB
                         ' Only case 6 assigns T_AmbientMin and T_AmbientMax; the other cases leave
-                        ' whatever those variables already hold.
+                        ' them at zero, which is treated as no limit.
                         Case 1 'project
                         Case 2, 3 'thermo
                         Case 4 'steam
@@ -385,7 +390,7 @@ Partial Module SolveMod
                         S.Add(CommonStrings.ToSTR(AmbFilmBegin) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
                         S.Add(CommonStrings.ToSTR(AmbFilmOutletLow) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
                         MessageManager.addMessage(MessageMgr.messageTypeEnum.PipeInletAmbFluidFilmTempLow, S, PipeObj(PipeNum).Number, False)
-                    ElseIf T_Ambout > T_AmbientMax Then
+                    ElseIf T_Ambout > T_AmbientMax AndAlso T_AmbientMax > 0 Then
                         Dim S As New List(Of String)
                         S.Add(PipeObj(PipeNum).NumberAndName(False, 1, True))
                         S.Add(CommonStrings.ToSTR(AmbFilmBegin) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
@@ -398,7 +403,7 @@ Partial Module SolveMod
                         S.Add(CommonStrings.ToSTR(AmbFilmEnd) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
                         S.Add(CommonStrings.ToSTR(AmbFilmOutletLow) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
                         MessageManager.addMessage(MessageMgr.messageTypeEnum.PipeOutletAmbFluidFilmTempLow, S, PipeObj(PipeNum).Number, False)
-                    ElseIf T_Outamb > T_AmbientMax Then
+                    ElseIf T_Outamb > T_AmbientMax AndAlso T_AmbientMax > 0 Then
                         Dim S As New List(Of String)
                         S.Add(PipeObj(PipeNum).NumberAndName(False, 1, True))
                         S.Add(CommonStrings.ToSTR(AmbFilmEnd) & " " & PipeObj(PipeNum).AmbientTemperatureUnits)
@@ -456,6 +461,7 @@ Partial Module SolveMod
                         Case FluidTypes.fChemPack, FluidTypes.fChemPack_H
                             TempIni = tsini
                             TempFin = tsfin
+                            FluidIndex = PipeObj(I).FluidIndex
                             PipeObj(I).vp(1) = Chempak.AFTGetChempakPropertyPT(ChempakPropertiesEnum.ChempakGetVaporPressure, 0, TempIni, -1, FluidIndex, 0, True, 1)
                             PipeObj(I).vp(2) = Chempak.AFTGetChempakPropertyPT(ChempakPropertiesEnum.ChempakGetVaporPressure, 0, TempFin, -1, FluidIndex, 0, True, 1)
 
