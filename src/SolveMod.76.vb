@@ -356,7 +356,7 @@ Partial Module SolveMod
                 For RowCount = 1 To NumPipesToSolve
                     ' Status is refreshed at each saved time, so the No Solution test below
                     ' reflects this time step.
-                    PipeObj(Math.Abs(PipeIndexDisplayedArray(RowCount))).SolutionStatus = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypeSlurryOutput, RowCount, SlurryOutputEnum.slurryoutErrorCode, Time)
+                    PipeObj(Math.Abs(PipeIndexDisplayedArray(RowCount))).SolutionStatus = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypeSlurryOutput, ColDataIndex(RowCount), SlurryOutputEnum.slurryoutErrorCode, Time)
                 Next
                 For ParamColIndex As Integer = 1 To PCol
                     If SlurryTransOutputParams(ParamDisplayedArray(ParamColIndex)).TextOnlyOutput Then
