@@ -86,11 +86,12 @@ Partial Module SolveMod
                 ' numbers need a convection model and ConductivitySourceType 1 on resistance 6.
                 If (GlobalDeclarations.PipeObj(I).HeatTransferModel = HT.Convection Or GlobalDeclarations.PipeObj(I).HeatTransferModel = HT.Convection_HeatFlux Or GlobalDeclarations.PipeObj(I).HeatTransferModel = HT.Convection_HeatTrace) And GlobalDeclarations.PipeObj(I).HTResistance(6).ConductivitySourceType = 1 Then
                     'find first (and only) resistance applied
+                    indx = 0
                     For j = 2 To 5
                         ' Indx ends as the last position in HTResistanceOrder(2 to 5) whose
                         ' resistance is applied, so if several are applied, the latest in that
-                        ' order wins. It is declared outside the pipe loop, so a value set for one
-                        ' pipe is still there for the next.
+                        ' order wins. It is reset for each pipe and stays 0 when none of them is
+                        ' applied.
                         If GlobalDeclarations.PipeObj(I).HTResistance(GlobalDeclarations.PipeObj(I).HTResistanceOrder(j)).Applied Then
                             indx = GlobalDeclarations.PipeObj(I).HTResistanceOrder(j)
                         End If
@@ -122,7 +123,7 @@ Partial Module SolveMod
                             TempDegFOUT = AddedMass(I)
                     End Select
                     AmbTemp = GlobalDeclarations.PipeObj(I).AmbientTemperatureDegR
-                    If GlobalDeclarations.PipeObj(I).HTResistance(6).Applied Then
+                    If GlobalDeclarations.PipeObj(I).HTResistance(6).Applied And indx <> 0 Then
                         ' ConvectionCoeff, truncated to an integer, selects the regime: 0 is
                         ' forced convection, 1 is horizontal free convection and 2 is vertical
                         ' free convection.
@@ -212,8 +213,9 @@ Partial Module SolveMod
                                 OutletNusseltNum = CalcNusseltNum_Amb(pipeExtConvectionEnum.FreeConvectionVert, 0, OutletPrandtlNum, OutletRayleighNum)
 
                         End Select
-                        ' The exterior numbers are written only when resistance 6 is applied;
-                        ' otherwise the pipe's Ext values are left as they were.
+                        ' The exterior numbers are written only when resistance 6 and one of
+                        ' resistances 2 to 5 are applied; otherwise the pipe's Ext values are left
+                        ' as they were.
                         With GlobalDeclarations.PipeObj(I)
                             .Reynolds_Ext_Inlet = InletReynoldsNum
                             .Reynolds_Ext_Outlet = OutletReynoldsNum
