@@ -294,7 +294,7 @@ Partial Module SolveMod
                 ' Same rule for the minimum: a nearly equal intermediate low does not replace an
                 ' inlet or outlet location.
                 If Not (NearRealNumbers(Min, t1, 0.99999)) Then
-                    If t1 < Min Then
+                    If t1 < Min And t1 > GetSpecialOutputFlags(0, True) Then
                         Min = t1
                         jHeader = PipeObj(i).Number
                         jDispLine = 3
