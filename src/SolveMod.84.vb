@@ -311,6 +311,7 @@ Partial Module SolveMod
                 If .Rows = 1 Then
                     'Remove the pump summary tab
                     RemoveTabFromTabStrip(FORMOutput.TAB_GeneralOutput, "Pump_Summary")
+                    .ResumeLayout()
 
                     GoTo ExitSub
                 End If
@@ -399,6 +400,7 @@ Partial Module SolveMod
                 .Row = -1 : .Col = -1
                 .TopRow = 1 : .LeftCol = 1
                 .Visible = True
+                .ResumeLayout()
             End With
 
         End With
