@@ -294,7 +294,7 @@ Partial Module SolveMod
         If DeltaT1c = 0 Or DeltaT2c = 0 Then
             GetLMTDHex = 0
         ElseIf DeltaT1c = DeltaT2c Then
-            GetLMTDHex = 0
+            GetLMTDHex = Math.Abs(DeltaT1c)
         ElseIf Math.Sign(DeltaT1c) <> Math.Sign(DeltaT2c) Then
             GetLMTDHex = 0
         Else
