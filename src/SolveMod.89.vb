@@ -159,17 +159,21 @@ Partial Module SolveMod
                                                 LineStr = LineStr & SepType2
                                             End If
                                         Else
-                                            If K <= UBound(PipeSizeRange(j).DiscreteWidthList) Then
-                                                DiscreteSizeFound = True
-                                                LineStr = LineStr + SepType2 & Format$(PipeSizeRange(j).DiscreteWidthList(K).TrueDuctWidth * Multiplier, "####0.0000")
-                                            Else
-                                                LineStr = LineStr & SepType2
+                                            If .RectWidthOptimized Then
+                                                If K <= UBound(PipeSizeRange(j).DiscreteWidthList) Then
+                                                    DiscreteSizeFound = True
+                                                    LineStr = LineStr + SepType2 & Format$(PipeSizeRange(j).DiscreteWidthList(K).TrueDuctWidth * Multiplier, "####0.0000")
+                                                Else
+                                                    LineStr = LineStr & SepType2
+                                                End If
                                             End If
-                                            If K <= UBound(PipeSizeRange(j).DiscreteHeightList) Then
-                                                DiscreteSizeFound = True
-                                                LineStr = LineStr & SepType2 & Format$(PipeSizeRange(j).DiscreteHeightList(K).TrueDuctHeight * Multiplier, "####0.0000")
-                                            Else
-                                                LineStr = LineStr & SepType2
+                                            If .RectHeightOptimized Then
+                                                If K <= UBound(PipeSizeRange(j).DiscreteHeightList) Then
+                                                    DiscreteSizeFound = True
+                                                    LineStr = LineStr & SepType2 & Format$(PipeSizeRange(j).DiscreteHeightList(K).TrueDuctHeight * Multiplier, "####0.0000")
+                                                Else
+                                                    LineStr = LineStr & SepType2
+                                                End If
                                             End If
                                         End If
                                     End If
@@ -285,8 +289,8 @@ Partial Module SolveMod
                         If .Geometry <> PipeGeomEnum.GeomDuctArea Then
                             S = S & SepType2 & Format$(.IDFeet(diaChangeEnum.diaSolver) * Multiplier, "####0.0000")
                         Else
-                            S = S & SepType2 & Format$(.DuctWidthFeet(diaChangeEnum.diaSolver) * Multiplier, "####0.0000")
-                            S = S & SepType2 & Format$(.DuctHeightFeet(diaChangeEnum.diaSolver) * Multiplier, "####0.0000")
+                            If .RectWidthOptimized Then S = S & SepType2 & Format$(.DuctWidthFeet(diaChangeEnum.diaSolver) * Multiplier, "####0.0000")
+                            If .RectHeightOptimized Then S = S & SepType2 & Format$(.DuctHeightFeet(diaChangeEnum.diaSolver) * Multiplier, "####0.0000")
                         End If
                     End With
                 Next I
