@@ -203,8 +203,8 @@ Partial Module SolveMod
 							RowNum = RowNum + 1
 							' Parameter 89 always uses scientific format with Digits significant
 							' digits. For example, Digits = 4 gives "0.000E+00", and 0.0001234
-							' shows as 1.234E-04. This path skips the special-flag check below.
-							If ColParams(j) = 89 Then 'Jan, 2019.  Exit Temp PLF.  All digits in E format.  All digits meaningful in small number.
+							' shows as 1.234E-04. Special-flag values go to the check below.
+							If ColParams(j) = 89 AndAlso ColData(Index) > Common_Mod.GetSpecialOutputFlags(0, True) Then 'Jan, 2019.  Exit Temp PLF.  All digits in E format.  All digits meaningful in small number.
 								Dim fs As String = "0." & New String("0"c, ComponentData.OutputData.Digits - 1) & "E+00"
 								RowData(RowNum).Append(Format(ColData(Index), fs)).Append(vbTab)
 							Else
