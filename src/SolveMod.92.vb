@@ -498,6 +498,7 @@ Partial Module SolveMod
 
                                     Case 2
                                         .PumpFlowSolver = GetControlParameterValue(FCGJctIndex, TimeStep, .SteadyFlowOnePump, 1, -1, False, False, False, 1, 0) * .NumberParallelPumps
+                                        .PumpFlowSolver = .PumpFlowSolver * .SlurryFlowMultiplier
 
                                         If Not NearRealNumbers(JctObj(FCGJctIndex).FlowJct, .PumpFlowSolver, 0.99999) Then
                                             JctObj(FCGJctIndex).FlowJct = .PumpFlowSolver
