@@ -57,9 +57,9 @@ Partial Module SolveMod
 
                 TempValveOpen = True
 
-                ' Exit Sub leaves the whole check, not just this valve, so rows after this one are
-                ' not examined.
-                If JctObj(JctIndex).ModelStatus = GlobalDeclarations.statusCodeEnum.statCodeControlValveAutoClosedByDS Or JctObj(JctIndex).ModelStatus = GlobalDeclarations.statusCodeEnum.statCodeControlValve Then Exit Sub
+                ' Continue For skips only this valve, so rows after this one are still
+                ' examined.
+                If JctObj(JctIndex).ModelStatus = GlobalDeclarations.statusCodeEnum.statCodeControlValveAutoClosedByDS Or JctObj(JctIndex).ModelStatus = GlobalDeclarations.statusCodeEnum.statCodeControlValve Then Continue For
                 Select Case FORMMDI.AnalysisType
                     Case GlobalDeclarations.analysisTypeEnum.analysisTypeSteady
                         If GlobalDeclarations.JctObj(JctIndex).JctClosedBy = "" Then
@@ -97,7 +97,7 @@ Partial Module SolveMod
                         ElseIf MaxValue < 0 And MaxValue > GetSpecialOutputFlags(0, True) Then
                             TempValveOpen = False
                             MinTimeValue = MaxTime
-                            percentage = MaxValue
+                            percentage = MaxValue * 100.0!
                         End If
                     Case Else
 
