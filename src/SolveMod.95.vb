@@ -114,7 +114,7 @@ Partial Module SolveMod
 
                 ' Status is refreshed for every valve at each step before any column is filled,
                 ' because the numeric branch below reads it.
-                GlobalDeclarations.JctObj(Math.Abs(OutputTags(IBRV))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeValveSummary, IBRV, OutputListsEnum.JctPrimary, EndTime)
+                GlobalDeclarations.JctObj(Math.Abs(OutputTags(IBRV))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeValveSummary, allRows(IBRV), OutputListsEnum.JctPrimary, EndTime)
             Next IBRV
 
             '****************************** Calculate Data *******************************
