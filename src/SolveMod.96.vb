@@ -187,7 +187,7 @@ Partial Module SolveMod
             For junctionindex = 1 To NumJcts
                 ' Status is refreshed at every time step before values are read, because the "No
                 ' Solution" choice below depends on it.
-                GlobalDeclarations.JctObj(Abs(JctIndex(junctionindex))).SolutionStatus = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypePumpSummary, junctionindex, ScenRunningStatusEnum.scenRunningCalcs, CurrentTime)
+                GlobalDeclarations.JctObj(Abs(JctIndex(junctionindex))).SolutionStatus = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypePumpSummary, ScenarioRow(junctionindex), ScenRunningStatusEnum.scenRunningCalcs, CurrentTime)
             Next
             'Loops over each parameter that needs to be displayed
             For Col = 1 To NumColumns
