@@ -112,7 +112,7 @@ Partial Module SolveMod
             For iJct = 1 To NumberOfHexagonsToPrint
                 ' Status must be set for every junction at this time step before the parameter
                 ' loop, because the no-solution check below reads it.
-                JctObj(Math.Abs(HexJctArrayIndex(iJct))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeHexSummary, iJct, 60, iTime1)
+                JctObj(Math.Abs(HexJctArrayIndex(iJct))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeHexSummary, HexJctRowIndex(iJct), 60, iTime1)
             Next iJct
             For iPar = 1 To NumOutputParams
                 If HexTransSumOutputParams(ParamID_HexTrans(iPar)).TextOnlyOutput Then
@@ -374,7 +374,7 @@ Partial Module SolveMod
         For iTime1 = 0 To TransientControl.TotalTimeSteps Step TransientControl.Frequency
             iLine = iLine + 1
             For iJct = 1 To NumberOfTanksToPrint
-                JctObj(Math.Abs(TankJctArrayIndex(iJct))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeTankSummary, iJct, 60, iTime1)
+                JctObj(Math.Abs(TankJctArrayIndex(iJct))).SolutionStatus = GetSpecCondAndStatus(objtypesEnum.objtypeTankSummary, TankJctRowIndex(iJct), 60, iTime1)
             Next iJct
             For iPar = 1 To NumOutputParams
                 If TankTransSumOutputParams(ParamID_TankTrans(iPar)).TextOnlyOutput Then
@@ -516,7 +516,7 @@ Partial Module SolveMod
                 .Col = -1
                 .TopRow = 1
                 .LeftCol = 1
-                .Visible = False
+                .Visible = True
             End If
 
         End With 'GRDLST_Summary(Tank_Transient_Tab)
