@@ -311,12 +311,12 @@ PercentCompleteDone:
             End Select
         End If
 
-        ' Seeds from the first row at timeStepStart, but both times start as the step 0 text. A
+        ' Seeds from the first row at timeStepStart, and both times start as that step's text. A
         ' time changes only when a strictly larger or smaller value appears, so ties keep the
         ' earlier step.
         MaxVal = TempArray2D(u, timeStepStart)
         MinVal = TempArray2D(u, timeStepStart)
-        MaxValTime = FORMOutput.CurrentTimeText(0, False)
+        MaxValTime = FORMOutput.CurrentTimeText(timeStepStart, False)
         MinValTime = MaxValTime
 
         ' Steps by Frequency to match the columns the range fetchers fill. Unfilled columns hold 0
@@ -521,7 +521,7 @@ PercentCompleteDone:
                                 If SolverLegObj(LegNumber).FlowLeg <= 0 Then CheckValveStateChange = True
                             End If
                         Else
-                            If LegNumber = 0 Then Exit Function
+                            If LegNumber <= 0 Then Exit Function
 
                             ' Leg flow is signed by the first pipe's direction in the leg before
                             ' it is compared with CloseFlowrateSolver. Leg types 8 and above, or a
