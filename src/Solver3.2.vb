@@ -865,6 +865,8 @@ Partial Module Solver3
             End If 'if batch mode
         End If 'If Not OK
 
+        InvalidEventsForm.Dispose()
+
     End Function
 
     ''' <summary>
