@@ -237,9 +237,9 @@ Partial Module Solver3
                         T2 = T1
                         Exit Sub
                     Else
-                        ' Below zero the efficiency is clamped and QDot is left at 0, so T2 ends
+                        ' At or below zero the efficiency is clamped and QDot is left at 0, so T2 ends
                         ' up equal to T1.
-                        If Eff < 0 Then
+                        If Eff <= 0 Then
                             Eff = 0
                         Else
                             Eff = Eff / 100.0
@@ -275,9 +275,9 @@ Partial Module Solver3
             T2 = T1 + QDot / (mdot1 * Hmty1)
             ' The relative change would divide by zero, so the absolute change is used.
             If T2 <> 0 Then
-                relax = CSng((T2 - oldT1) / T2)
+                relax = CSng(System.Math.Abs((T2 - oldT1) / T2))
             Else
-                relax = CSng(T2 - oldT1)
+                relax = CSng(System.Math.Abs(T2 - oldT1))
             End If
         Loop
 
@@ -442,6 +442,8 @@ Partial Module Solver3
                                 End If
 
                             Case Else
+                                TAV = TempProp
+                                PTOT = .OutputPipePressureAverage(-1)
                                 If gotSteam Then
                                     PTOT = GetPAmbientAt(PressureAmbientLocationEnum.UsePipeIndex, CurrentPipeIndex, 1, 0, 0)
                                     SystemData.ProjectFluid(.FluidIndex).SetSolidFractions(PTOT, TempProp)
