@@ -322,9 +322,9 @@ Partial Module Solver3
             rho_m = .rho
             D = .IDFeet(diaChangeEnum.diaSolverReduced)
             lex = .LengthTotalFeet
-            ' Vo keeps the sign of mdot; the clamp below lifts any reverse or slow flow to 0.01
-            ' ft/s before the division.
-            Vo = mdot / (.Area(diaChangeEnum.diaSolverReduced) * rho_m)
+            ' Vo is the flow speed regardless of direction; the clamp below lifts slow flow to
+            ' 0.01 ft/s before the division.
+            Vo = Math.Abs(mdot) / (.Area(diaChangeEnum.diaSolverReduced) * rho_m)
             q = Vo * Units_Mod.Convert_From_Feet("meters")
             FourComponentModel_PipeDP(pipeIndex, X_f, X_ph, X_h, X_fs, q,
                                       rl, rho_l, rho_s, Ch, dm, Cv, mwac, d_50h, d_fs, Vsmh, Vsms, DP, .SLROutput_A_DblPrime, .SLROutput_B_DblPrime, .SLROutput_C_DblPrime)
@@ -449,7 +449,7 @@ Partial Module Solver3
                             'Iterations have converged
                             V_minh = fmax_7_6
                         Else
-                            fmax_7_6 = (1800.0# * gravity * D_meters * kreynolds_settling_s) ^ 0.3333333333333333
+                            V_minh = (1800.0# * gravity * D_meters * kreynolds_settling_s) ^ 0.3333333333333333
                         End If
 
                         'If velocity of flow is higher than the minimum velocity then the fractional concentration value is 1
@@ -498,10 +498,11 @@ Partial Module Solver3
 
                 i_f += f_mixed * (lex / .LengthTotalFeet)
                 ' Cs multiplies the heterogeneous and stratified terms, so a Cs of 0 drops them.
-                i_m += (f_mixed + DP_f + (DP_heterogeneous + DP_Fullystratified) * Cs) * (lex / .LengthTotalFeet)
+                Dim i_seg As Double = f_mixed + DP_f + (DP_heterogeneous + DP_Fullystratified) * Cs
+                i_m += i_seg * (lex / .LengthTotalFeet)
 
                 'converts the head loss to pressure
-                Dim l As Double = i_m * lex * Units_Mod.Convert_From_Feet("meters") * gravity * 998.23 * Units_Mod.Convert_To_psid("Pascals")
+                Dim l As Double = i_seg * lex * Units_Mod.Convert_From_Feet("meters") * gravity * 998.23 * Units_Mod.Convert_To_psid("Pascals")
                 DP = DP + l
             Next
 
@@ -591,7 +592,7 @@ Partial Module Solver3
                 rho_m = .rho
                 D = .IDFeet(diaChangeEnum.diaSolverReduced)
                 lex = .LengthTotalFeet
-                Vo = mdot / (.Area(diaChangeEnum.diaSolverReduced) * rho_m)
+                Vo = Math.Abs(mdot) / (.Area(diaChangeEnum.diaSolverReduced) * rho_m)
                 q = Vo * Units_Mod.Convert_From_Feet("meters")
                 DP = WaspMethod_PipeDP(pipeIndex, mdot, Cv, rho_l, rl, rho_s, tau_min, Cita, Vsm1, Vsm2, viscType, includeHanksMod, vsmModel, gradModel)
 
