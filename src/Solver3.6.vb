@@ -230,10 +230,10 @@ Partial Module Solver3
             End Select
 
             PressureLoss = HomogeneousPressureLoss + HeterogeneousPressureLoss
-            ' Head gradient times length times g times 998.23 gives pascals, which are then
-            ' converted to psid. Example: 0.0542 m/m over 10 m is 0.0542 × 10 × 9.81 × 998.23 ≈
-            ' 5308 Pa ≈ 0.77 psi.
-            CalculatedGradientHomogeneous = PressureLoss * LengthIncrement * 9.81 * 998.23 * Units_Mod.Convert_To_psid("Pascals")
+            ' Head gradient times length times g times the carrier-fluid density gives pascals,
+            ' which are then converted to psid. Example: 0.0542 m/m over 10 m in water is 0.0542 ×
+            ' 10 × 9.81 × 998.23 ≈ 5308 Pa ≈ 0.77 psi.
+            CalculatedGradientHomogeneous = PressureLoss * LengthIncrement * 9.81 * CarrierFluidDensity_kgm3 * Units_Mod.Convert_To_psid("Pascals")
             ' Accumulates the homogeneous head gradient weighted by each segment's share of the
             ' length. It equals the pipe mean only if the segment lengths add up to
             ' LengthTotalMeters.
@@ -283,7 +283,8 @@ Partial Module Solver3
     End Function
 
     ''' <summary>
-    ''' Returns the sum over bands of gradient × settling velocity ÷ (particle size × SolidDensity).
+    ''' Returns the Wasp-Durand coefficient times the carrier Darcy gradient times the sum over
+    ''' bands of gradient × settling velocity ÷ (particle size × SolidDensity).
     ''' In the nested zips below, the inner lambda receives particle size and settling velocity,
     ''' whatever its parameter names say. A zero size or settling velocity makes a term Infinity.
     ''' </summary>
@@ -334,14 +335,14 @@ Partial Module Solver3
           Function(HeterogeneousGradients, ParticleSizeSelection) HeterogeneousGradients / ParticleSizeSelection)
 
         'Heterogeneous Pressure Drop
-        Return WaspHeterogeneousValues.Select(Function(HeterogeneousPressure) HeterogeneousPressure).Sum
+        Return WaspGradientValues * pressuregradient * WaspHeterogeneousValues.Select(Function(HeterogeneousPressure) HeterogeneousPressure).Sum
 
     End Function
 
     ''' <summary>
-    ''' Returns the sum of gradient × settling velocity per band. The main routine passes band ×
-    ''' velocity as the gradients, so the result is the sum of band·v². Example: bands 0.5 and 0.5
-    ''' at 0.01 and 0.02 m/s give 0.00025.
+    ''' Returns the Liu pressure gradient factor times the sum of gradient × settling velocity per
+    ''' band. The main routine passes band × velocity as the gradients, so the sum is of band·v².
+    ''' Example: bands 0.5 and 0.5 at 0.01 and 0.02 m/s give a sum of 0.00025.
     ''' </summary>
     Private Function CalculateHeterogeneousDP_LiuDezhong(ByVal Distribution_HeterogeneousGradient As List(Of Double), _
         ByVal Distribution_SettlingVelocity As List(Of Double), ByVal Distribution_BandDecimal As List(Of Double), _
@@ -380,7 +381,7 @@ Partial Module Solver3
             )
 
         'Heterogeneous Sum based on Weighted Omega Values
-        CalculateHeterogeneousDP_LiuDezhong = SummationHeterogeneous
+        CalculateHeterogeneousDP_LiuDezhong = PressureGradient * SummationHeterogeneous
     End Function
 
     Private Function CalculateHeterogeneousDP_FeiXiangjun(ByVal Distribution_BandDecimal As List(Of Double), _
@@ -577,7 +578,7 @@ Partial Module Solver3
         ' The output keeps the input order, because callers zip it by position with the band
         ' fractions.
         CalculateSedimentationVelocities_LiuDezhong = DimensionlessVelocities.Select(
-              Function(ParticleSizeNumber) ParticleSizeNumber * ModifiedSlurryViscosityLiu / 1000.0).ToList()
+              Function(ParticleSizeNumber) ParticleSizeNumber * Cd / 1000.0).ToList()
 
 
     End Function
