@@ -222,7 +222,7 @@ Partial Friend Module Solver3
         Dim A As Double = Math.Exp(-u * (1 - Epsilon))
 
         ' B is zero at ε = ε0. At ε = 1 the square-root term is 1, so B = (1 − ε0)/2 there.
-        Dim B As Double = (Epsilon - Epsilon0) / (1 + (1 + 1 / 2 * (0.36 * R_guess) ^ 2 * (Epsilon - Epsilon0) * (1 - Epsilon) ^ 2) ^ (1 / 2))
+        Dim B As Double = (Epsilon - Epsilon0) / (1 + (1 + 1 / 2 * (0.36 * R_guess) ^ 2 * (Epsilon - Epsilon0) * (1 - Epsilon) ^ 2 * (1 - A) ^ 2) ^ (1 / 2))
 
         Return B * Epsilon ^ 2
 
@@ -315,6 +315,8 @@ Partial Friend Module Solver3
                                     MinimumEOTS = OtherMinimum
                                 End If
 
+                            Case Else
+                                ChempakFlag = 0
 
                         End Select
                         ' The flag is read as the range result: 1 low temperature, 2 high
@@ -509,6 +511,7 @@ Partial Friend Module Solver3
                 .LBL_Header.Text = "The material was not found in the library for the following pipes."
                 .ShowDataWithArray(0, 0, strOutput, MaterialIndex, True, True)
                 .ShowDialog()
+                .Dispose()
             End With
 
             If CampBatching Then
