@@ -417,7 +417,7 @@ Partial Module SolveMod
     ''' for an unlisted type. ObjIndex indexes the object array: summary types read JctObj,
     ''' optimisation and slurry types read PipeObj.
     ''' </summary>
-    Private Function GetMSOutputRowFromObjIndex(ByRef ObjType As objtypesEnum,
+    Friend Function GetMSOutputRowFromObjIndex(ByRef ObjType As objtypesEnum,
                                                 ByRef ObjIndex As Integer) As Integer
         GetMSOutputRowFromObjIndex = 0
         Select Case ObjType

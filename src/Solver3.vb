@@ -275,7 +275,7 @@ Partial Module Solver3
                         'place into the pipe tag name characters if the pipe is Special Closed.
                         Dim iPrefix As Integer = (Indx - 1) * GridRowOffset + 1 + TimeIndx \ TransientControl.Frequency
                         Dim TimeString As String = FORMOutput.CurrentTimeText(TimeIndx, False)
-                        Dim SpecialStatus As SpecCondEnum = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypePipe, Indx, 145, TimeIndx)
+                        Dim SpecialStatus As SpecCondEnum = GetSpecCondAndStatus(ComponentData.objtypesEnum.objtypePipe, GetMSOutputRowFromObjIndex(ComponentData.objtypesEnum.objtypePipe, PipeIndexFromTag(PipeTag(Indx))), 145, TimeIndx)
 
                         Dim Prefix As String
                         If SpecialStatus = SpecCondEnum.SPECIAL_CLOSED Then
