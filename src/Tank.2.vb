@@ -233,6 +233,8 @@ Partial Friend Class Tank
 
 		If ReturnIssuesOnly = False Then
 			ErrorMessage = "Transient input has one or more inconsistencies:" & vbCrLf
+		Else
+			ErrorMessage = ""
 		End If
 		ErrorMessage = ErrorMessage & vbCrLf
 		For Each Row As String In ValueList
