@@ -250,8 +250,8 @@ Partial Friend Class Tank
                                     End If
                                     mvarLiquidElevationFt = mvarLiquidHeightFt + BottomTankElevationFt
                             End Select
-                        ' An empty tank gets a liquid elevation of 0, not the bottom elevation.
-                        ' Only the bottom elevation is still read.
+                        ' An empty tank gets a liquid height of 0 and a liquid elevation equal
+                        ' to the bottom elevation.
                         Case 1 'Empty initially
                             mvarLiquidHeightFt = 0.0#
                             mvarLiquidElevationFt = 0.0#
@@ -260,6 +260,7 @@ Partial Friend Class Tank
                             Else
                                 BottomTankElevationFt = 0.0#
                             End If
+                            mvarLiquidElevationFt = BottomTankElevationFt
                     End Select
             End Select
         End If
