@@ -311,17 +311,19 @@ Partial Friend Class Tank
 
         'Transient: Event Control
         If TypeFlag = 2 Or (AbsoluteTime >= 1 And (mvarEventParameter(0) >= 0 Or mvarEventParameter(1) >= 0)) Then
-            I = I + 1
-            PopLineTypes(I) = 128
-            If mvarEventParameter(0) < 0 Then
-                If TypeFlag = 2 Then PopLines(I) = "First Event = Unspecified"
-            Else
-                PopLines(I) = "First Event = " & str1
+            If mvarEventParameter(0) >= 0 Or TypeFlag = 2 Then
+                I = I + 1
+                PopLineTypes(I) = 128
+                If mvarEventParameter(0) < 0 Then
+                    If TypeFlag = 2 Then PopLines(I) = "First Event = Unspecified"
+                Else
+                    PopLines(I) = "First Event = " & str1
+                End If
             End If
 
             ' AbsoluteTime 2 or higher uses two events, so the second event line appears only
             ' then, or in reports.
-            If AbsoluteTime >= 2 Or TypeFlag = 2 Then
+            If (AbsoluteTime >= 2 And mvarEventParameter(1) >= 0) Or TypeFlag = 2 Then
                 I = I + 1
                 PopLineTypes(I) = 129
                 If mvarEventParameter(1) < 0 Then
