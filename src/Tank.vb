@@ -499,7 +499,7 @@ Bye:
             'Tank surface pressure is known. All tank types
             'Solves for elevation only
             PAmbient = GetPAmbientAt(PressureAmbientLocationEnum.UseElevation, 0, 0, JctObj(ParentJctIndex).JTank.LiquidElevationFt(LiqLevelEnum.LiqLevelInitial), 0)
-            SurfacePressureSteady = ConvertPressure(1, "atm", "", -1)
+            SurfacePressureSteady = ConvertPressure(SurfacePressure, SurfacePressureUnits, "", PAmbient)
             'For transient, initial condition correspond to INITIAL data. For steady state, initial condition corresponds to LastKnown solve values
             If IsSteadyState Then
                 SurfacePressureSolver = SurfacePressureSteady
