@@ -358,6 +358,7 @@ Partial Friend Class ThreeWayValve_Form
         frmCostMgr = New CostApplicationMgr_Form
         frmCostMgr.SetupForm(objtypesEnum.objtypeJct, 0)
         Response = frmCostMgr.ShowDialog(Me)
+        frmCostMgr.Dispose()
 
         If Response = System.Windows.Forms.DialogResult.OK Then
             ' Use changed object
@@ -560,6 +561,7 @@ Partial Friend Class ThreeWayValve_Form
     Private Sub BTN_SizingSummary_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles BTN_SizingSummary.Click
         Dim frmSummary As New CostSummary_Form
         frmSummary.ShowDialog(Me)
+        frmSummary.Dispose()
     End Sub
 
 #End Region
@@ -571,7 +573,7 @@ Partial Friend Class ThreeWayValve_Form
         Dim DataSet As RawDataSet
 
         With TAB_Transient
-            If OPT_ApplyTransient_None.Checked Then
+            If Not OPT_ApplyTransient_None.Checked Then
                 DataSet = New RawDataSet
                 With DataSet
                     .ResetNumYGroups(1)
