@@ -542,6 +542,7 @@ Partial Friend Class ThreeWayValve_Form
 
         DAMgr.HideObjectList = True ' Hide object list on this form
         DAMgr.ShowDialog(Me)
+        DAMgr.Dispose()
 
         ' The manager may have added or removed alert sets, so the list is refilled before the
         ' junction's own alerts are re-checked.
