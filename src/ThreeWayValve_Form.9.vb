@@ -44,9 +44,9 @@ Partial Class ThreeWayValve_Form
 #End Region
 
     Private Sub EventOperatorUndefinedCheck()
-        ' Icons are updated only while OPT_ApplyTransient_None is checked; otherwise they stay as
+        ' Icons are updated only while OPT_ApplyTransient_None is unchecked; otherwise they stay as
         ' they are.
-        If Not OPT_ApplyTransient_None.Checked Then Return
+        If OPT_ApplyTransient_None.Checked Then Return
         ' An index of -1 means no operator is selected, so the value box is flagged with the Equal
         ' To notice.
         If CMB_EventOperator_FirstEvent.SelectedIndex = -1 Then
