@@ -345,6 +345,7 @@ Partial Friend Class TransferAEX_Form
         If IsErrorsFound Then
 
             'Restore cursor
+            SavedCursor = System.Windows.Forms.Cursor.Current
             System.Windows.Forms.Cursor.Current = Windows.Forms.Cursors.Default
 
             Dim frmInfo As New General_Info_Form
