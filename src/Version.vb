@@ -153,9 +153,9 @@ Module Version
 
         ElseIf VersionType = 4 Then
             If TmpPatchString.Length > 0 Then
-                GetAppVersionString = TmpLibInfo & " " & TmpPatchString
+                GetAppVersionString = TmpVersionInfo & " " & TmpPatchString
             Else
-                GetAppVersionString = TmpLibInfo
+                GetAppVersionString = TmpVersionInfo
             End If
             GetAppVersionString = GetAppVersionString.Trim
 
