@@ -87,4 +87,16 @@ Public Class GraphTests
         Assert.Equal(Rise, AtFlow, 0)
         Assert.Equal(0, JctObj(2).JPump.PumpType)      ' back to a curve pump
     End Sub
+
+    <Fact>
+    Public Sub SystemCurve_ReachesTheEndOfARangeThatStartsAboveZero()
+        Open("Graph Pump.fth", True)
+        FORMGraph.GraphType = GraphTypeEnum.PumpVsSystemCurve
+        FORMGraph.FillChoices()
+        Dim Instr = DirectCast(FORMGraph.BuildInstruction(), AFTGraphFunctions.AFTGraphInstruction_PumpvSystem)
+        Instr.FlowRange = New Tuple(Of Boolean, Single, Single)(True, 100, 1100)
+        Instr.NumberOfPointsPerCurve = 11
+        Dim System As AFTGraphFunctions.AFTSeries = AFTGraphFunctions.BuildAFTGraphDataFromInstruction(Instr)(0).Series.Single(Function(S) S.Name = "System Curve")
+        Assert.Equal(Enumerable.Range(1, 11).Select(Function(I) 100.0F * I), System.XData)
+    End Sub
 End Class
