@@ -142,6 +142,23 @@ Public Class PumpSuggestTests
     End Sub
 
     <Fact>
+    Public Sub SuggestedPumpGraph_DrawsAnNPSHCurveWithMoreConstantsThanTheHeadCurve()
+        ' The pump's head curve has three constants; an NPSH curve of five: 10 + 1E-12 Q^4 ft.
+        Dim Config As PumpConfig = JctObj(PumpIndex).JPump.PumpConfig(JctObj(PumpIndex).JPump.CurrentConfig)
+        Config.NPSHUnits = "feet" : Config.NPSHCurveFitConst(0) = 10 : Config.NPSHCurveFitConst(4) = 1.0E-12F : Config.MaxGraphX = 1000
+        Using Graph As New PumpSuggestGraph_Form With {.FormJctObj = JctObj(PumpIndex), .LocalPumpIndex = PumpIndex}
+            Using Dialogs As New DialogWatcher
+                Graph.ShowForm()
+            End Using
+            Dim NPSH As DevExpress.XtraCharts.Series = Graph.GRA_Curve.Series(1)
+            Assert.NotEmpty(NPSH.Points)
+            For Each Point As DevExpress.XtraCharts.SeriesPoint In NPSH.Points
+                Assert.Equal(10 + 1.0E-12 * Point.Argument ^ 4, Point.Values(0), 3)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub PumpSuggestion_RefusesAModelWithoutResults()
         AddLibraryPump("Close Pump", 150, 0)
         Dim Shown As List(Of String) = OpenFromMenu()
