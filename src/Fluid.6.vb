@@ -29,7 +29,8 @@ Partial Friend Class Fluid
         IPos = 1
         VLDataExists = False
 
-        ModelFileRead_Mod.GetStringData(DataString, IPos, SepChar, FluidName, StrLength) '      1
+        ModelFileRead_Mod.GetStringData(DataString, IPos, SepChar, TempString, StrLength) '      1
+        FluidName = CommonStrings.AddFluidComma(TempString)
         ModelFileRead_Mod.GetIntegerData(DataString, IPos, SepChar, FluidType, StrLength) '      2
         ModelFileRead_Mod.GetStringData(DataString, IPos, SepChar, TempString, StrLength) '      3
         FluidNameAlias = CommonStrings.AddFluidComma(TempString)
