@@ -93,6 +93,18 @@ Public Class ModelTests
     End Sub
 
     <Fact>
+    Public Sub Tank_StartsTheSolverAtItsKnownSurfacePressure()
+        Assert.Equal("", Open(IO.Path.Combine(Examples, "Two Tanks.fth")))
+        With JctObj(1).JTank
+            .KnownParametersInitially = 1
+            .SurfacePressure = 30
+            .SurfacePressureUnits = "psia"
+            .SetupInitialSolverData(analysisTypeEnum.analysisTypeSteady)
+            Assert.Equal(30.0F, .SurfacePressureSolver, 3)
+        End With
+    End Sub
+
+    <Fact>
     Public Sub FluidRecord_SurvivesBuildThenParse()
         Dim Original As New Fluid
         Original.DensityConstant(1) = -0.5
