@@ -116,6 +116,16 @@ Public Class ModelTests
     End Sub
 
     <Fact>
+    Public Sub FluidRecord_KeepsACommaInTheFluidName()
+        Dim Original As New Fluid
+        Original.FluidName = "Water, 20 C"
+        Dim Copy As New Fluid
+        Copy.ParseData(Original.BuildData())
+        Assert.Equal("Water, 20 C", Copy.FluidName)
+        Assert.Equal(Original.BuildData(), Copy.BuildData())
+    End Sub
+
+    <Fact>
     Public Sub FluidProperties_FollowTheCurveFitType()
         Dim Water As New Fluid
         Water.TemperatureUnits = "deg. C"
