@@ -113,6 +113,25 @@ Public Class SolverTests
     End Sub
 
     <Fact>
+    Public Sub PumpOfZeroEfficiency_AddsNoHeatToItsFlow()
+        Solve("Pump Line.fth")
+        With JctObj(2).JPump
+            .ThermalPercentage = 100
+            .ThermalEffType = 1
+            .CurrentConfig = 0
+            .NominalEfficiency = 0
+            .NominalEfficiencyUnits = "Percent"
+        End With
+        With SystemData.ProjectFluid(JctObj(2).FluidIndex)
+            .SpecificHeatUnits = "BTU/lbm-R"
+            .SpecificHeatConstant(0) = 1
+        End With
+        Dim T2 As Double
+        Solver3.CalcPumpTempRise(2, PipeObj(1).OutputFlowPipe, 530.0, T2, True)
+        Assert.Equal(530.0, T2, 3)
+    End Sub
+
+    <Fact>
     Public Sub ThreeTanksAtABranch_FlowsBalanceAtTheBranchPressure()
         Solve("Three Tanks.fth")
         ' Tanks at 100, 80 and 20 ft, pipes of 200, 300 and 400 ft to a branch at 50 ft. The
