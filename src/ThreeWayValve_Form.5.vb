@@ -155,6 +155,7 @@ Partial Friend Class ThreeWayValve_Form
         If UnloadJctData() = False Then
             JumpToJctIndex = 0
             JumpToPipeIndex = 0
+            NewJctForm.Dispose()
             Return
         End If
 
@@ -181,6 +182,7 @@ Partial Friend Class ThreeWayValve_Form
             BTN_Cancel.Enabled = False
             JumpToPipeIndex = 0
             JumpToJctIndex = 0
+            NewJctForm.Dispose()
             Exit Sub
         End If
 
@@ -213,6 +215,7 @@ Partial Friend Class ThreeWayValve_Form
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
             Me.Close()
         End If
+        NewJctForm.Dispose()
 
 	End Sub
     ''' <summary>
