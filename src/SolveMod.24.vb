@@ -210,7 +210,7 @@ Partial Module SolveMod
 									UnitAbbr = .Units
 
 									Select Case FORMMDI.AnalysisType
-										Case analysisTypeEnum.analysisTypeSteady
+										Case analysisTypeEnum.analysisTypeSteady, analysisTypeEnum.analysisTypeTransientWH
 											If ParamID >= 0 Then
 												Dim ValveSumParams(1) As Integer
 												ValveSumParams(1) = JctObjID(Counter)
