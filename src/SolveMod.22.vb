@@ -139,7 +139,7 @@ Partial Module SolveMod
                                 If VarID <> 0 And Not OutputDA Then
                                     Units = .Units
                                     Select Case FORMMDI.AnalysisType
-                                        Case analysisTypeEnum.analysisTypeSteady
+                                        Case analysisTypeEnum.analysisTypeSteady, analysisTypeEnum.analysisTypeTransientWH
                                             If VarID >= 0 Then
                                                 Call GetJctOutputVars(JctOutput, VarID, _
                                                     Units, i, True, _
