@@ -121,7 +121,7 @@ Partial Module SolveMod
                                 UnitName = DesignAlert.Units
 
                                 Select Case FORMMDI.AnalysisType
-                                    Case analysisTypeEnum.analysisTypeSteady
+                                    Case analysisTypeEnum.analysisTypeSteady, analysisTypeEnum.analysisTypeTransientWH
                                         If ActualParamID >= 0 Then Call GetHexSumOutputVars(1, New Integer() {0, K}, _
                                                                                             HexOutputValues, ActualParamID, _
                                                                                             UnitName, 1, True, TimeStep, UseOutputFileOnly)
