@@ -153,6 +153,25 @@ Public Class OutputTests
     End Sub
 
     <Fact>
+    Public Sub NFPAReport_FillsItsPage()
+        RunTwoTanks()
+        WkspGroups.Item(WkspGroups.AddGroup("Sprinkler Path")).AddPipeTag(1)
+        OutputData.NFPAGroupName = "Sprinkler Path"
+        FORMMDI.NFPAMode = NFPAmodeEnum.NFPAmodeQuickEasy
+        Try
+            ViewResults(False, True, True, -1)
+            FORMOutput.Show()
+            Dim Page As AFTTabPage = FORMOutput.TAB_GeneralOutput.TabPageFromKey("NFPA_Report")
+            FORMOutput.TAB_GeneralOutput.SelectedTab = Page
+            Assert.Same(Page, NFPASpreadSheetControl.Parent)
+            Assert.Equal(Page.ClientSize, NFPASpreadSheetControl.Size)
+        Finally
+            FORMMDI.NFPAMode = NFPAmodeEnum.NFPAmodeNONE
+            FORMOutput.Hide()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GeneralList_StaticPressureExtremesAreThePipeTablesStaticValues()
         RunTwoTanks()
         Dim Pipes As AFTGrid = FORMOutput.GRD_PipeOutput
