@@ -41,7 +41,7 @@ Partial Module SolveMod
       If Index = -1 Then            ' We are getting Object Index from OutputRow
          JctIndex = MSJctOutput(OutputRow) 'Get Object Index
          TransFileIndex = MSOutputTransFileIndex(MSJctOutput.MSOutScenIndex(OutputRow)) 'Get the Trans File Index
-         If TransFileIndex > 0 And GetDataFromTransientFile And ComponentData.OutputData.MultiScenDisplay = 0 Then 'if the transFile is valid Then
+         If TransFileIndex > 0 And JctIndex > 0 And GetDataFromTransientFile And ComponentData.OutputData.MultiScenDisplay = 0 Then 'if the transFile is valid Then
             ' Transient files are looked up by the junction's Number. The row's object index is
             ' only turned into the file's own index when the multi-scenario display setting is 0.
             JctIndex = GetTransFileIndexFromTag(TransFileIndex, GlobalDeclarations.TransObjTypeEnum.TransObjTypeJct, JctObj(JctIndex).Number, JctIndex)
