@@ -87,6 +87,7 @@ Partial Module SolveMod
             ' and no headers are written.
             gridRef.Height = 15
             gridRef.Enabled = False
+            If SetupOutput = False Then gridRef.Redraw = RedrawSettings.flexRDDirect
         Else
             ' The list has one builder per grid row, including row 0, so VarStart can index it by
             ' grid row.
