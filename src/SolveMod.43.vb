@@ -136,6 +136,7 @@ Partial Module SolveMod
             Else
                 rtn = JctObj(jct).OutputPressureStag
             End If
+            If ReturnStaticPressure Then rtn = rtn - DynPressureInPipe_Fathom(PipeObj(.PipeIndex(1)).OutputFlowPipe, .PipeIndex(1))
         End With
         Return rtn
     End Function
