@@ -23,6 +23,25 @@ Public Class JunctionTypesOtherTests
     End Sub
 
     <Fact>
+    Public Sub HeatExchanger_BalancedCounterFlowTakesItsEndDifferenceAsLmtd()
+        J.Solve("Heat Exchanger Between Tanks.fth")
+        ' Counter flow: the secondary enters at 560 deg. R and gives off 1000 Btu/s at C 50 Btu/s/R
+        ' (out at 540) while the primary warms from 500 to 520, so both ends differ by 40 deg. R.
+        Dim Hx As Integer = Enumerable.Range(1, MaxJctIndex).First(Function(j) JctObj(j).JctType = JctTypeEnum.heatx)
+        With JctObj(Hx).JHeatExch
+            .HexType = HexTypeEnum.CounterFlowTypeSec
+            .SecondInletTempSolver = 560 : .HexCSecond = 50 : .HeatRateSolver = 1000
+        End With
+        For EndIndex As Integer = 1 To 2
+            PipeObj(JctObj(Hx).PipeIndex(1)).OutputTemperatureStag(EndIndex) = 500
+            PipeObj(JctObj(Hx).PipeIndex(2)).OutputTemperatureStag(EndIndex) = 520
+        Next
+        Dim Lmtd(1) As Double
+        GetHexSumOutputVars(1, {0, Hx}, Lmtd, 17, "deg. R", 1, False)
+        Assert.Equal(40.0, Lmtd(1), 3)
+    End Sub
+
+    <Fact>
     Public Sub Branch_TakesItsBoundaryFlowOutAndNoJunctionIsReportedUnbalanced()
         J.Solve("Branch With Outflow.fth")
         ' A tank at 100 ft (its pipe 60 ft below the surface) feeds a branch at 40 ft that gives
