@@ -238,6 +238,18 @@ Public Class ModesTests
     End Sub
 
     <Fact>
+    Public Sub Slurry_FrictionLengthOfTheMixtureCountsTheFittings()
+        OpenCopy("Two Tanks.fth")
+        ' A mixture gradient jm of 0.02 ft/ft over the pipe and 50 ft of fittings' equivalent length.
+        ComponentData.SystemData.ProjectFluid(PipeObj(1).FluidIndex).NumSolidsAdded = 1
+        PipeObj(1).EquivLengthFeet = 50
+        PipeObj(1).SLROutput_jm = 0.02
+        Dim Loss(1) As Double
+        GetSlurryOutputVars(1, {0, 1}, Loss, SlurryOutputEnum.cSlurryFrictLen_jm, "feet", 1)
+        Assert.Equal(0.02 * (PipeObj(1).LengthTotalFeet + 50), Loss(1), 4)
+    End Sub
+
+    <Fact>
     Public Sub Sizing_PicksTheSmallestPipeSizeUnderTheVelocityMaximum()
         ' Valve Line carries an assigned 1000 gal/min (2.2280 ft3/s) through Pipe 1, so its
         ' velocity is Q / A whatever its size: 8 in 6.38, 4 in 25.53, 6 in 11.35, 5 in 16.34 ft/s.
