@@ -668,6 +668,7 @@ Partial Module SolveMod
             ' TransTurbulent_MassFlow, and it is taken only after every constant above is stored
             ' on this pipe.
             Dim ft As Single = f_factor(PipeObj.PipeIndex, PipeObj.TransTurbulent_MassFlow, -1.0R, False, -1.0F, True, -1.0F)
+            If PipeObj.DesignFactor <> 0.0! Then ft = ft / PipeObj.DesignFactor
             ' The transition is a straight line through (TransLaminar_MassFlow, fl) and
             ' (TransTurbulent_MassFlow, ft). ReTransTurb must differ from ReTransLam or this
             ' divides by zero.
