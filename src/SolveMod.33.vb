@@ -434,7 +434,7 @@ Partial Module SolveMod
           '02/04/2015 bug 903
           'If the junction or reservoir is closed set a string ClossJctSymbol to be displayed in the select box
           '  This is a variation of the "#" symbol by default
-          ObjStatus = GetSpecCondAndStatus(objtypesEnum.objtypeJct, RowCount, 61, TimeStep)
+          ObjStatus = GetSpecCondAndStatus(objtypesEnum.objtypeJct, GetMSOutputRowFromObjIndex(objtypesEnum.objtypeJct, JctIndexFromTag(InputJuncTags(RowCount))), 61, TimeStep)
           ' Status 1 or 2 puts the closed-junction symbol ahead of the row label; any other status
           ' leaves it blank.
           If ObjStatus = 1 Or ObjStatus = 2 Then
