@@ -156,6 +156,7 @@ Partial Module Solver3
                 GenInfoForm.ShowDialog()
             End If
         End If
+        GenInfoForm.Dispose()
         If userCanceled = True Then Return True Else Return False
 
     End Function
