@@ -252,7 +252,7 @@ Partial Module AFTGraphFunctions
         Dim TransOutputParamEntry As OutputParameter
         Dim XTSSpecialFlag As Boolean = False
 
-        ' per bug 30853 1/23/08 - removed establishing TransParamUnits string from pt to pt Rho and MDot shift
+        ' removed establishing TransParamUnits string from pt to pt Rho and MDot shift
         'Find the Transient Output Table attributes and units string based on object type
         Select Case XTSObjType
             Case ComponentData.objtypesEnum.objtypePipeTransient

@@ -27,7 +27,7 @@ Friend Class ExcelExportManager
         Next
     End Sub
 
-    ''' <summary>Records the export as written; the workbook itself is written by the Excel export job (issue 12).</summary>
+    ''' <summary>Records the export's workbook file name in LastWritten; no workbook is written here.</summary>
     Private Sub WriteExport(ByVal Setting As ExcelExportSetting)
         LastWritten.Add(Setting.FileName)
     End Sub

@@ -124,7 +124,6 @@ Partial Module AFTGraphFunctions
                     NewSeries.LegendText = ser.Name
                     NewSeries.Tag = ser.Name
                     If TypeOf Me Is AFTAnimatedGraphData Then
-                        'BUG 8466
                         ' necessary to define the datamember so that the animation can change when the series is updated
                         Dim dummySeries As New [SeriesBase]
                         ' The redraw lookup above matches on this exact string, so both places

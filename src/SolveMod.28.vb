@@ -132,7 +132,7 @@ Partial Module SolveMod
                     ' example, MaxJctIndex = 3 gives {0, 1, 2, 3}.
                     Dim Jcts(0 To MaxJctIndex) As Integer
                     For L1 = 1 To MaxJctIndex
-                        Jcts(L1) = L1   ' Fixed bug 5323, was looping from 1 to NumJctsWithOptData (Dynamic). This could change during array.
+                        Jcts(L1) = L1   ' Was looping from 1 to NumJctsWithOptData (Dynamic). This could change during array.
                     Next L1
                     Action = "Setting the junction costs"
                     If GeneralDebugFlag = gendebugEnum.gendebugStatup Then
@@ -161,7 +161,7 @@ Partial Module SolveMod
                     ' at 0.
                     Dim Jcts(0 To MaxJctIndex) As Integer
                     For L1 = 1 To MaxJctIndex
-                        Jcts(L1) = L1   ' Fixed bug 5323, was looping from 1 to NumJctsWithOptData (Dynamic). This could change during array.
+                        Jcts(L1) = L1   ' Was looping from 1 to NumJctsWithOptData (Dynamic). This could change during array.
                     Next L1
                     Action = "Setting the junction costs"
                     If GeneralDebugFlag = gendebugEnum.gendebugStatup Then

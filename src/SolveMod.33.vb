@@ -238,7 +238,7 @@ Partial Module SolveMod
     Dim OutputParams() As Integer
     Dim OutputUnits() As String
     Dim NonOutputJctCounter As Integer
-    '01/27/2015 bug 890 changing NonOutputJctRowList to be declared using ReDim instead of Dim
+    'NonOutputJctRowList is declared using ReDim instead of Dim
     '  This will allow it to be resized if necessary
     Dim NonOutputJctRowList() As Integer
     Dim ConvertFactor As Integer
@@ -272,7 +272,7 @@ Partial Module SolveMod
         InputJuncTags(JuncCount) = JctTagArray(JctRow)
         InputJctHeader(JuncCount) = Format(InputJuncTags(JuncCount), "###0")
       Else
-        '01/27/2015 bug 890 making NonOutputJctRowList size match the number of non-output junctions
+        'making NonOutputJctRowList size match the number of non-output junctions
         NonOutputJctCounter = NonOutputJctCounter + 1
         ReDim Preserve NonOutputJctRowList(NonOutputJctCounter)
         NonOutputJctRowList(NonOutputJctCounter) = JctIndex
@@ -431,7 +431,6 @@ Partial Module SolveMod
         For TimeStep = 0 To ComponentData.TransientControl.TotalTimeSteps Step ComponentData.TransientControl.Frequency
           GridRow = (RowCount - 1) * TotalTimeSteps + 1 + TimeStep \ ComponentData.TransientControl.Frequency
           TimeString = FORMOutput.CurrentTimeText(TimeStep, False)
-          '02/04/2015 bug 903
           'If the junction or reservoir is closed set a string ClossJctSymbol to be displayed in the select box
           '  This is a variation of the "#" symbol by default
           ObjStatus = GetSpecCondAndStatus(objtypesEnum.objtypeJct, GetMSOutputRowFromObjIndex(objtypesEnum.objtypeJct, JctIndexFromTag(InputJuncTags(RowCount))), 61, TimeStep)
@@ -451,7 +450,7 @@ Partial Module SolveMod
           .RowData(GridRow) = JctIndexFromTag(InputJuncTags(RowCount))
         Next
       Next
-      '03/02/2015 bug 923 set the zero rowdata column to be left aligned
+      'set the zero rowdata column to be left aligned
       SetGridColAlignment(FORMOutput.GRD_JunctionTransient, C1.Win.C1FlexGrid.TextAlignEnum.LeftBottom, 0, 1, C1.Win.C1FlexGrid.TextAlignEnum.CenterCenter)
       .AutoSizeCol(0)
       .ColWidth(0) = .ColWidth(0) + 20 'To allow for special condition symbols

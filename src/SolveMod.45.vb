@@ -560,7 +560,7 @@ ErrHandler:       'This error handler provides Run-time error checking .
     Private Function IsKnownPressure(ByRef JctIndex As Integer) As Boolean
         With JctObj(JctIndex)
             ' A fixed-flow system curve forces False ahead of every other rule.
-            If .SystemCurveIsFixedFlow Then  '4/29/2010 Bug #2988
+            If .SystemCurveIsFixedFlow Then
                 IsKnownPressure = False
             Else
                 If .JctType = jcttypeTANK Then

@@ -521,7 +521,7 @@ Partial Module SolveMod
                             GetFirstFlow = False
                         End If
                         If FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady Then
-                            tmax = flowNew(PipeIndex) 'use the same calculation as output, fixes GitHub issue 4353
+                            tmax = flowNew(PipeIndex) 'use the same calculation as output
                         Else
                             'transient, find the max flow for this pipe
                             ReDim flowNewTrans(PipeIndex, ComponentData.TransientControl.TotalTimeSteps)
@@ -643,7 +643,7 @@ Partial Module SolveMod
                     End If
 
                     If FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady Then
-                        tmax = flowNew(JctIndex) 'use the same calculation as output, fixes GitHub issue 4353
+                        tmax = flowNew(JctIndex) 'use the same calculation as output
                     Else
                         'transient, find the max flow for this pipe
                         ReDim flowNewTrans(JctIndex, ComponentData.TransientControl.TotalTimeSteps)

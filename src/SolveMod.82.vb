@@ -232,7 +232,7 @@ Partial Module SolveMod
                 If Not ComponentData.TankSumOutputParams(TankParamID(pColIndex)).TextOnlyOutput Then
                     SetGridColAlignment(GlobalDeclarations.FORMOutput.GRDLST_Summary(Output_Form.SummaryGridEnum.grdSummaryTank), TextAlignEnum.RightBottom, pColIndex, 1, TextAlignEnum.CenterTop)
                 Else
-                    SetGridColAlignment(GlobalDeclarations.FORMOutput.GRDLST_Summary(Output_Form.SummaryGridEnum.grdSummaryTank), TextAlignEnum.LeftBottom, pColIndex, 1, TextAlignEnum.CenterTop) 'M9 CR 11 
+                    SetGridColAlignment(GlobalDeclarations.FORMOutput.GRDLST_Summary(Output_Form.SummaryGridEnum.grdSummaryTank), TextAlignEnum.LeftBottom, pColIndex, 1, TextAlignEnum.CenterTop)
                 End If
                 With ComponentData.TankSumOutputParams(TankParamID(pColIndex))
                     If .UnitType >= 0 Then

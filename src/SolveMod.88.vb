@@ -145,7 +145,7 @@ Partial Module SolveMod
                     If Not AllZeroK(IJct, TimeStep, True) Then 'project 90
                         ShowJct = True
                     Else
-                        If GlobalDeclarations.JctObj(IJct).JctType = 7 Then 'issue 210
+                        If GlobalDeclarations.JctObj(IJct).JctType = 7 Then
                             If GlobalDeclarations.JctObj(IJct).JTeeWye.LossType <> 2 Then ShowJct = True
                         ElseIf AnyPressureDrops Then
                             ShowJct = True
@@ -317,7 +317,7 @@ Partial Module SolveMod
         Dim I As Integer
         Dim IJct, JctIn, JctOut As Integer
         Dim FlowRateP2 As Double
-        'issue 144 - always display pressure drops, even if not selected for display in results
+        'always display pressure drops, even if not selected for display in results
         Dim FlowLoss As Double
         Dim KValue As Single
 

@@ -1,5 +1,5 @@
 ' Code lists the solver and its reports compare junction, pipe and output values with. The loss
-' types of the loss junctions share one code list (the numbers the first commit compares LossType
+' types of the loss junctions share one code list (the numbers the code compares LossType
 ' with): 0 Cv known, 1 K known, 2 variable K (A + B·Q^X), 3 curve fit of pressure drop against
 ' flow, 4 Cd known (orifice relation), 5 curve fit from a table, 7 Kv known, 8 handbook variable
 ' K (relief valve Cv table), 9 three-K, 10 equivalent length. A curve given as a table has
