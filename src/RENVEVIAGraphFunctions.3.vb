@@ -125,7 +125,6 @@ Partial Module AFTGraphFunctions
                     NewSeries.Tag = ser.Name
                     If TypeOf Me Is AFTAnimatedGraphData Then
                         ' necessary to define the datamember so that the animation can change when the series is updated
-                        Dim dummySeries As New [SeriesBase]
                         ' The redraw lookup above matches on this exact string, so both places
                         ' must build it the same way.
                         NewSeries.ArgumentDataMember = NewSeries.Tag & AddParen(DirectCast(ser, AFTSeries).ParameterInfo.YUnits, False)

@@ -119,7 +119,7 @@ Friend Class RawDataSet
     Friend Function AddXYData(ByVal X As Single, ByVal Y As Single, Optional ByVal YGroup As Integer = 1,
                               Optional ByVal PointIndex As Integer = 0, Optional ByVal AllowDuplicateX As Boolean = False) As Integer
         Dim Index As Integer
-        Dim i As Integer, g As Integer
+        Dim i As Integer
         If YGroup < 1 Then Return 0
         If YGroup > mvarNumYGroups Then ResetNumYGroups(YGroup)
 
