@@ -190,7 +190,7 @@ Friend Module GlobalDeclarations
 
 #Region " Transient events "
     ''' <summary>
-    ''' Event parameter codes stored in EventParameter (Tank.5 record). -1 means no event.
+    ''' Event parameter codes stored in EventParameter (tank record, Tank.ParseJctTypeData). -1 means no event.
     ''' 31 is a multi-condition event whose operator field holds the condition number.
     ''' </summary>
     Friend Enum eventEnum
@@ -592,7 +592,7 @@ Friend Module GlobalDeclarations
         End If
     End Sub
 
-    ''' <summary>When a junction's transient starts (Tank.5 record AbsoluteTime): at a time, on one event, on two events repeating, on two events in turn.</summary>
+    ''' <summary>When a junction's transient starts (tank record AbsoluteTime, Tank.ParseJctTypeData): at a time, on one event, on two events repeating, on two events in turn.</summary>
     Friend Enum AbsTimeOptions
         OptTimeStart = 0
         OptTimeSingle = 1
@@ -979,7 +979,7 @@ Friend Module GlobalDeclarations
     Friend Const jcttypePMOV As Integer = 0
     Friend Const jcttypeSolidSinkPMOV As Integer = 0
 
-    ' Spray loss types (LossType): constant CdA, K factor, variable (curve fit), as SolveMod.100 reads them.
+    ' Spray loss types (LossType): constant CdA, K factor, variable (curve fit), as UpdateSolverDataAffectedByDesignVariables reads them.
     Friend Const ltypeKFactor As Integer = 1
     Friend Const ltypeConstant As Integer = 0
     Friend Const ltypeVar As Integer = 2
@@ -2391,7 +2391,7 @@ Friend Module GlobalDeclarations
     End Enum
 
     ''' <summary>How the pipe's roughness or friction is given (Pipe_Cls.RoughnessTypeSelect, friction models), by the
-    ''' type codes of the pipe output text (SolveMod.41.vb): 0 absolute roughness (no case of its own: Colebrook), 1 eps/D,
+    ''' type codes of the pipe output text (GetPipeInputVars): 0 absolute roughness (no case of its own: Colebrook), 1 eps/D,
     ''' 2 smooth, 3 Hazen-Williams C, 4 friction factor given, 5 MIT crude, 6 Miller, 8 Weymouth (0.032/d^(1/3)).</summary>
     Friend Enum RoughnessSelectionEnum
         EpsOverD = 1
@@ -2504,7 +2504,7 @@ Friend Module GlobalDeclarations
         SETPRESSURE_RECOVERY_FLOW = 14
     End Enum
 
-    ''' <summary>Solution status codes of the isolated-tank checks (SolveMod.106).</summary>
+    ''' <summary>Solution status codes of the isolated-tank checks (SetIsolatedPipeRunPressure).</summary>
     Friend Enum SolStatusName
         None = 0
         IsolatedTankConnectedToPipeRun = 21

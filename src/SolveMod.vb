@@ -760,7 +760,7 @@ Partial Module SolveMod
     End Function
 
     ''' <summary>
-    ''' Solution states of the isolated-leg pass (SolveMod.105): the junction's pressure is known,
+    ''' Solution states of the isolated-leg pass (UpdateIsolatedRefPressures): the junction's pressure is known,
     ''' or the start / end junction or the end pipe of a transient run is solved. The codes come
     ''' after those of SolutionStatusEnum and SolStatusName.
     ''' </summary>
