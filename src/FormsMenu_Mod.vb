@@ -24,7 +24,7 @@ Friend Module FormsMenu_Mod
     ''' <summary>The AEX transfer works on a pump junction: says so when the model has none.</summary>
     Private Function ModelHasPump() As Boolean
         For i As Integer = 1 To MaxJctIndex
-            If JctObj(i).JctType = 17 Then Return True
+            If JctObj(i).JctType = jcttypePump Then Return True
         Next
         ShowMessage("The model has no pump junction. Add a pump to transfer AEX pump datasheet data.", MessageBoxButtons.OK, MessageBoxIcon.Information, FORMMDI)
         Return False

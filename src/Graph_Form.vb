@@ -173,7 +173,7 @@ Friend Class Graph_Form
                 CMB_Parameter.Items.AddRange(New Object() {"Head (HGL)", "Pressure"})
                 LBL_Objects.Text = "Pump"
                 For J As Integer = 1 To MaxJctIndex
-                    If JctObj(J).JctType = 17 Then
+                    If JctObj(J).JctType = jcttypePump Then
                         LST_Objects.Items.Add(JctObj(J).NumberAndName(True, 1, False))
                         ListedIndexes.Add(J)
                     End If
@@ -197,7 +197,7 @@ Friend Class Graph_Form
                 Next
                 LBL_Objects.Text = If(Tanks, "Tanks", "Junctions")
                 For J As Integer = 1 To MaxJctIndex
-                    If Tanks AndAlso JctObj(J).JctType <> 2 Then Continue For
+                    If Tanks AndAlso JctObj(J).JctType <> jcttypeTank Then Continue For
                     LST_Objects.Items.Add(JctObj(J).NumberAndName(True, 1, False))
                     ListedIndexes.Add(J)
                 Next

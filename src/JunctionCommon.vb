@@ -462,7 +462,7 @@ Partial Friend Class JunctionCommon
                 Loop
             Case Else
                 If NumberOfPipes = 0 Or NumberOfPipes > MaxNumPipes Then List.AFTListAdd("Pipe Connections = Undefined", 1)
-                If JctType = 27 Then
+                If JctType = JctTypeEnum.jctTypeThreeWayValve Then
                     If NumberOfPipes <> 3 And NumberOfPipes > 0 Then List.AFTListAdd("Pipe Connections = Undefined", 1)
                     If JThreeWayValve.OpenPctInfo.NumDataPoints = 0 Then List.AFTListAdd("Cv vs. Percent Open = Undefined", 2)
                     If JThreeWayValve.PctOpen < 0 Or JThreeWayValve.PctOpen > 100 Then List.AFTListAdd("Percent Open = Undefined", 3)
@@ -874,7 +874,7 @@ Partial Friend Class JunctionCommon
     Friend ReadOnly Property PipeElevationFeet(ByVal PipeNum As Integer) As Single
         Get
             Dim k As Integer = PipeConnectedAt(PipeNum)
-            If mvarJctType = 2 And k > 0 Then Return JTank.PipeElevFt(k)
+            If mvarJctType = jcttypeTank And k > 0 Then Return JTank.PipeElevFt(k)
             Return JctElevation(1)
         End Get
     End Property
@@ -992,7 +992,7 @@ Partial Friend Class JunctionCommon
 
     ''' <summary>The junction's state in the solver (jctstatusEnum), apart from its ModelStatus; set at the run's start as ModelStatus is. A relief valve's is its own ValveState: closed, else open.</summary>
     Friend Function GetJctState() As Integer
-        If mvarJctType = 21 Then Return If(JReliefValve.ValveState = ReliefValve.CrackStateEnum.ValveClosed, jctstatusEnum.jctstatusClosed, jctstatusEnum.jctstatusOpen)
+        If mvarJctType = jcttypeReliefValve Then Return If(JReliefValve.ValveState = ReliefValve.CrackStateEnum.ValveClosed, jctstatusEnum.jctstatusClosed, jctstatusEnum.jctstatusOpen)
         Return mvarJctState
     End Function
 

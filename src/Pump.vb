@@ -222,25 +222,25 @@ Partial Friend Class Pump
 
     Friend ReadOnly Property IsFixedFlowPump As Boolean
         Get
-            Return PumpType = 1 Or PumpType = 6
+            Return PumpType = pumptypeFixedFlow Or PumpType = clsJunction.PumpTypeEnum.FixedMassFlowPump
         End Get
     End Property
 
     Friend ReadOnly Property IsControlFlowPump As Boolean
         Get
-            Return PumpType = 4 And (ControlType = 1 Or ControlType = 2)
+            Return PumpType = pumptypeControl And (ControlType = 1 Or ControlType = 2)
         End Get
     End Property
 
     Friend ReadOnly Property IsControlDischargePressurePump As Boolean
         Get
-            Return PumpType = 4 And (ControlType = 3 Or ControlType = 4)
+            Return PumpType = pumptypeControl And (ControlType = 3 Or ControlType = 4)
         End Get
     End Property
 
     Friend ReadOnly Property IsControlSuctionPressurePump As Boolean
         Get
-            Return PumpType = 4 And (ControlType = 5 Or ControlType = 6)
+            Return PumpType = pumptypeControl And (ControlType = 5 Or ControlType = 6)
         End Get
     End Property
 
@@ -293,11 +293,11 @@ Partial Friend Class Pump
         If IsFixedFlowPump And UnitsExist(DesignFlowHeadUnits) Then
             PumpFlowSolver = FlowToLbmPerSec(DesignFlowHead, DesignFlowHeadUnits, Rho) * NumPumps
         End If
-        If PumpType = 2 And UnitsExist(DesignFlowHeadUnits) Then
+        If PumpType = pumptypeFixedHead And UnitsExist(DesignFlowHeadUnits) Then
             PressureRiseSolver = CSng(DeltaToPsi(DesignFlowHead, DesignFlowHeadUnits, Rho) * Math.Max(NumberSeriesPumps, 1))
         End If
         ControlValueSolver = 0
-        If PumpType = 4 And UnitsExist(ControlUnits) Then
+        If PumpType = pumptypeControl And UnitsExist(ControlUnits) Then
             Select Case ControlType
                 Case 0
                     ControlValueSolver = ControlValue * CSng(Convert_To_Decimal(ControlUnits))
@@ -403,7 +403,7 @@ Partial Friend Class Pump
     ''' <summary>The pressure rise (psi) at junction flow Mdot (lbm/s) on the curve of the last UpdatePumpCurveData.</summary>
     Friend Function GetPumpDP(ByVal Mdot As Double) As Double
         Dim Cfg As PumpConfig = PumpConfig(CurrentConfig)
-        If PumpType = 2 Then Return PressureRiseSolver
+        If PumpType = pumptypeFixedHead Then Return PressureRiseSolver
         Dim DP As Double = 0
         For i As Integer = Global.CodeBase.PumpConfig.MaxCurveFitConsts - 1 To 0 Step -1
             DP = DP * Mdot + Cfg.CurveFitConstantSolver(i)

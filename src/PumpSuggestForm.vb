@@ -59,7 +59,7 @@ Friend Class PumpSuggestForm
     Friend Function LoadPumps() As Boolean
         CMB_Pump.BindStart()
         For i As Integer = 1 To MaxJctIndex
-            If JctObj(i).JctType = 17 Then CMB_Pump.AFTListAdd(JctObj(i).NumberAndName(True, 1, True), i)
+            If JctObj(i).JctType = jcttypePump Then CMB_Pump.AFTListAdd(JctObj(i).NumberAndName(True, 1, True), i)
         Next
         CMB_Pump.BindEnd()
         If CMB_Pump.AFTList.Count = 0 Then
@@ -105,7 +105,7 @@ Friend Class PumpSuggestForm
             LBL_OperatingPoint.Text = "Operating point: " & FormattedNumber(Flow, Flow, Flow, -1) & " " & .FlowUnits & ", " & FormattedNumber(Rise, Rise, Rise, -1) & " " & .PressureUnits
         End With
         For i As Integer = 1 To NumCustomJcts
-            If CustomJctObj(i) Is Nothing OrElse CustomJctObj(i).JctType <> 17 Then Continue For
+            If CustomJctObj(i) Is Nothing OrElse CustomJctObj(i).JctType <> jcttypePump Then Continue For
             CreateJctObject("", 0, 17, False, ScratchIndex)
             JctObj(0).SetInternalToCustomJct(CustomJctObj(i))
             With JctObj(0).JPump

@@ -13,7 +13,7 @@ Partial Friend Module Pump_Mod
     Friend Function PumpCtrlState(ByVal JctIndex As Integer) As SolveMod.PumpCtrlStateEnum
         If JctIndex < 1 Or JctIndex > MaxJctIndex Then Return SolveMod.PumpCtrlStateEnum.PumpCtrlStateNotPump
         With JctObj(JctIndex)
-            If .JctType <> 17 Then Return SolveMod.PumpCtrlStateEnum.PumpCtrlStateNotPump
+            If .JctType <> jcttypePump Then Return SolveMod.PumpCtrlStateEnum.PumpCtrlStateNotPump
             If .SpecialCondition <> 0 Or .SpecialConditionSolver = 2 Then Return SolveMod.PumpCtrlStateEnum.PumpCtrlStateOff
             With .JPump
                 If .IsControlFlowPump Then Return SolveMod.PumpCtrlStateEnum.PumpCtrlStateFlow
@@ -35,9 +35,9 @@ Partial Friend Module Pump_Mod
     ''' </summary>
     Friend Function PumpCurveOK(ByVal JctIndex As Integer, ByRef Message As String, ByVal ConfigIndex As Integer, ByRef IsValid As Boolean) As Boolean
         IsValid = True
-        If JctIndex < 1 Or JctIndex > MaxJctIndex OrElse JctObj(JctIndex).JctType <> 17 Then Return True
+        If JctIndex < 1 Or JctIndex > MaxJctIndex OrElse JctObj(JctIndex).JctType <> jcttypePump Then Return True
         With JctObj(JctIndex).JPump
-            If .IsFixedFlowPump Or .PumpType = 2 Then
+            If .IsFixedFlowPump Or .PumpType = pumptypeFixedHead Then
                 IsValid = UnitsExist(.DesignFlowHeadUnits)
                 If Not IsValid Then Message &= JctObj(JctIndex).NumberAndName(True, 1, True) & ": the fixed flow or pressure rise has no units." & vbCrLf
                 Return IsValid
@@ -62,7 +62,7 @@ Partial Friend Module Pump_Mod
 
     ''' <summary>True when the pump of junction JctIndex has an NPSH required curve in its current configuration.</summary>
     Friend Function NPSHDataExists(ByVal JctIndex As Integer) As Boolean
-        If JctIndex < 1 Or JctIndex > MaxJctIndex OrElse JctObj(JctIndex).JctType <> 17 Then Return False
+        If JctIndex < 1 Or JctIndex > MaxJctIndex OrElse JctObj(JctIndex).JctType <> jcttypePump Then Return False
         With JctObj(JctIndex).JPump
             Return .PumpConfig(.CurrentConfig).NPSHDataExists
         End With

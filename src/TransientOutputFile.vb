@@ -339,7 +339,7 @@ Friend Class TransientOutputFile
         For j As Integer = 1 To MaxJctIndex
             Select Case ObjType
                 Case TransObjTypeEnum.TransObjTypePump
-                    If JctObj(j).JctType = 17 Then Rows.Add(j)
+                    If JctObj(j).JctType = jcttypePump Then Rows.Add(j)
                 Case TransObjTypeEnum.TransObjTypeValve
                     Select Case JctObj(j).JctType
                         Case 8, 9, 10, 21
@@ -349,9 +349,9 @@ Friend Class TransientOutputFile
                             Rows.Add(-j)
                     End Select
                 Case TransObjTypeEnum.TransObjTypeHex
-                    If JctObj(j).JctType = 15 Then Rows.Add(j)
+                    If JctObj(j).JctType = jcttypeHxer Then Rows.Add(j)
                 Case TransObjTypeEnum.TransObjTypeTank
-                    If JctObj(j).JctType = 2 Then Rows.Add(j)
+                    If JctObj(j).JctType = jcttypeTank Then Rows.Add(j)
             End Select
         Next
         Rows.Insert(0, 0)
@@ -455,13 +455,13 @@ Friend Class TransientOutputFile
             Dim OutType As Integer = Id
             If FillArray(JctVals, Sub() SolveMod.GetJctOutputVars(JctVals, OutType, NoUnits, AllObjects, False, -1, False)) Then
                 For j As Integer = 1 To MaxJctIndex
-                    If TanksOnly AndAlso JctObj(j).JctType <> 2 Then Continue For
+                    If TanksOnly AndAlso JctObj(j).JctType <> jcttypeTank Then Continue For
                     StoreValue(Values, TransObjTypeEnum.TransObjTypeJct, j, Id, JctVals(j))
                 Next
             End If
         Next
         For j As Integer = 1 To MaxJctIndex
-            If TanksOnly AndAlso JctObj(j).JctType <> 2 Then Continue For
+            If TanksOnly AndAlso JctObj(j).JctType <> jcttypeTank Then Continue For
             With JctObj(j)
                 StoreValue(Values, TransObjTypeEnum.TransObjTypeJct, j, JctStateEnum.PressureStag, .OutputPressureStag)
                 StoreValue(Values, TransObjTypeEnum.TransObjTypeJct, j, JctStateEnum.TemperatureStag, .OutputTemperatureStag)
