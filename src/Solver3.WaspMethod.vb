@@ -533,8 +533,8 @@ Partial Module Solver3
         'This is used for the Wasp Method
         '****************************************************************
 
-        Dim ModifiedSlurryViscosityLiu As Double
-        Dim Cd As Double
+        Dim LengthScaleLiu As Double
+        Dim VelocityScaleLiu As Double
         Dim ParticleSizeNumbers As List(Of Double)
         Dim DimensionlessVelocities As List(Of Double)
 
@@ -544,14 +544,14 @@ Partial Module Solver3
         DimensionlessVelocities = New List(Of Double)
 
         'Liu uses Newtonian viscosity assumption to calc mixture viscosity with solids
-        ModifiedSlurryViscosityLiu = Math.Pow(HomogeneousViscosity / HomogeneousDensity, 2.0 / 3.0) / Math.Pow(9.81 * (SolidDensity / HomogeneousDensity - 1.0), 1.0 / 3.0)
+        LengthScaleLiu = Math.Pow(HomogeneousViscosity / HomogeneousDensity, 2.0 / 3.0) / Math.Pow(9.81 * (SolidDensity / HomogeneousDensity - 1.0), 1.0 / 3.0)
 
         'Step 1. Determine modified Stokes number from:
         'Modified Stokes number in paper: stk = V * d/v 
         'V = Sedimentation velocity, d = Particle Diameter, v = viscosity 
 
-        'Drag Coefficient
-        Cd = Math.Pow(9.81 * (SolidDensity / HomogeneousDensity - 1.0) * (HomogeneousViscosity / HomogeneousDensity), 1.0 / 3.0)
+        'Velocity scale, (g(s-1)v)^1/3
+        VelocityScaleLiu = Math.Pow(9.81 * (SolidDensity / HomogeneousDensity - 1.0) * (HomogeneousViscosity / HomogeneousDensity), 1.0 / 3.0)
 
         'Step 2. Determine dimensionless particle size d*
         'Liu defines d* as: d* = d[g * (s/p - 1) * v/(p * stk)]^1/3
@@ -565,7 +565,7 @@ Partial Module Solver3
         'Using drag coefficient determine sedimentation velocity(V)
 
 
-        ParticleSizeNumbers = Distribution_ParticleSizes.Select(Function(DistributionParticle) ((DistributionParticle / 2.0) / 1000000.0) / ModifiedSlurryViscosityLiu).ToList
+        ParticleSizeNumbers = Distribution_ParticleSizes.Select(Function(DistributionParticle) ((DistributionParticle / 2.0) / 1000000.0) / LengthScaleLiu).ToList
 
 
         ' Each size number is the particle radius in metres (µm ÷ 2 ÷ 1e6) divided by that length
@@ -578,7 +578,7 @@ Partial Module Solver3
         ' The output keeps the input order, because callers zip it by position with the band
         ' fractions.
         CalculateSedimentationVelocities_LiuDezhong = DimensionlessVelocities.Select(
-              Function(ParticleSizeNumber) ParticleSizeNumber * Cd / 1000.0).ToList()
+              Function(ParticleSizeNumber) ParticleSizeNumber * VelocityScaleLiu / 1000.0).ToList()
 
 
     End Function
