@@ -39,6 +39,7 @@ Partial Module AFTGraphFunctions
         Dim DoAllPumpsHaveUniqueCurveData As Boolean
 
         Dim SystemEffy As Single
+        Dim SystemFlow As Single
 
         Dim GroupCount As Integer
 
@@ -356,6 +357,7 @@ Partial Module AFTGraphFunctions
                     Else
                         ' Builds one averaged curve under key 0 from all pumps.
                         SystemEffy = 0
+                        SystemFlow = 0
 
                         If FullListFlows.ContainsKey(0) = False Then
                             FullListFlows.Add(0, New List(Of Single))
@@ -365,23 +367,24 @@ Partial Module AFTGraphFunctions
                         For Each Key2 As Integer In Instruction.PumpCurveSetByTag.Keys
                             With PumpWorkingDataByTag(Key2)
 
-                                ' Flow is shared across the loop, so a clamp by one pump also
-                                ' lowers the flow for the later pumps and the stored x value.
-                                If Flow > .EndOfCurve And .EndOfCurve > 0 Then Flow = .EndOfCurve
+                                ' Each pump is held at its own end of curve; Flow stays the
+                                ' sampled flow for the pumps after it.
+                                If Flow > .EndOfCurve And .EndOfCurve > 0 Then .FlowToUse = .EndOfCurve Else .FlowToUse = Flow
 
-                                ' Per-pump flow is FlowSplitFactor * N * Flow. With an even split
-                                ' this equals Flow. With a split of 0.75, 2 pumps and Flow 100 it
-                                ' gives 150.
-                                .Efficiency = GlobalDeclarations.JctObj(.PumpIndex).JPump.GetPumpEfficiency(.FlowSplitFactor * NumberOfPumpCurvesExist * Flow * .FactorFlowToMDot, True) * 100
+                                ' Per-pump flow is FlowSplitFactor * N * FlowToUse. With an even
+                                ' split this equals FlowToUse. With a split of 0.75, 2 pumps and
+                                ' FlowToUse 100 it gives 150.
+                                .Efficiency = GlobalDeclarations.JctObj(.PumpIndex).JPump.GetPumpEfficiency(.FlowSplitFactor * NumberOfPumpCurvesExist * .FlowToUse * .FactorFlowToMDot, True) * 100
                                 If .Efficiency < 0 Then .Efficiency = 0
                                 SystemEffy = SystemEffy + .Efficiency
+                                SystemFlow = SystemFlow + .FlowSplitFactor * NumberOfPumpCurvesExist * .FlowToUse
 
                             End With
 
                         Next Key2
 
                         ' The x value is the total flow of all pumps.
-                        FullListFlows(0).Add(Flow * NumberOfPumpCurvesExist)
+                        FullListFlows(0).Add(SystemFlow)
                         ' Plain average of the pump efficiencies, e.g. 70 and 80 give 75.
                         FullListEfficiencies(0).Add(SystemEffy / AddThisCount)
 

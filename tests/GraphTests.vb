@@ -99,4 +99,33 @@ Public Class GraphTests
         Dim System As AFTGraphFunctions.AFTSeries = AFTGraphFunctions.BuildAFTGraphDataFromInstruction(Instr)(0).Series.Single(Function(S) S.Name = "System Curve")
         Assert.Equal(Enumerable.Range(1, 11).Select(Function(I) 100.0F * I), System.XData)
     End Sub
+
+    ''' <summary>Graph Pump with a copy of its pump as J4, both with efficiency 20 % + 0.1 % per gal/min and the runouts given (gal/min); the efficiency graph of the two in parallel over 0 to 1200 gal/min in 7 points.</summary>
+    Private Shared Function TwoPumpsInParallel(Runout2 As Single, Runout4 As Single) As AFTGraphFunctions.AFTGraphInstruction_PumpvSystem
+        Open("Graph Pump.fth", True)
+        ReDim Preserve JctObj(4) : JctObj(4) = New JunctionCommon : JctObj(4).CopyMeFrom(JctObj(2)) : JctObj(4).Number = 4 : MaxJctIndex = 4
+        Dim Instr As New AFTGraphFunctions.AFTGraphInstruction_PumpvSystem With {.PumpSysCurveType = AFTGraphFunctions.AFTGraphInstruction_PumpvSystem.PumpSystemCurveTypeEnum.Parallel,
+            .FlowType = FlowTypeEnum.TYPE_VOLFLOW, .FlowUnits = "gal/min", .PressureType = PressureTypeEnum.TYPE_HGL, .PressureUnits = "feet",
+            .FlowRange = New Tuple(Of Boolean, Single, Single)(True, 0, 1200), .NumberOfPointsPerCurve = 7, .ShowEfficiencyCurves = True}
+        For Each J In {2, 4}
+            With JctObj(J).JPump.PumpConfig(JctObj(J).JPump.CurrentConfig)
+                .EffUnits = "Percent" : .EffCurveFitConstant(0) = 20 : .EffCurveFitConstant(1) = 0.1
+                .RunoutFlow = If(J = 2, Runout2, Runout4)
+            End With
+            Instr.PumpCurveSetByTag.Add(J, New AFTGraphFunctions.AFTGraphInstruction_PumpvSystem.PumpSystemCurveSeriesSet)
+        Next
+        Return Instr
+    End Function
+
+    <Fact>
+    Public Sub ParallelEfficiency_EachPumpIsHeldAtItsOwnEndOfCurve()
+        Dim Effy As AFTGraphFunctions.AFTSeries = AFTGraphFunctions.BuildPvSSeries_MultiPump_EfficiencyCurve(TwoPumpsInParallel(300, 1000)).Single()
+        ' Per pump 0, 100 … 700 gal/min: J2 is held at 300, J4 goes on.
+        For i As Integer = 0 To 7
+            Dim Q As Single = 100 * i, Q2 As Single = Math.Min(Q, 300)
+            Assert.Equal(Q2 + Q, Effy.XData(i), 2)
+            Assert.Equal((20 + 0.1 * Q2 + 20 + 0.1 * Q) / 2, Effy.YData(i), 2)
+        Next
+    End Sub
+
 End Class
