@@ -258,11 +258,9 @@ Partial Module AFTGraphFunctions
                             Select Case CurveFlowType
                                 Case 1  'flow is split among all Pumps that have a curve 
 
-                                    ' In parallel, each step of per-pump flow covers
-                                    ' NumberOfPumpCurvesExist steps of the range. Example:
-                                    ' EndOfCurve 600, xMin 0, step 3 and 3 pumps give CInt(67.67)
-                                    ' = 68.
-                                    NumberOfPoints = CInt(((.EndOfCurve - xMin) / (FlowStep * NumberOfPumpCurvesExist)) + 1)
+                                    ' In parallel xMin, FlowStep and EndOfCurve are all per pump.
+                                    ' Example: EndOfCurve 600, xMin 0 and step 3 give 201.
+                                    NumberOfPoints = CInt(((.EndOfCurve - xMin) / FlowStep) + 1)
 
                                 Case 0  'flow is the same for all Pumps that have a curve 
 

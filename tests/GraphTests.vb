@@ -128,4 +128,16 @@ Public Class GraphTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ParallelEfficiencyByPump_ReachesTheEndOfCurveBeyondTheRange()
+        EnableMisaVoFeatures = True
+        Try
+            ' 0 to 600 gal/min a pump in steps of 100; both curves end at 1000.
+            Dim Effy As AFTGraphFunctions.AFTSeries = AFTGraphFunctions.BuildPvSSeries_MultiPump_EfficiencyCurve(TwoPumpsInParallel(1000, 1000)).First()
+            Assert.Equal(1000.0F, Effy.XData.Max())
+        Finally
+            EnableMisaVoFeatures = False
+        End Try
+    End Sub
+
 End Class
