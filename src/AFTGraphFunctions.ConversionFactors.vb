@@ -125,9 +125,9 @@ Partial Module AFTGraphFunctions
         ' Offset is written only by the temperature cases, so the caller must initialise it before
         ' calling. An unlisted ParameterID leaves both Factor and Offset unchanged.
         Select Case ParameterID
-            Case 1, 2
+            Case 1, 2, openOutputParameters.PipePStaticIn, openOutputParameters.PipePStaticOut, openOutputParameters.PipePStagIn, openOutputParameters.PipePStagOut
                 ' Only absolute pressure units are converted from psia; any other pressure units
-                ' leave Factor at 1.
+                ' leave Factor at 1 (the pipe history converts gauge values point by point).
                 If (Units_Mod.IsPressAbsolute(Units) <> 0) Then
                     Factor = ConvertPressure(1.0#, "psia", Units, -1)
                 Else

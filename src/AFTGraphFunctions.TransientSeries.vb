@@ -108,7 +108,7 @@ Partial Module AFTGraphFunctions
                         Else
                             creator = False
                         End If
-                    ElseIf (ParamInfo.ParameterID = PipeParamEnum.VelocityInFPS) Or (ParamInfo.ParameterID = PipeParamEnum.VelocityInMPS) Then
+                    ElseIf PipeTransOutputParams(ParamInfo.ParameterID).UnitType = ModUnitTypeEnum.ModUnitTypePressAbs Then
                         ' Stored pressures are psia. Gauge units need the ambient pressure at
                         ' this pipe to subtract.
                         If Not (IsPressAbsolute(ParamInfo.YUnits)) Then

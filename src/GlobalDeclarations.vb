@@ -2296,7 +2296,7 @@ Friend Module GlobalDeclarations
         GraphProfileTemperatureOuterSurf = 13
     End Enum
 
-    ''' <summary>Transient pipe graph parameters (output ids of the results file's pipe table, openOutputParameters: 4 mass flow; 11, 12 the inlet and outlet stagnation pressures, which the pipe history takes as pressures).</summary>
+    ''' <summary>Transient pipe graph parameters (output ids of the results file's pipe table, openOutputParameters: 4 mass flow; 11, 12 the inlet and outlet stagnation pressures).</summary>
     Friend Enum PipeParamEnum
         massflow = 4
         VelocityInFPS = 11

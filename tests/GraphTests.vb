@@ -140,4 +140,51 @@ Public Class GraphTests
         End Try
     End Sub
 
+    ''' <summary>
+    ''' Runs Graph Two Tanks as a transient of 2 s in 1 s steps (with Flagged ≥ 0 the pipe's mass flow at that step then
+    ''' written in the results file as "no value"), picks Param of pipe 1 in Units in the graph window and generates it;
+    ''' the series (inlet, outlet).
+    ''' </summary>
+    Private Shared Function PipeHistory(Param As String, Units As String, Optional Flagged As Integer = -1) As List(Of AFTGraphFunctions.AFTSeries)
+        Open("Graph Two Tanks.fth", False)
+        XTSEnabled = True
+        Try
+            ChooseAnalysisType(True)
+            ComponentData.TransientControl.SetTimes(0, 2, 1, "seconds")
+            RunSolver(runsolverEnum.runsolverNewRun)
+            Assert.Equal(SolverErrorEnum.NO_ERRORS, SolverError)
+            If Flagged >= 0 Then
+                Dim Path As String = ScenarioMgr.Scenario(ScenarioMgr.CurrentNumber).TransientOutputFileNameFullPath
+                Dim Lines As List(Of String) = IO.File.ReadAllLines(Path).ToList()
+                Dim Row As Integer = Lines.FindIndex(Lines.FindIndex(Function(L) L.StartsWith("STEP," & Flagged & ",")), Function(L) L.StartsWith("V," & CInt(TransObjTypeEnum.TransObjTypePipe) & ",1,"))
+                Lines(Row) = Text.RegularExpressions.Regex.Replace(Lines(Row), ",4:[^,]*", ",4:-1E+20")
+                IO.File.WriteAllLines(Path, Lines)
+            End If
+            FORMGraph.GraphType = GraphTypeEnum.TransientPipe
+            FORMGraph.FillChoices()
+            FORMGraph.CMB_Parameter.SelectedIndex = FORMGraph.CMB_Parameter.Items.IndexOf(Param)
+            FORMGraph.TXT_Units.Text = Units
+            FORMGraph.SelectObjects(1)
+            Using Dialogs As New DialogWatcher
+                FORMGraph.Generate()
+                Assert.Empty(Dialogs.Shown)
+            End Using
+            Return FORMGraph.LastGraphData(0).Series
+        Finally
+            XTSEnabled = False
+            FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeSteady
+        End Try
+    End Function
+
+    <Fact>
+    Public Sub PipeHistory_StaticPressureInGaugeUnitsIsGauge()
+        Dim Inlet As AFTGraphFunctions.AFTSeries = PipeHistory("Pressure Static", "kPa (g)")(0)
+        Dim F As New TransientOutputFile
+        F.OpenFile(False, ScenarioMgr.CurrentNumber, False, False)
+        For s As Integer = 0 To 2
+            Assert.Equal(ConvertPressure(F.GetSingleValue(TransObjTypeEnum.TransObjTypePipe, 1, openOutputParameters.PipePStaticIn, , s), "psia", "kPa (g)", -1), Inlet.YData(s), 1)
+        Next
+        F.CloseFile(False)
+    End Sub
+
 End Class
