@@ -127,7 +127,8 @@ Partial Module AFTGraphFunctions
                         SeriesTimes.Add(Values(Point) * XValMultiplier)
                         SeriesVals.Add(YVal)
                     Else
-                        SeriesTimes.Add(Single.NaN)
+                        SeriesTimes.Add(Values(Point) * XValMultiplier)
+                        SeriesVals.Add(Single.NaN)
                     End If
 
 

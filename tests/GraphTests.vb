@@ -187,4 +187,11 @@ Public Class GraphTests
         F.CloseFile(False)
     End Sub
 
+    <Fact>
+    Public Sub PipeHistory_AFlaggedMassFlowKeepsItsTimeAndHasNoValue()
+        Dim Inlet As AFTGraphFunctions.AFTSeries = PipeHistory("Mass Flow Rate", "lbm/sec", Flagged:=1)(0)
+        Assert.Equal({0.0F, 1, 2}, Inlet.XData)
+        Assert.True(Single.IsNaN(Inlet.YData(1)))
+        Assert.False(Single.IsNaN(Inlet.YData(2)))
+    End Sub
 End Class
