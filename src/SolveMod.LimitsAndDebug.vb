@@ -368,8 +368,6 @@ Partial Module SolveMod
         Dim highPresPipeRefList As New List(Of String)
         Dim lowPresPipeRefList As New List(Of String)
 
-        If Not IsHeatTransferModeled() Then Exit Sub
-
 
         ' A limit below -9999 counts as unset. The check is skipped only when both limits are
         ' unset.

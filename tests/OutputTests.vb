@@ -182,6 +182,19 @@ Public Class OutputTests
     End Sub
 
     <Fact>
+    Public Sub Warnings_APipeAboveTheUserMaximumPressureLimitIsReportedWithoutHeatTransfer()
+        RunTwoTanks()
+        ' Constant fluid properties; the pipe's inlet, 10 ft below the upper tank's surface at
+        ' 1 atm, is above 15 psia.
+        SolutionData.MaxPressureLimit = 15
+        SolutionData.MaxMinPressureLimitUnits = "psia"
+        SetupTPLimits()
+        MessageManager.Clear()
+        ViewResults(False, True, True, -1)
+        Assert.Contains(MessageManager.GetArchiveLines(), Function(L) L.StartsWith(CInt(MessageMgr.messageTypeEnum.PipePresAtOrAboveUserMaxPres) & vbTab))
+    End Sub
+
+    <Fact>
     Public Sub CopyOfASelectionDraggedUpward_GivesTheTablesText()
         RunTwoTanks()
         FORMOutput.Show()
