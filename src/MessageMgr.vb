@@ -142,6 +142,8 @@ Partial Friend Class MessageMgr
         DAValveMaxSteady = 129
         DAHeatExMin = 130
         DAHeatExMinSteady = 131
+        DAHeatExMax = 142
+        DAHeatExMaxSteady = 143
         DAReservoirMin = 132
         DAReservoirMinSteady = 133
         DAReservoirMax = 134
@@ -604,10 +606,10 @@ Partial Friend Class MessageMgr
                  messageTypeEnum.DAValveMinSteady, messageTypeEnum.DAHeatExMinSteady, messageTypeEnum.DAReservoirMinSteady
                 Return New MessageKind(Alert, "Steady-state {0} below the design alert minimum of {1} at {2}")
             Case messageTypeEnum.DAPipeMax, messageTypeEnum.DAJctMax, messageTypeEnum.DAPumpMax,
-                 messageTypeEnum.DAValveMax, messageTypeEnum.DAReservoirMax
+                 messageTypeEnum.DAValveMax, messageTypeEnum.DAHeatExMax, messageTypeEnum.DAReservoirMax
                 Return New MessageKind(Alert, "{0} above the design alert maximum of {1} at {2}")
             Case messageTypeEnum.DAPipeMaxSteady, messageTypeEnum.DAJctMaxSteady, messageTypeEnum.DAPumpMaxSteady,
-                 messageTypeEnum.DAValveMaxSteady, messageTypeEnum.DAReservoirMaxSteady
+                 messageTypeEnum.DAValveMaxSteady, messageTypeEnum.DAHeatExMaxSteady, messageTypeEnum.DAReservoirMaxSteady
                 Return New MessageKind(Alert, "Steady-state {0} above the design alert maximum of {1} at {2}")
 
             ' Multi-scenario output summary

@@ -209,7 +209,7 @@ Partial Module SolveMod
                                                             obs.Add(StripAvg(ToSTR(DesignAlert.Value)))
                                                         End If
                                                         obs.Add(JctObj(K).NumberAndName(False, 1, True) & AppString)
-                                                        rc = MessageMgr.messageTypeEnum.DAHeatExMinSteady
+                                                        rc = MessageMgr.messageTypeEnum.DAHeatExMaxSteady
                                                     End If
                                                 Else
                                                     If DesignAlert.Parameter >= 0 Then
@@ -220,7 +220,7 @@ Partial Module SolveMod
                                                             obs.Add(StripAvg(ToSTR(DesignAlert.Value)))
                                                         End If
                                                         obs.Add(JctObj(K).NumberAndName(False, 1, True) & AppString)
-                                                        rc = MessageMgr.messageTypeEnum.DAHeatExMin
+                                                        rc = MessageMgr.messageTypeEnum.DAHeatExMax
                                                     End If
                                                 End If
                                                 If FORMMDI.AnalysisType = analysisTypeEnum.analysisTypeTransientXTS Then
