@@ -317,6 +317,9 @@ Partial Module SolveMod
 
                         If JctObj(JunctionNumber).JTank.TankType = TankTypeEnum.InfiniteTank Then
                             TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
+                        Else
+                            ' No tank keeps its gas mass, so the row is not available either.
+                            TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
                         End If
 
                     Else

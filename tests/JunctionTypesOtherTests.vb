@@ -42,6 +42,15 @@ Public Class JunctionTypesOtherTests
     End Sub
 
     <Fact>
+    Public Sub TankSummary_AFiniteTanksGasMassIsNotAvailable()
+        J.Solve("Two Tanks.fth")
+        JctObj(1).JTank.TankType = TankTypeEnum.ClosedTank
+        Dim GasMass() As Double = {0, 123}
+        GetTankSumOutputVars(1, {0, 1}, GasMass, OutputUnknownParamEnum.OutputTankGasMass, "lbm", 1, False)
+        Assert.Equal(CDbl(GetSpecialOutputFlags(3, False)), GasMass(1))
+    End Sub
+
+    <Fact>
     Public Sub Branch_TakesItsBoundaryFlowOutAndNoJunctionIsReportedUnbalanced()
         J.Solve("Branch With Outflow.fth")
         ' A tank at 100 ft (its pipe 60 ft below the surface) feeds a branch at 40 ft that gives
