@@ -409,7 +409,7 @@ Partial Module SolveMod
                             If JunctionNumber > 0 Then
                                 If G Is Nothing Then
                                     TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
-                                ElseIf TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
+                                ElseIf G(JunctionNumber) > GetSpecialOutputFlags(0, True) Then
                                     TempArray(TankIndex) = Factor * G(JunctionNumber)
                                 End If
                             Else
@@ -444,7 +444,7 @@ Partial Module SolveMod
                             If JunctionNumber > 0 Then
                                 If G Is Nothing Then
                                     TempArray(TankIndex) = GetSpecialOutputFlags(3, False)
-                                ElseIf TempArray(TankIndex) > GetSpecialOutputFlags(0, True) Then
+                                ElseIf G(JunctionNumber) > GetSpecialOutputFlags(0, True) Then
                                     TempArray(TankIndex) = Factor * G(JunctionNumber)
                                 End If
                             Else

@@ -88,6 +88,24 @@ Public Class ModesTests
     End Sub
 
     <Fact>
+    Public Sub Transient_TheTanksAccumulatedFlowsAreWrittenAtEachStep()
+        OpenCopy("Two Tanks.fth")
+        XTSEnabled = True
+        ChooseAnalysisType(True)
+        ComponentData.TransientControl.SetTimes(0, 5, 1, "seconds")
+        MakeUpperTankFinite()
+        RunSolver(runsolverEnum.runsolverNewRun)
+        ' The tank summary's accumulated volume and mass (tank outputs 11 and 12) are those of
+        ' the tank junction (junction outputs 56 and 55).
+        Dim F As New TransientOutputFile
+        F.OpenFile(False, ScenarioMgr.CurrentNumber, False, False)
+        Assert.True(F.GetSingleValue(TransObjTypeEnum.TransObjTypeJct, 1, 56, , 5) < 0)
+        Assert.Equal(F.GetSingleValue(TransObjTypeEnum.TransObjTypeJct, 1, 56, , 5), F.GetSingleValue(TransObjTypeEnum.TransObjTypeTank, 1, 11, , 5), 4)
+        Assert.Equal(F.GetSingleValue(TransObjTypeEnum.TransObjTypeJct, 1, 55, , 5), F.GetSingleValue(TransObjTypeEnum.TransObjTypeTank, 1, 12, , 5), 4)
+        F.CloseFile(False)
+    End Sub
+
+    <Fact>
     Public Sub TransientGraph_PipeHistoryPlotsTheFlowWrittenAtEachStep()
         OpenCopy("Two Tanks.fth")
         XTSEnabled = True
