@@ -33,6 +33,7 @@ Partial Module Solver3
             Select Case SystemData.VariableProperties
                 Case 2
                     If SystemData.ProjectFluid(1).FluidType = 0 Then
+                        NumErrors += 1
                         NewMessage = "Cannot use unspecified fluid with Heat Transfer model."
                         AddStringArrayToListBox(GenInfoForm.LST_Info, NewMessage, False)
                     ElseIf SystemData.ProjectFluid(1).FluidType = 1 Then

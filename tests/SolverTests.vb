@@ -181,6 +181,19 @@ Public Class SolverTests
     End Sub
 
     <Fact>
+    Public Sub HeatTransferWithAnUnspecifiedFluid_IsRefusedBeforeTheRun()
+        Open("Two Tanks.fth")
+        SystemData.VariableProperties = 2
+        SystemData.ProjectFluid(1).FluidType = 0
+        Using Dialogs As New DialogWatcher
+            RunSolver(runsolverEnum.runsolverNewRun)
+            Assert.Contains("Cannot use unspecified fluid", Dialogs.Shown.Single())
+        End Using
+        Assert.Equal(SolverErrorEnum.GENERAL_ERROR, CType(SolverError, SolverErrorEnum))
+        Assert.Equal(0.0, PipeObj(1).OutputFlowPipe)
+    End Sub
+
+    <Fact>
     Public Sub StartSolver_RefusesAModelThatIsNotListed()
         Open("Two Tanks.fth", "My Own Model.fth")
         Using Dialogs As New DialogWatcher
