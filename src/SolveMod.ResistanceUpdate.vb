@@ -131,7 +131,7 @@ Partial Module SolveMod
 
                     'inverse diameter leg
                     RatioLeg = Abs((RatioLeg * LegIndex) - JctObj(.JctIndexAtEndPoint(1)).AllLegDiameterRatioMax - JctObj(.JctIndexAtEndPoint(2)).AllLegDiameterRatioMax)
-                    If OverallRatio <= 0 Then
+                    If RatioLeg <= 0 Then
                         RatioLeg = 53.67
                     ElseIf RatioLeg > 100 Then     'small line - limit to 100:1
                         Do
