@@ -151,7 +151,7 @@ Partial Friend Class JetPump
                         Exit For
                     End If
                 Else
-                    If LineNum = mvarNumPropDefs Then
+                    If LineNum = mvarNumPropDefs And PrevLineNumber >= 0 Then
                         PrevLineNumber = 0
                         DefinedString = ""
                     End If

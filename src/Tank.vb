@@ -888,7 +888,7 @@ Bye:
                     PrevLineNumber = LineNum
                     Exit For
                 End If
-            ElseIf LineNum = mvarNumPropDefs Then
+            ElseIf LineNum = mvarNumPropDefs And PrevLineNumber >= 0 Then
                 PrevLineNumber = 0
                 DefinedString = ""
             End If

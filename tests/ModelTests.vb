@@ -143,4 +143,32 @@ Public Class ModelTests
         Assert.Equal(1.0F, Water.GetViscosityValue(20), 4)
     End Sub
 
+    <Fact>
+    Public Sub JetPumpCheckList_CountsTheUndefinedItemsWhenTheLastIsDefined()
+        Assert.Equal("", Open(IO.Path.Combine(Examples, "Jet Pump.fth")))
+        With JctObj(2).JJetPump
+            .PRatioZeroFlowRatio = 0
+            .GetPropertyDefinedString(-2, 0, False, "")
+            .JctConnectionsOK(JctObj(2))
+            .JctPropertiesOK(JctObj(2), False)
+            Dim Count As Integer = -1
+            .GetPropertyDefinedString(Count, 0, False, "")
+            Assert.Equal(1, Count)
+        End With
+    End Sub
+
+    <Fact>
+    Public Sub TankCheckList_CountsTheUndefinedItemsWhenTheLastIsDefined()
+        Assert.Equal("", Open(IO.Path.Combine(Examples, "Two Tanks.fth")))
+        With JctObj(1).JTank
+            .DepthUnits = "None"
+            .GetPropertyDefinedString(-2, 0, False, "")
+            .JctConnectionsOK(JctObj(1))
+            .JctPropertiesOK(JctObj(1), False)
+            Dim Count As Integer = -1
+            .GetPropertyDefinedString(Count, 0, False, "")
+            Assert.Equal(1, Count)
+        End With
+    End Sub
+
 End Class
