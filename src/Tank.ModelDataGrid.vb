@@ -244,6 +244,8 @@ Partial Friend Class Tank
                             ClipSB.Append(vbTab & "None")
                         Case TransientSpecialConditionEnums.tscIgnoreCurve
                             ClipSB.Append(vbTab & "Ignore Transient")
+                        Case TransientSpecialConditionEnums.tscInfinitePipeProtection
+                            ClipSB.Append(vbTab & "Infinite Pipe")
                     End Select
                 End If
             Case 126

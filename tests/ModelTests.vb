@@ -171,4 +171,18 @@ Public Class ModelTests
         End With
     End Sub
 
+    <Fact>
+    Public Sub TankModelDataRow_WritesTheInfinitePipeSpecialCondition()
+        Assert.Equal("", Open(IO.Path.Combine(Examples, "Two Tanks.fth")))
+        XTSEnabled = True
+        Try
+            Dim Row As New System.Text.StringBuilder
+            JctObj(1).JTank.TransientSpecialCondition = TransientSpecialConditionEnums.tscInfinitePipeProtection
+            JctObj(1).JTank.FillJctTypeMDGrid(JctObj(1), 125, Row)
+            Assert.Equal(vbTab & "Infinite Pipe", Row.ToString())
+        Finally
+            XTSEnabled = False
+        End Try
+    End Sub
+
 End Class
