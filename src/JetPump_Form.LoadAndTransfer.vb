@@ -458,7 +458,7 @@ Partial Class JetPump_Form
         If EXE_Mode Then On Error Resume Next
 
         'The number displayed in the Connected Pipe Labels (LBLs 27 & 28) MUST match the junction.PipeNumber(x) data
-        'If a pipe is defined as going into the junction then the PipeNumber(X) data is negative and the data in the
+        'If a pipe is defined as going out of the junction then the PipeNumber(X) data is negative and the data in the
         'pipe label MUST be positive! No negative numbers can be displayed in the labels
 
         Dim Pipe1Num As Integer = FormJctObj.PipeNumber(1)
