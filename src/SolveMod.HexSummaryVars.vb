@@ -378,7 +378,7 @@ Partial Module SolveMod
                     End If
                 Next i
             Case 10
-                'SECOND STREAM HEX E INLET TE
+                'SECOND STREAM HEX E OUTLET TE
 
                 For i = StartRow To EndRow
                     GetHexSumJctIndexOrValueFromOutFile(Index, i, RowHexIndex, OutType, TimeStep, OutputFile, Jct, FlowRateVol)
@@ -487,7 +487,7 @@ Partial Module SolveMod
                     End If
                 Next i
             Case 15
-                'SECOND STREAM HEX E OUTLET TE
+                'SECOND STREAM HEX E INLET TE
 
                 For i = StartRow To EndRow
                     GetHexSumJctIndexOrValueFromOutFile(Index, i, RowHexIndex, OutType, TimeStep, OutputFile, Jct, FlowRateVol)

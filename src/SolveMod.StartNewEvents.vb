@@ -279,7 +279,7 @@ Partial Module SolveMod
                         SpecifiedValue = .EventValueSolver(NextIndex)
                         CurrentEventOperator = .EventOperator(NextIndex)
 
-                    Case 4       'SPVEL - Velocity in a pipe (or current pipe in a valve)
+                    Case 4       'Volumetric flow rate in a pipe (or current pipe in a valve)
                         CurrentParameterValue = PipeObj(SectionIndex).OutputFlowPipe / PipeObj(SectionIndex).rho
                         SpecifiedValue = .EventValueSolver(NextIndex)
                         CurrentEventOperator = .EventOperator(NextIndex)
