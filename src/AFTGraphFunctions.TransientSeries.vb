@@ -212,6 +212,7 @@ Partial Module AFTGraphFunctions
             Dim Values(NumDataTimeSteps) As Single 'Initialize to zero.
 
             'Make sure transient output file stores the data.
+            TransOutFile.GetRangeValues(TransObjTypeEnum.TransObjTypeJct, TransOutFile.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypeJct, JctNum, JctIndex), ParamInfo.ParameterID, ArraySize, ValueArray, FirstTime, LastTime, -1, -1, "None", True, True, Values)
             If ArraySize > NumDataTimeSteps Then WriteLog()
 
             Dim SeriesTimes As New List(Of Single)

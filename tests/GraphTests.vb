@@ -194,4 +194,22 @@ Public Class GraphTests
         Assert.True(Single.IsNaN(Inlet.YData(1)))
         Assert.False(Single.IsNaN(Inlet.YData(2)))
     End Sub
+
+    ''' <summary>The junction history builder reads junction 1's results (id 27, the net mass flow, which this builder leaves unconverted: -395.66 lbm/sec at the start) from the results file.</summary>
+    <Fact>
+    Public Sub JunctionHistory_PlotsTheValuesOfTheResultsFile()
+        PipeHistory("Pressure Static", "psia")
+        Dim Instr As New AFTGraphFunctions.AFTGraphInstruction_Standard With {.GraphType = GraphTypeEnum.TransientJct}
+        Instr.JctIndices.Add(1)
+        Instr.Parameters.Add(New AFTGraphFunctions.AFTGraphParameterInfo With {.ParameterName = "Id 27", .ParameterID = 27, .XUnits = "seconds", .YUnits = ""})
+        Dim Series As AFTGraphFunctions.AFTSeries = AFTGraphFunctions.BuildAFTGraphDataFromInstruction(Instr)(0).Series(0)
+        Dim F As New TransientOutputFile
+        F.OpenFile(False, ScenarioMgr.CurrentNumber, False, False)
+        Assert.Equal({0.0F, 1, 2}, Series.XData)
+        Assert.Equal(-395.66F, Series.YData(0), 2)
+        For s As Integer = 0 To 2
+            Assert.Equal(F.GetSingleValue(TransObjTypeEnum.TransObjTypeJct, F.GetObjIndexFromTag(TransObjTypeEnum.TransObjTypeJct, JctObj(1).Number), 27, , s), Series.YData(s), 3)
+        Next
+        F.CloseFile(False)
+    End Sub
 End Class
